@@ -1,0 +1,5 @@
+Namespace General
+Public Class FastReportDefaultView
+
+End Class
+End Namespace

@@ -1,0 +1,166 @@
+Imports ERP_Common
+Imports System.Data.SqlClient
+Imports WelmeviaLibrary.WelmeviaSQL
+
+Namespace General
+Public Class GN_Fix_SpecialAccounts
+    Private Const ClassFullName_ As String = "ERP_DatabaseLayer.General.GN_Fix_SpecialAccounts."
+    Public Const TableName_ As String = "GN_Fix_SpecialAccounts"
+
+    'Columns
+    Public Const RowID As String = "RowID"
+    Public Const GN_Fix_Systems_ID As String = "GN_Fix_Systems_ID"
+    Public Const RowName As String = "RowName"
+    Public Const Caption As String = "Caption"
+    Public Const RowDesc As String = "RowDesc"
+    Public Const UniqueIdentifierValue As String = "UniqueIdentifierValue"
+
+    Private Transaction_ As SqlTransaction
+    Private Connection_ As SqlConnection
+
+    Public Property Transaction() As SqlTransaction
+        Get
+            Return Transaction_
+        End Get
+        Set(ByVal value As SqlTransaction)
+            Transaction_ = value
+        End Set
+    End Property
+
+    Public Property Connection() As SqlConnection
+        Get
+            Return Connection_
+        End Get
+        Set(ByVal value As SqlConnection)
+            Connection_ = value
+        End Set
+    End Property
+
+    Public Sub New(ByVal _Transaction As SqlTransaction, ByVal _Connection As SqlConnection)
+        Transaction_ = _Transaction
+        Connection_ = _Connection
+    End Sub
+
+    Public Sub New()
+
+    End Sub
+
+    Public Function Select_By_RowID(ByVal RowID_ As Int64) As DataTable
+        Dim Ds_Temp As New DataSet
+        Dim Da_Temp As New SqlDataAdapter
+        Dim Cn_Temp As New SqlConnection(PublicVariables.CnString)
+        Dim Cm_Tmp As New SqlCommand
+        Try
+            Dim Str_Err As String = ""
+            Cn_Temp.Open()
+            Cm_Tmp = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, RowID & " = @RowID")
+            Cm_Tmp.Connection = Cn_Temp
+            Cm_Tmp.CommandTimeout = 2000
+            Cm_Tmp.Parameters.AddWithValue("@RowID", RowID_)
+            Da_Temp.SelectCommand = Cm_Tmp
+            Da_Temp.Fill(Ds_Temp)
+        Catch ex As SqlException
+            With PublicVariables.Err_
+                .ErrDesc = ex.Message
+                .ErrNumber = Err.Number & "/" & ex.ErrorCode
+                .ErrRutine = ClassFullName_ & "Select_By_RowID"
+            End With
+        Catch ex As Exception
+            With PublicVariables.Err_
+                .ErrDesc = Err.Description
+                .ErrNumber = Err.Number
+                .ErrRutine = ClassFullName_ & "Select_By_RowID"
+            End With
+        Finally
+            Cm_Tmp.Dispose()
+            Da_Temp.Dispose()
+            If Cn_Temp.State = ConnectionState.Open Then Cn_Temp.Close()
+        End Try
+        Return Ds_Temp.Tables(0)
+    End Function
+    Public Function Select_All(ByVal GN_Fix_Systems_ID_ As ERP_Common.Enums.GN_Fix_Systems, _
+                               ByVal Where_ As String) As DataTable
+        Dim Ds_Temp As New DataSet
+        Dim Da_Temp As New SqlDataAdapter
+        Dim Cn_Temp As New SqlConnection(PublicVariables.CnString)
+        Dim Cm_Tmp As New SqlCommand
+        Try
+            Dim Str_ As String = ""
+            Str_ &= "SELECT A.*" & vbNewLine
+            Str_ &= "FROM GN_Fix_SpecialAccounts A " & vbNewLine
+            Str_ &= "WHERE (A.GN_Fix_Systems_ID = @GN_Fix_Systems_ID)" & vbNewLine
+            Str_ &= "" & vbNewLine
+            Dim Str_Query As String = ""
+            Str_Query &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbNewLine
+            Str_Query &= "SELECT * FROM " & vbNewLine
+            Str_Query &= "(" & Str_ & ")Q" & vbNewLine
+            Str_Query &= "WHERE (1=1) " & vbNewLine
+            Str_Query &= Where_ & vbNewLine
+            Str_Query &= "ORDER BY RowID ASC" & vbNewLine
+            Str_Query &= "" & vbNewLine
+            Cn_Temp.Open()
+            Cm_Tmp.Connection = Cn_Temp
+            Cm_Tmp.CommandType = CommandType.Text
+            Cm_Tmp.CommandText = Str_Query
+            Cm_Tmp.Parameters.AddWithValue("@GN_Fix_Systems_ID", GN_Fix_Systems_ID_)
+            Da_Temp.SelectCommand = Cm_Tmp
+            Da_Temp.Fill(Ds_Temp)
+        Catch ex As SqlException
+            With PublicVariables.Err_
+                .ErrDesc = ex.Message
+                .ErrNumber = Err.Number & "/" & ex.ErrorCode
+                .ErrRutine = ClassFullName_ & "Select_All"
+            End With
+        Catch ex As Exception
+            With PublicVariables.Err_
+                .ErrDesc = Err.Description
+                .ErrNumber = Err.Number
+                .ErrRutine = ClassFullName_ & "Select_All"
+            End With
+        Finally
+            Cm_Tmp.Dispose()
+            Da_Temp.Dispose()
+            If Cn_Temp.State = ConnectionState.Open Then Cn_Temp.Close()
+        End Try
+        Return Ds_Temp.Tables(0)
+    End Function
+    Public Function Get_Caption(ByVal RowID_ As Int64) As String
+        Dim caption_ As String = ""
+        Dim Cn As New SqlConnection(PublicVariables.CnString)
+        Dim cm As New SqlCommand
+        Try
+            Dim str_Query As String = ""
+            str_Query &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbNewLine
+            str_Query &= "SELECT A.Caption " & vbNewLine
+            str_Query &= "FROM GN_Fix_SpecialAccounts A" & vbNewLine
+            str_Query &= "WHERE (A.RowID = @RowID)" & vbNewLine
+            str_Query &= "" & vbNewLine
+            Cn.Open()
+            cm.Connection = Cn
+            cm.CommandTimeout = 2000
+            cm.CommandType = CommandType.Text
+            cm.CommandText = str_Query
+            cm.Parameters.AddWithValue("@RowID", RowID_)
+            caption_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(cm.ExecuteScalar, "")
+        Catch ex As SqlException
+            With PublicVariables.Err_
+                .ErrDesc = ex.Message
+                .ErrNumber = Err.Number & "/" & ex.ErrorCode
+                .ErrRutine = ClassFullName_ & "Get_Caption"
+            End With
+        Catch ex As Exception
+            With PublicVariables.Err_
+                .ErrDesc = Err.Description
+                .ErrNumber = Err.Number
+                .ErrRutine = ClassFullName_ & "Get_Caption"
+            End With
+        Finally
+            cm = Nothing
+            If Cn.State = ConnectionState.Open Then Cn.Close()
+        End Try
+        Return caption_
+
+    End Function
+
+End Class
+End Namespace

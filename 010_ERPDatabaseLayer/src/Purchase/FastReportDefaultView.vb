@@ -1,0 +1,14 @@
+#Region "Option Statements"
+
+Option Explicit On
+Option Strict On
+
+#End Region
+
+Namespace Purchase
+
+    Public Class FastReportDefaultView
+
+    End Class
+
+End Namespace

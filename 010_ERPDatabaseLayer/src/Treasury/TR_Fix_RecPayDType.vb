@@ -1,0 +1,154 @@
+Imports System.Data.SqlClient
+Imports System.Data
+Imports WelmeviaLibrary.WelmeviaSQL
+Namespace Treasury
+Public Class TR_Fix_RecPayDType
+#Region " Class Members Declarations "
+    Const ClassFullName_ As String = "ERP_DatabaseLayer.Treasury.TR_Fix_RecPayDType."
+    Public Const TableName_ As String = "TR_Fix_RecPayDType"
+    Public Const RowID As String = "RowID"
+    Public Const TR_Fix_RecPayType_ID As String = "TR_Fix_RecPayType_ID"
+    Public Const RowName As String = "RowName"
+    Public Const Caption As String = "Caption"
+    Public Const RowDesc As String = "RowDesc"
+    Public Const UniqueIdentifierValue As String = "UniqueIdentifierValue"
+
+    Private Transaction_ As SqlTransaction
+    Private Connection_ As SqlConnection
+
+#End Region
+
+#Region " Class Public Properties "
+
+    Public Property Transaction() As SqlTransaction
+        Get
+            Return Transaction_
+        End Get
+        Set(ByVal Value As SqlTransaction)
+            Transaction_ = Value
+        End Set
+    End Property
+
+    Public Property Connection() As SqlConnection
+        Get
+            Return Connection_
+        End Get
+        Set(ByVal Value As SqlConnection)
+            Connection_ = Value
+        End Set
+    End Property
+
+#End Region
+
+#Region " Class Builders "
+    Public Sub New(ByVal _Transaction As SqlTransaction, ByVal _Connection As SqlConnection)
+        Me.Transaction_ = _Transaction
+        Me.Connection_ = _Connection
+    End Sub
+
+    Public Sub New()
+
+    End Sub
+#End Region
+
+#Region " Select Functions "
+
+    Public Function Select_By_RowID(ByVal RowID_ As Long) As DataTable
+        Dim ds_ As New DataSet
+        Dim da_ As New SqlDataAdapter
+        Dim cn_ As New SqlConnection(ERP_Common.PublicVariables.CnString)
+        Dim cmd_ As New SqlCommand
+
+
+        Try
+            cn_.Open()
+            cmd_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            cmd_.Connection = cn_
+            cmd_.Parameters.AddWithValue("@RowID", RowID_)
+
+            da_.SelectCommand = cmd_
+            da_.Fill(ds_)
+
+        Catch SqlExp As SqlException
+
+            With ERP_Common.PublicVariables.Err_
+                .ErrDesc = SqlExp.Message
+                .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                .ErrRutine = ClassFullName_ & "Select_By_RowID"
+            End With
+
+
+        Catch Exp As Exception
+            With ERP_Common.PublicVariables.Err_
+                .ErrDesc = Err.Description
+                .ErrNumber = Err.Number
+                .ErrRutine = ClassFullName_ & "Select_By_RowID"
+            End With
+
+        Finally
+            cmd_.Dispose()
+            da_.Dispose()
+            If cn_.State = ConnectionState.Open Then cn_.Close()
+        End Try
+
+        Return ds_.Tables(0)
+
+    End Function
+
+    Public Function Select_All(ByVal TR_Fix_RecPayType_ID_ As ERP_Common.Enums.TR_Fix_RecPayType, ByVal Where_ As String) As DataTable
+        Dim ds_ As New DataSet
+        Dim da_ As New SqlDataAdapter
+        Dim cn_ As New SqlConnection(ERP_Common.PublicVariables.CnString)
+        Dim cmd_ As New SqlCommand
+        Try
+            Dim sql As String = ""
+            sql &= "SELECT A.*" & vbCrLf
+            sql &= "FROM TR_Fix_RecPayDType A " & vbCrLf
+            sql &= "WHERE (A.TR_Fix_RecPayType_ID = @TR_Fix_RecPayType_ID)" & vbCrLf
+            sql &= vbCrLf
+
+            Dim str_sql = " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
+            str_sql &= "SELECT * FROM " & vbCrLf
+            str_sql &= "(" + sql + ")Q" & vbCrLf
+            str_sql += "WHERE (1=1) " & vbCrLf
+            str_sql &= Where_ & vbCrLf
+            str_sql &= vbCrLf
+
+            cn_.Open()
+            cmd_.Connection = cn_
+            cmd_.CommandType = CommandType.Text
+            cmd_.CommandText = str_sql
+            cmd_.Parameters.AddWithValue("@TR_Fix_RecPayType_ID", TR_Fix_RecPayType_ID_)
+
+            da_.SelectCommand = cmd_
+            da_.Fill(ds_)
+        Catch SqlExp As SqlException
+
+            With ERP_Common.PublicVariables.Err_
+                .ErrDesc = SqlExp.Message
+                .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                .ErrRutine = ClassFullName_ & "Select_All"
+            End With
+
+
+        Catch Exp As Exception
+            With ERP_Common.PublicVariables.Err_
+                .ErrDesc = Err.Description
+                .ErrNumber = Err.Number
+                .ErrRutine = ClassFullName_ & "Select_All"
+            End With
+
+        Finally
+            cmd_.Dispose()
+            da_.Dispose()
+            If cn_.State = ConnectionState.Open Then cn_.Close()
+        End Try
+
+        Return ds_.Tables(0)
+
+    End Function
+
+#End Region
+
+End Class
+End Namespace
