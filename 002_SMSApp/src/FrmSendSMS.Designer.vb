@@ -259,6 +259,7 @@ Partial Class FrmSendSMS
         '
         'TimerReadPort
         '
+        Me.TimerReadPort.Enabled = True
         '
         'FrmSendSMS
         '

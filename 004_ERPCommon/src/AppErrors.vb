@@ -1,4 +1,4 @@
-Imports AmirLibrary
+Imports WelmeviaLibrary
 
 Public Class AppErrors
 

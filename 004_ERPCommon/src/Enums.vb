@@ -16,6 +16,7 @@ Public Class Enums
         Persian
         English
         Arabic
+        Farsi = Persian
     End Enum
 
     ''' <summary>
@@ -24,6 +25,7 @@ Public Class Enums
     Public Enum Brands
         راهکار = 1
         راندمان = 2
+        Bookstore = 3
     End Enum
 
     ''' <summary>
@@ -37,6 +39,9 @@ Public Class Enums
         mitero = 4
         galdatro = 5
         zenmeren = 6
+        Dorleza_eCommerce = 7
+        Cyravo = 8
+        ZenreRo_Restaurant = 9
     End Enum
 
     Public Enum GN_Fix_Systems
@@ -55,6 +60,27 @@ Public Class Enums
         ''' these two enums.
         ''' </summary>
         galdatro = 10
+        AC = حسابداری
+        Accounting = حسابداری
+        _9_Fix_Accounting = اموال
+        _6_Fix_Treasury = بانکداری
+        AmadorPardakht = خزانه_داری
+        Bank = بانکداری
+        Bank_Deposit = بانکداری
+        Banking = بانکداری
+        بانکذاری = بانکداری
+        Decimal_ = بانکداری
+        DOING = خزانه_داری
+        PR = تدارکات_و_خرید
+        Purchase = تدارکات_و_خرید
+        SL = فروش
+        Sales = فروش
+        Treasury = خزانه_داری
+        Warehouse = انبار
+        Financial_Documents = خزانه_داری
+        SanadeAnzebati = خزانه_داری
+        نرم_افزار = خزانه_داری
+        پیامک = بانکداری
     End Enum
 
     ''' <summary>
@@ -74,6 +100,139 @@ Public Class Enums
         ShowActive = 0
         ShowInActive = 1
         ShowAll = 2
+        _All = ShowAll
+        _False = ShowInActive
+        _First = ShowAll
+        _NA = ShowAll
+        _True = ShowActive
+        Active = ShowActive
+        Active_ = ShowActive
+        Active_Is_False = ShowInActive
+        Active_Is_True = ShowActive
+        Active_Rows = ShowActive
+        ActiveItems = ShowActive
+        ActiveMember = ShowActive
+        ActiveOnly = ShowActive
+        ActiveRows = ShowActive
+        Actives = ShowActive
+        ActivesAndDeactives = ShowAll
+        All = ShowAll
+        All_ = ShowAll
+        All_Data = ShowAll
+        All_IsActiveStatus = ShowAll
+        All_Rows = ShowAll
+        Any = ShowAll
+        Both = ShowAll
+        Checked = ShowActive
+        Confirmed = ShowActive
+        DActive = ShowInActive
+        DeActive = ShowInActive
+        DeActive_ = ShowInActive
+        DeactiveOnly = ShowInActive
+        Deactives = ShowInActive
+        Dis_Active = ShowInActive
+        DontCare = ShowAll
+        FaghatFaālha = ShowActive
+        FaghatGheirFaāla = ShowInActive
+        [False] = ShowInActive
+        FALSE_ = ShowInActive
+        False_Only = ShowInActive
+        FalseValue = ShowInActive
+        HameNokhodha = ShowAll
+        HasNoFilter = ShowAll
+        HasNotValue = ShowAll
+        HaveNotValue = ShowAll
+        In_Actives = ShowInActive
+        InActive = ShowInActive
+        InActive_ = ShowInActive
+        Inactive_Rows = ShowInActive
+        InActiveMember = ShowInActive
+        InActiveOnly = ShowInActive
+        InActiveRows = ShowInActive
+        InActives = ShowInActive
+        [Is] = ShowActive
+        Is_Active = ShowActive
+        Is_Not_Active = ShowInActive
+        IsActive = ShowActive
+        IsActive_False = ShowInActive
+        IsActive_No = ShowInActive
+        IsActive_True = ShowActive
+        IsActive_Yes = ShowActive
+        IsDeActive = ShowInActive
+        IsFalse = ShowInActive
+        IsNo = ShowInActive
+        IsNotActive = ShowInActive
+        IsTrue = ShowActive
+        Just_Active = ShowActive
+        Just_Inactive = ShowInActive
+        JustActive = ShowActive
+        JustActives = ShowActive
+        JustDeActive = ShowInActive
+        JustDeActives = ShowInActive
+        No = ShowInActive
+        NoActive = ShowInActive
+        NoMatter = ShowAll
+        Non = ShowAll
+        NonActive = ShowInActive
+        NonActiveRows = ShowInActive
+        None = ShowAll
+        None_Active = ShowInActive
+        NoneActive = ShowAll
+        NoneActiveRows = ShowInActive
+        NoSelection = ShowAll
+        [Not] = ShowInActive
+        NotActivated = ShowInActive
+        NotActive = ShowInActive
+        NotActive_ = ShowInActive
+        NotActiveItems = ShowInActive
+        NotActives = ShowInActive
+        NotConfirmed = ShowInActive
+        NotDetermined = ShowAll
+        [nothing] = ShowAll
+        Nothing_ = ShowAll
+        NotSet = ShowAll
+        NotStated = ShowAll
+        OnlyActive = ShowActive
+        OnlyActived = ShowActive
+        OnlyActiveRows = ShowActive
+        OnlyActives = ShowActive
+        OnlyDeActived = ShowInActive
+        OnlyDeActives = ShowInActive
+        OnlyFalse = ShowInActive
+        OnlyFalseOnes = ShowInActive
+        OnlyInactive = ShowInActive
+        OnlyInActiveRows = ShowInActive
+        OnlyInactives = ShowInActive
+        OnlyIsActive = ShowActive
+        OnlyNonActive = ShowInActive
+        OnlyNonActives = ShowInActive
+        OnlyNotActive = ShowInActive
+        OnlyNotActives = ShowInActive
+        OnlyNotIsActive = ShowInActive
+        OnlyNotSelectOnes = ShowInActive
+        OnlySelectOnes = ShowActive
+        OnlyTrue = ShowActive
+        OnlyTrueOnes = ShowActive
+        OnlyUnActives = ShowInActive
+        Passive = ShowInActive
+        Show_Active = ShowActive
+        Show_ALL = ShowAll
+        Show_All_IsActive_And_UnActive = ShowAll
+        Show_Only_IsActive_Records = ShowActive
+        Show_Only_UnActive_Records = ShowInActive
+        Show_UnActive = ShowInActive
+        [True] = ShowActive
+        TRUE_ = ShowActive
+        True_Only = ShowActive
+        TrueValue = ShowActive
+        UnActive = ShowInActive
+        UnactiveRows = ShowInActive
+        UnChecked = ShowInActive
+        What = ShowActive
+        Whatever = ShowAll
+        Yes = ShowActive
+        YesActivated = ShowActive
+        YesActive = ShowActive
     End Enum
 
     ''' <summary>
@@ -91,6 +250,90 @@ Public Class Enums
         تاریخ = 0
         شماره_سند = 1
         بدون_فیلتر = 2
+        AccountingDoc_DateBuy = تاریخ
+        After = بدون_فیلتر
+        All = بدون_فیلتر
+        AllDocs = بدون_فیلتر
+        Before = بدون_فیلتر
+        Between_Date = تاریخ
+        Between_DocNo = شماره_سند
+        BetweenDocDate = تاریخ
+        BetweenDocNo = شماره_سند
+        By_DocNo = شماره_سند
+        By_DocNo_And_FDate = بدون_فیلتر
+        By_FDate = تاریخ
+        ByAll = بدون_فیلتر
+        ByDate = تاریخ
+        ByDocDate = تاریخ
+        ByDocFDate = تاریخ
+        ByDocFDateInsert = بدون_فیلتر
+        ByDocFDateUpdate = بدون_فیلتر
+        ByDocNo = شماره_سند
+        ByDocRowCode = بدون_فیلتر
+        ByFDate = تاریخ
+        ByFDateAndByDocNo = بدون_فیلتر
+        ByFDateRange = تاریخ
+        ByFilterAdvance = بدون_فیلتر
+        ByFilterDocNo = شماره_سند
+        ByFilterFDate = تاریخ
+        ByNo = شماره_سند
+        ByRowID = بدون_فیلتر
+        Cancel = بدون_فیلتر
+        CostCenterDate = بدون_فیلتر
+        CreationDateTime = بدون_فیلتر
+        CurrentFinancialYearDocs = بدون_فیلتر
+        CurrentYear = بدون_فیلتر
+        Custome = بدون_فیلتر
+        [Date] = تاریخ
+        Date_ = تاریخ
+        DocDateInterval = تاریخ
+        DocNo = شماره_سند
+        DocNoAndDate = بدون_فیلتر
+        DocNoInterval = شماره_سند
+        DocNoSearch = شماره_سند
+        FDate = تاریخ
+        FDateSearch = تاریخ
+        FilterByDocDate = تاریخ
+        FilterByDocNo = شماره_سند
+        FilterByFDate = تاریخ
+        InsertRecords = بدون_فیلتر
+        LoanPayment = تاریخ
+        NA = بدون_فیلتر
+        NoDoc = بدون_فیلتر
+        None = بدون_فیلتر
+        NotHasFilter = بدون_فیلتر
+        ReceiptFDate = تاریخ
+        ReceiptNo = شماره_سند
+        SearchAll = بدون_فیلتر
+        SearchBy_All = بدون_فیلتر
+        SearchBy_DocNo = شماره_سند
+        SearchBy_FDate = تاریخ
+        SearchByAll = بدون_فیلتر
+        SearchByDate = تاریخ
+        SearchByDocDate = تاریخ
+        SearchByDocNo = شماره_سند
+        SearchByDocNoAndSearchByFDate = بدون_فیلتر
+        SearchByFDate = تاریخ
+        SearchByNumber = شماره_سند
+        SearchDocNo = شماره_سند
+        SearchDocs_All = بدون_فیلتر
+        SearchDocs_By_Date = تاریخ
+        SearchDocs_By_DocNo = شماره_سند
+        SearchDocs_DocNo = شماره_سند
+        SearchDocs_FDate = تاریخ
+        SearchDocsByDocNo = شماره_سند
+        SearchDocsByFDate = تاریخ
+        SearchDocsBySearchBox = بدون_فیلتر
+        SearchInvoiceFDate = تاریخ
+        SearchNoDoc = بدون_فیلتر
+        Selection = تاریخ
+        SubmitDateColumns = تاریخ
+        TimeStamp = بدون_فیلتر
+        UpdateRecords = بدون_فیلتر
+        UpdatingDateTime = بدون_فیلتر
+        جستجوی_تاریخ = تاریخ
+        جستجوی_سریال_سند = شماره_سند
+        جستجوی_همه = بدون_فیلتر
     End Enum
 
     ''' <summary>
@@ -158,11 +401,15 @@ Public Class Enums
 
         WF_AC_DocH = 35
 
+        BeforeInvoice = PR_BeforeInvoiceH
+        PR_OrderToInvoice = PR_OrderToBuyH
+        SL_PriceList = SL_PriceListH
     End Enum
 
     Public Enum GN_Fix_PersonOrCompany
         شخص = 1
         شرکت = 2
+        Person = شخص
     End Enum
 
     Public Enum GN_Fix_Sex
@@ -208,12 +455,21 @@ Public Class Enums
         پیمانکار = 7
         افراد_برون_سازمانی = 30
 
+        Personnel = پرسنل
     End Enum
 
     Public Enum GN_Fix_LockedRecordsType
         سند_حسابداری = 1
         رسید_انبار = 2
         حواله_انبار = 3
+        AC_DocH = سند_حسابداری
+        AC_DocH_ID = سند_حسابداری
+        Acc_AutoDoc_No = سند_حسابداری
+        Sanad = سند_حسابداری
+        AC_AutoDoc = سند_حسابداری
+        Accounting_AC_DocH = سند_حسابداری
+        WH_InputDocH = رسید_انبار
+        WH_OutputDocH = حواله_انبار
     End Enum
 
     Public Enum PayToWage1Type
@@ -241,6 +497,8 @@ Public Class Enums
     Public Enum AC_AutoDocCreateinMode
         یک_سند_در_هر_روز = 0
         اسناد_جداگانه = 1
+        Automatic = یک_سند_در_هر_روز
+        Manual = اسناد_جداگانه
     End Enum
 
     ''' <summary>
@@ -251,6 +509,8 @@ Public Class Enums
         None = 0
         Yes = 1
         No = 2
+        True_ = Yes
+        False_ = No
     End Enum
 
     Public Enum PayToBankAccountOrCoffer
@@ -282,17 +542,25 @@ Public Class Enums
         None = 0
         دریافت_نقدی = 1
         پرداخت_نقدی = 2
+        Daryaft = دریافت_نقدی
+        Pardakht = پرداخت_نقدی
     End Enum
 
     Public Enum TR_Fix_ChequeType
         چک_عادی = 1
         چک_تضمینی = 2
+        TypeOne = چک_عادی
+        TypeTwo = چک_تضمینی
     End Enum
 
     Public Enum TR_Fix_ChequeRecFromType
         None = 0
         دریافت_از_شخص = 1
         دریافت_از_حساب = 2
+        TypePerson = دریافت_از_شخص
+        TypeFloat = دریافت_از_حساب
+        گیرنده_وجه = دریافت_از_شخص
+        فرد_ثالث = دریافت_از_حساب
     End Enum
 
     ''' <summary>
@@ -310,6 +578,16 @@ Public Class Enums
         برگشت_چک_در_حساب_بانکی = 8
         عودت_چک = 9
         سوخت_چک = 10
+        ChequeOpeningInventory = دریافت_چک
+        DocumentarySet = وصول_چک
+        Documentary = برگشت_چک
+        Returned = واگذاری_چک
+        BackMoneyBank = به_حساب_خواباندن
+        Cancel = استرداد_چک_واگذار_شده
+        SendBankCollection = وصول_چک_در_حساب_بانکی
+        SendBankOrganization = برگشت_چک_در_حساب_بانکی
+        SendAccessories = عودت_چک
+        MoveAccount = سوخت_چک
     End Enum
 
     Public Enum TR_Fix_ChequePayToType
@@ -325,12 +603,22 @@ Public Class Enums
         استرداد_چک_پرداخت_شده = 4
         واگذاری_چک_استرداد_شده = 5
         ابطال_چک_استرداد_شده = 6
+        Register = پرداخت_چک
+        ChequeReceiver = پاس_کردن_چک
+        Remove_chequeAfterActionTransfer = پرداخت_چک_روز
+        RegisterRemove = استرداد_چک_پرداخت_شده
+        PayChequeToOtherPerson = واگذاری_چک_استرداد_شده
+        ChequeReceiverRemove = ابطال_چک_استرداد_شده
     End Enum
 
     Public Enum TR_Fix_SafteType
         None = 0
         سفته_دریافتی = 1
         سفته_پرداختی = 2
+        Dariaftani = سفته_دریافتی
+        Pardakhtani = سفته_پرداختی
+        ForPay = سفته_دریافتی
+        ForReceive = سفته_پرداختی
     End Enum
 
     Public Enum TR_Fix_SafteAction
@@ -339,12 +627,20 @@ Public Class Enums
         عودت_دادن_سفته = 2
         پرداخت_سفته = 3
         استرداد_سفته = 4
+        Get_Saftehazine_From_Moshtari = عودت_دادن_سفته
+        Receive_Checks = استرداد_سفته
+        Sandogh_Daryaft = دریافت_سفته
+        Sandogh_Pardakht = پرداخت_سفته
     End Enum
 
     Public Enum TR_Fix_BankTransactionType
         None = 0
         واریز_به_حساب = 1
         برداشت_از_حساب = 2
+        Receipt = واریز_به_حساب
+        Payment = برداشت_از_حساب
+        دریافت = واریز_به_حساب
+        پرداخت = برداشت_از_حساب
     End Enum
 
     Public Enum TR_Fix_GuarantyTypeCategory
@@ -356,6 +652,14 @@ Public Class Enums
         None = 0
         دریافت = 1
         پرداخت = 2
+        Receipt = دریافت
+        Payment = پرداخت
+        RecCoffer = دریافت
+        PayCoffer = پرداخت
+        Rasid_Daryafti = دریافت
+        Eelamiyeh_Pardakhti = پرداخت
+        TypeOne = دریافت
+        TypeTwo = پرداخت
     End Enum
 
     Public Enum TR_Fix_AffectedInPersonCategory
@@ -539,6 +843,8 @@ Public Class Enums
         در_دست_بررسی = 1
         در_نوبت_پرداخت = 2
         پرداخت_شده = 3
+        در_حال_پرداخت = پرداخت_شده
+        Canceled = 4
     End Enum
 
     ''' <summary>
@@ -702,6 +1008,7 @@ Public Class Enums
         ویرایش_سقف_برداشت_روزانۀ_حساب = 85
 
         گزارش_ریز_عملکرد_روزانه = 90
+        BN_Loan_Loan = واریز_به_حساب__مبلغ_وام
     End Enum
 
 
@@ -713,6 +1020,7 @@ Public Class Enums
         رسید_پرداخت = 3
         چک = 4
 
+        Deposit_Sarresid = رسید_واریزی
     End Enum
 
     Public Enum BN_Fix_AccountTransactionType3
@@ -738,6 +1046,7 @@ Public Class Enums
     Public Enum WF_Fix_ProcessStepStatus
         در_حال_انجام = 1
         خاتمه_یافته = 2
+        Active = در_حال_انجام
     End Enum
 
     ''' <summary>
@@ -1037,12 +1346,15 @@ Public Class Enums
         '109 : انجام فرم حذف
         انجام_حذف = 109
 
+        System = آغاز
+        Pointer = پذیرش
     End Enum
 
     Public Enum WF_Fix_ProcessStatus
         در_حال_انجام = 1
         متوقف = 2
         خاتمه_یافته = 3
+        Active = در_حال_انجام
     End Enum
 
     ''' <summary>
@@ -1138,6 +1450,12 @@ Public Class Enums
         تغییر_مشخصات_دارایی = 17
 
         محاسبه_استهلاک_دارایی = 100
+        کم_یا_زیاد_کردن_ارزش_دارایی = افزایش_قیمت_دارایی
+        تغییر_متصدی_دارایی = تغییر_تحویل_گیرنده_دارایی
+        اصلاح_مقدار_دارایی = تغییر_مشخصات_دارایی
+        امحاء_و_از_رده_خارج_کردن_دارایی = اسقاط_دارایی
+        جابجایی_دارایی = 18
+        تغییر_واحد_دارایی = 19
     End Enum
 
     Public Enum FA_Fix_MethodsOfAssetCreation
@@ -1162,6 +1480,7 @@ Public Class Enums
         کالا = 1
         مجموعه_کالا = 2
 
+        Complex = مجموعه_کالا
     End Enum
 
     ''' <summary>
@@ -1180,6 +1499,8 @@ Public Class Enums
         انتقال_از_انبار_دیگر = 8
         برگشت_از_فروش = 10
 
+        PR_InvoiceH = خرید
+        SL_InvoiceReturnH = برگشت_از_فروش
     End Enum
 
     Public Enum WH_Fix_InputDocHType_2
@@ -1203,6 +1524,9 @@ Public Class Enums
         انتقال_به_انبار_دیگر = 12
         فروش = 13
 
+        PR_InvoiceReturnH = برگشت_از_خرید
+        SL_InvoiceH = فروش
+        Shipment_LeasingWarehouse = انتقال_به_انبار_دیگر
     End Enum
 
     Public Enum WH_Fix_OutputDocHDestination
@@ -1213,6 +1537,9 @@ Public Class Enums
     Public Enum PR_Fix_PercentOrPrice
         درصدی = 1
         مبلغی = 2
+        Percent = درصدی
+        Price = مبلغی
+        GheymatSabet = مبلغی
     End Enum
 
     Public Enum PR_Fix_PurchaseType
@@ -1224,6 +1551,10 @@ Public Class Enums
     Public Enum SL_Fix_PercentOrPrice
         درصدی = 1
         مبلغی = 2
+        Percent = درصدی
+        Price = مبلغی
+        psp_Percent = درصدی
+        psp_Price = مبلغی
     End Enum
 
     ''' <summary>
@@ -1233,6 +1564,13 @@ Public Class Enums
         تیکت_باز = 0
         بسته_شده = 1
         همه = 2
+        All = همه
+        Closed = بسته_شده
+        OnlyClosed = بسته_شده
+        Yes = بسته_شده
+        Open = تیکت_باز
+        OnlyNotClosed = تیکت_باز
+        No = تیکت_باز
     End Enum
 
     ''' <summary>
@@ -1242,6 +1580,15 @@ Public Class Enums
         انجام_نشده = 0
         انجام_شده = 1
         همه = 2
+        All = همه
+        NoSelection = همه
+        Nothing_ = همه
+        Complete = انجام_شده
+        Yes = انجام_شده
+        OnlyActives = انجام_شده
+        Incomplete = انجام_نشده
+        No = انجام_نشده
+        OnlyNotActives = انجام_نشده
     End Enum
 
     ''' <summary>
@@ -1251,6 +1598,13 @@ Public Class Enums
         توافق_باز = 0
         بسته_شده = 1
         همه = 2
+        All = همه
+        Closed = بسته_شده
+        CloseDeal = بسته_شده
+        Yes = بسته_شده
+        NotClosed = توافق_باز
+        OpenDeal = توافق_باز
+        No = توافق_باز
     End Enum
 
     Public Enum SK_Fix_UrgencyType
@@ -1338,6 +1692,7 @@ Public Class Enums
         بدون_مانده = 1
         بدهکار = 2
         بستانکار = 3
+        Customer = بدون_مانده
     End Enum
 
     Public Enum AC_Fix_DocHType
@@ -1345,6 +1700,7 @@ Public Class Enums
         افتتاحیه = 2
         اختتامیه = 3
         بستن_حسابها = 4
+        Auto = نامشخص
     End Enum
 
     ''' <summary>
@@ -1415,6 +1771,199 @@ Public Class Enums
         برداشت_از_حساب_بانکی__انتقال_از_حساب_به_حساب = 59
         دریافت_قسط__برداشت_از_حساب = 60
         دریافت_کارمزد_عملیات_بانکی__برداشت_از_حساب = 61
+        _0_Null = None
+        [NULL] = None
+        _21_30__اعلامیه_واریز_نقدی_به_بانک = اعلامیه_بدهکار
+        _22_31__رسید_واریز_نقدی_به_بانک = رسید_دریافت
+        _34_Bank_Transaction_CashDeposit = واریز_نقدی_به_حساب_بانکی
+        _35_Bank_Transaction_POSDeposit = واریز_از_طریق_پوز_به_حساب_بانکی
+        _36_Bank_Transaction_RavaneDeposit = واریز_از_طریق_حواله_به_حساب_بانکی
+        _51_FixedAssets_BuyPre = کنارگذاری_دارایی
+        _52_FixedAssets_BuyTax = فروش_دارایی
+        _53_FixedAssets_SellSecurityIncome = اهداء_دارایی
+        _54_FixedAssets_SellSecurityLoss = اسقاط_دارایی
+        _55_FixedAssets_DeprecCost = محاسبه_استهلاک_دارایی
+        AsnadDaryaftCheque_Vagozari = واگذار_کردن_چک_دریافتی
+        EALAMIEPardakht = اعلامیه_بدهکار
+        ResidDaryaft = رسید_دریافت
+        AssetOperation_1 = ثبت_اولیه_دارایی
+        AssetOperation_2 = تعمیر_اساسی_دارایی
+        AssetOperation_3 = افزایش_قیمت_دارایی
+        AssetOperation_4 = کاهش_قیمت_دارایی
+        AssetOperation_5 = کنارگذاری_دارایی
+        AssetOperation_6 = فروش_دارایی
+        AssetOperation_7 = اهداء_دارایی
+        AssetOperation_8 = اسقاط_دارایی
+        AssetOperation_9 = محاسبه_استهلاک_دارایی
+        FA_AssetOperation_1 = ثبت_اولیه_دارایی
+        FA_AssetOperation_2 = تعمیر_اساسی_دارایی
+        FA_AssetOperation_3 = افزایش_قیمت_دارایی
+        FA_AssetOperation_4 = کاهش_قیمت_دارایی
+        Banking_INTernal_TRN = ثبت_نهایی_حواله_های_پرداختی
+        Banking_Loan_BNAllocatePayment = واریز_مبلغ_وام_به_حساب_بانکی
+        Banking_PayWage = واریز_سود_سپرده_به_حساب_بانکی
+        Recognition_Fromissory = واریز_نقدی_به_حساب_بانکی
+        Recognition_Income = واریز_از_طریق_پوز_به_حساب_بانکی
+        Recognition_Payable = واریز_از_طریق_حواله_به_حساب_بانکی
+        Recognition_Receivable = برداشت_نقدی_از_حساب_بانکی
+        Recognition_Payout = برداشت_از_حساب_بانکی___پرداخت_چک
+        Banking_ReceiptPayment = دریافت_قسط__نقدی
+        Banking_ReceiptGrant = دریافت_قسط__پوز_بانکی
+        Banking_ReceiptReturn = دریافت_قسط__حواله_بانکی
+        Banking_ReceiptReturnPenalty = دریافت_قسط__دریافت_چک
+        BankToBankH_1 = انتقال_وجه_بین_حسابهای_بانکی
+        BankTransactionD = واریز_به_حساب_بانکی_از_صندوق
+        BankTransactionD_1 = واریز_به_بانک
+        BankTransactionD_2 = برداشت_از_بانک
+        BankTransactionReturnD = برداشت_از_حساب_بانکی_به_صندوق
+        BN_AccountTransaction_4 = برداشت_نقدی_از_حساب_بانکی
+        BN_AccountTransaction_5 = برداشت_از_حساب_بانکی___پرداخت_چک
+        BN_AccountTransaction_6 = واریز_به_حساب_بانکی___دریافت_چک
+        BN_AccountTransaction_12 = دریافت_کارمزد_عملیات_بانکی__برداشت_از_حساب
+        BN_AccountTransaction_Cash = واریز_نقدی_به_حساب_بانکی
+        BN_AccountTransaction_POS = واریز_از_طریق_پوز_به_حساب_بانکی
+        BN_AccountTransaction_Draft = واریز_از_طریق_حواله_به_حساب_بانکی
+        BN_AccountTransaction_Draft_Cash = برداشت_نقدی_از_حساب_بانکی
+        BN_AccountTransaction_Draft_Cheque = برداشت_از_حساب_بانکی___پرداخت_چک
+        BN_AccountTransaction_Cheque = واریز_به_حساب_بانکی___دریافت_چک
+        BN_AccountTransaction_PayDraft = ثبت_نهایی_حواله_های_پرداختی
+        BN_AccountTransaction_Loan = واریز_مبلغ_وام_به_حساب_بانکی
+        BN_AccountTransaction_Deposit_Profit = واریز_سود_سپرده_به_حساب_بانکی
+        BN_AccountTransaction_Monthly_SMS_Fee = برداشت_از_حساب_بانکی_بابت_آبونمان_دورۀ_پیامک
+        BN_AccountTransaction_Draft_Transfer = برداشت_از_حساب_بانکی__انتقال_از_حساب_به_حساب
+        BN_AccountTransaction_Bank_To_Account_Operation_Fee = دریافت_کارمزد_عملیات_بانکی__برداشت_از_حساب
+        BN_BaracheNew_CheckRec = واریز_به_حساب_بانکی___دریافت_چک
+        BN_Loan_Installment = دریافت_قسط__دریافت_چک
+        BN_LoanPayment_3 = دریافت_قسط__حواله_بانکی
+        BN_LoanPayment_4 = دریافت_قسط__دریافت_چک
+        BN_LoanPayment_5 = دریافت_قسط__برداشت_از_حساب
+        BN_LoanPayment_Cash = دریافت_قسط__نقدی
+        BN_LoanPayment_POS = دریافت_قسط__پوز_بانکی
+        BN_LoanPayment_Draft = دریافت_قسط__حواله_بانکی
+        BN_LoanPayment_Cheque = دریافت_قسط__دریافت_چک
+        BN_LoanPayment_Transfer = دریافت_قسط__برداشت_از_حساب
+        CashDRec = دریافت_وجه_نقد
+        CashDPay = پرداخت_وجه_نقد
+        CheckRec = ثبت_چک_دریافتی
+        Cheque_Register = ثبت_چک_پرداختی
+        Cheque_ChequeReceiver = پاس_کردن_چک_پرداختی
+        Cheque_RegisterRemove = استرداد_چک_پرداختی
+        Cheque_ChequeReceiverRemove = واگذاری_چک_پرداختی
+        ChequeOpeningBank = ثبت_چک_دریافتی
+        ChequeDocumentarySet = وصول_کردن_چک_دریافتی
+        Coupon = برگشت_زدن_چک_دریافتی
+        ChequeReturned = واگذار_کردن_چک_دریافتی
+        ChequeBackMoneyBank = به_حساب_خواباندن_چک_دریافتی
+        ChequeCancel = استرداد_چک_دریافتی_واگذار_شده
+        ChequeSendBank = وصول_کردن_چک_دریافتی_به_حساب_خوابانده_شده
+        ChequeSendRelatedBank = برگشت_زدن_چک_دریافتی_به_حساب_خوابانده_شده
+        ChequeSendAccessories = عودت_دادن_چک_دریافتی
+        ChequeMoveAccount = سوخت_شدن_چک_دریافتی
+        ChequePayRec = ثبت_چک_پرداختی
+        ChequePayD = پاس_کردن_چک_پرداختی
+        ChequePayReturnD = استرداد_چک_پرداختی
+        ChequePayTransfer = واگذاری_چک_پرداختی
+        ChequeRecH = ثبت_چک_دریافتی
+        ChequeRecD = وصول_کردن_چک_دریافتی
+        ChequeRecAcceptD = واگذار_کردن_چک_دریافتی
+        ChequeRecTransfarD = به_حساب_خواباندن_چک_دریافتی
+        ChequeRecReturnD = استرداد_چک_دریافتی_واگذار_شده
+        ChequeRecRetD = برگشت_زدن_چک_دریافتی_به_حساب_خوابانده_شده
+        ChequeRecCollectD = وصول_کردن_چک_دریافتی_به_حساب_خوابانده_شده
+        ChequeRecRerD = عودت_دادن_چک_دریافتی
+        ChequeRecDamageD = سوخت_شدن_چک_دریافتی
+        CofferToCofferH_1 = انتقال_وجه_بین_صندوقها
+        DarYaftBank = واریز_به_بانک
+        PardakhtBank = برداشت_از_بانک
+        DaryafteRasid = رسید_دریافت
+        PardakhteRasid = اعلامیه_بدهکار
+        PardakhteCheck = ثبت_چک_پرداختی
+        DebtorInform = اعلامیه_بدهکار
+        RecPayH_1 = رسید_دریافت
+        DepositInterest_Daily = واریز_سود_سپرده_به_حساب_بانکی
+        DraftD = حواله_های_واریزی_به_بانک
+        PasKardanCheck = پاس_کردن_چک_پرداختی
+        Payment_Check = دریافت_سفته
+        Payment__Check = پرداخت_سفته
+        Receive_Check = استرداد_سفته_پرداختی
+        Receive_Check_To_Coffer = عودت_دادن_سفته_دریافتی
+        PR_InvoiceAutoDoc = فاکتور_خرید
+        PR_InvoiceH_OUT = فاکتور_خرید
+        PR_InvoiceReturnH = فاکتور_برگشت_از_خرید
+        PurchaseInvoiceH = فاکتور_خرید
+        PurchaseInvoiceReturnH = فاکتور_برگشت_از_خرید
+        SaleInvoiceH = فاکتور_فروش
+        SaleInvoiceReturnH = فاکتور_برگشت_از_فروش
+        SL_InvoiceH = فاکتور_فروش
+        SL_InvoiceReturnH = فاکتور_برگشت_از_فروش
+        SafteH = دریافت_سفته
+        SafteD = پرداخت_سفته
+        SafteRerD = عودت_دادن_سفته_دریافتی
+        SafteReturnD = استرداد_سفته_پرداختی
+        Tahsil_Sanad = دریافت_سفته
+        Vosoul_Cheque = پرداخت_سفته
+        TR_BankToBank = انتقال_وجه_بین_حسابهای_بانکی
+        TR_BankToBank_1 = انتقال_وجه_بین_حسابهای_بانکی
+        TR_BankTransaction_2 = برداشت_از_حساب_بانکی_به_صندوق
+        TR_BankTransaction_2_1 = واریز_به_بانک
+        TR_BankTransaction_427 = واریز_به_حساب_بانکی_از_صندوق
+        TR_BankTransaction_OUT = برداشت_از_بانک
+        TR_Cash_425 = دریافت_وجه_نقد
+        TR_Cash_426 = پرداخت_وجه_نقد
+        TR_ChequePayH = ثبت_چک_پرداختی
+        TR_ChequeRecD_4 = به_حساب_خواباندن_چک_دریافتی
+        TR_ChequeRecD_5 = استرداد_چک_دریافتی_واگذار_شده
+        TR_ChequeRecD_6 = برگشت_زدن_چک_دریافتی_به_حساب_خوابانده_شده
+        TR_CofferToCoffer = انتقال_وجه_بین_صندوقها
+        TR_CofferToCoffer_1 = انتقال_وجه_بین_صندوقها
+        TR_Draft_1 = حواله_های_واریزی_به_بانک
+        TR_NoticePaymentDoc = اعلامیه_بدهکار
+        TR_ReceiptDoc = رسید_دریافت
+        TR_RecChequeHDoc = ثبت_چک_دریافتی
+        TR_RecChequeDDoc = وصول_کردن_چک_دریافتی
+        TR_RecPay_IN = رسید_دریافت
+        TR_RecPay_OUT = اعلامیه_بدهکار
+        TR_RecPayH_1 = رسید_دریافت
+        TR_RecPayH_2 = اعلامیه_بدهکار
+        TR_RecPayH_Daryafti = رسید_دریافت
+        TR_RecPayH_Pardakhti = اعلامیه_بدهکار
+        TR_RecPayH_Receipt = رسید_دریافت
+        TR_RecPayH_Payment = اعلامیه_بدهکار
+        TR_SafteD_424 = استرداد_سفته_پرداختی
+        TR_SafteD_Pas_Dadan_1 = عودت_دادن_سفته_دریافتی
+        TR_SafteH_Daryafti_1 = دریافت_سفته
+        TR_SafteH_Pardakhti_1 = پرداخت_سفته
+        Treasury_Daryaft = دریافت_وجه_نقد
+        Treasury_Pardakht = پرداخت_وجه_نقد
+        Treasury_TR_Draft_DocRecordBack = حواله_های_واریزی_به_بانک
+        WarehouseInputDoc = رسید_انبار
+        WarehouseOutputDoc = حواله_انبار
+        WH_InputDocH = رسید_انبار
+        WH_OutputDocH = حواله_انبار
+        استرداد_چک = استرداد_چک_پرداختی
+        اعلامیه_پرداخت = اعلامیه_بدهکار
+        واگذاری_چک = واگذاری_چک_پرداختی
+        اعلامیه_پرداخت_اسناد_پرداختنی = اعلامیه_بدهکار
+        رسید_وصول_اسناد_دریافتنی = رسید_دریافت
+        عودت_اسناد_دریافتنی = عودت_دادن_چک_دریافتی
+        سوخت_اسناد_دریافتنی = سوخت_شدن_چک_دریافتی
+        وصول_اسناد_دریافتنی = وصول_کردن_چک_دریافتی_به_حساب_خوابانده_شده
+        دریافت_نقدی = واریز_به_حساب_بانکی_از_صندوق
+        پرداخت_نقدی = برداشت_از_حساب_بانکی_به_صندوق
+        پیام_1_بانک__پرداخت_قسط = دریافت_قسط__نقدی
+        پیام_2_بانک__دریافت_قسط_با_پوز = دریافت_قسط__پوز_بانکی
+        پیام_1_حساب_بانک__برداشت_اشتراک_آبونمان = برداشت_از_حساب_بانکی_بابت_آبونمان_دورۀ_پیامک
+        پیام_1_حساب_بانک__برداشت_حساب_به_حساب = برداشت_از_حساب_بانکی__انتقال_از_حساب_به_حساب
+        FA_AssetOperation_ثبت_اولیه_دارایی = ثبت_اولیه_دارایی
+        FA_AssetOperation_کم_یا_زیاد_کردن_ارزش_دارایی = افزایش_قیمت_دارایی
+        FA_AssetOperation_امحاء_و_از_رده_خارج_کردن_دارایی = اسقاط_دارایی
+        FA_AssetOperation_محاسبه_استهلاک_دارایی = محاسبه_استهلاک_دارایی
+        FA_AssetOperation_اصلاح_مقدار_دارایی = 62
+        FA_AssetOperation_جابجایی_دارایی = 63
+        FA_AssetOperation_تغییر_متصدی_دارایی = 64
+        FA_AssetOperation_تغییر_واحد_دارایی = 65
+        FA_AssetOperation_تغییر_روش_استهلاک_دارایی = 66
+        AsnadDaryaftCheque = برگشت_زدن_چک_دریافتی
     End Enum
 
     ''' <summary>
@@ -1556,6 +2105,8 @@ Public Class Enums
         None = 0
         مزایا = 1
         کسور = 2
+        Benefit = مزایا
+        Deduction = کسور
     End Enum
 
     Public Enum PY_V2_Fix_ItemType
@@ -1606,4 +2157,49 @@ Public Class Enums
         MessageingSystem = 3
     End Enum
 
+
+    ' Types that callers name under Enums; the values are those of the enum each comment names.
+    Public Class Tables_ERP
+        Inherits Global.ERP_Common.Constants.TableName
+    End Class
+
+    ' AC_Fix_AutoDocAccountType values, as the account lookups of the treasury postings name them.
+    Public Enum AccountTreeType
+        GN_Person = AC_Fix_AutoDocAccountType.حسابهای_دریافتنی_اشخاص_حقیقی_و_حقوقی
+        GN_Person_Payable = AC_Fix_AutoDocAccountType.حسابهای_پرداختنی_اشخاص_حقیقی_و_حقوقی
+        TR_Coffer = AC_Fix_AutoDocAccountType.اسناد_دریافتنی_نزد_صندوق
+        TR_Fix_Guaranty = AC_Fix_AutoDocAccountType.اسناد_انتظامی
+        TR_Fix_GuarantyObverse = AC_Fix_AutoDocAccountType.طرف_حساب_انتظامی
+    End Enum
+
+    ' AC_Fix_AutoDocAccountType values, as the bank and coffer postings name them.
+    Public Enum GN_Fix_AccountPartType
+        Banks = AC_Fix_AutoDocAccountType.موجودی_حساب_بانکی
+        ReceivableFromCustomers = AC_Fix_AutoDocAccountType.حسابهای_دریافتنی_اشخاص_حقیقی_و_حقوقی
+        CashFounds = AC_Fix_AutoDocAccountType.موجودی_صندوق
+        TR_BankTransactionType = AC_Fix_AutoDocAccountType.سرفصل_نوع_واریز_به_بانک
+    End Enum
+
+    ' AutoDoc_Recognition of a voucher line: 1 marks the line a posting routine writes.
+    Public Enum Ordinary
+        Yes = 1
+    End Enum
+
+    ' SC_Fix_AppObject codes of the CRM permissions that let a user edit or delete another user's
+    ' rows (contacts 98002/98005, notes 98003/98006, comments 98004/98007, logs 98008/98009,
+    ' tasks 98010/98011, deals 98012/98013, tickets 98014/98015).
+    Public Enum SC_FormID
+        Edit_Ticket = 98014
+        Delete_Ticket = 98015
+    End Enum
+
+    Public Enum eAccessConstants
+        CRM_Cont_Address_Edit_All = 98002
+        CRM_Cont_Address_Delete_All = 98005
+    End Enum
+
+    Public Enum EnumUserForms
+        CR_SearchContacts_Edit_All = 98002
+        CR_SearchContacts_Delete_All = 98005
+    End Enum
 End Class

@@ -256,9 +256,10 @@ Public Class clsComputerInfo
 
     ''' <summary>
     ''' Produces four dash-separated parts: motherboard serial, processor ID, the two model names
-    ''' hashed together, then the suffix.
+    ''' hashed together, then the suffix. IsPOS_ asks for the POS program's serial: the same parts
+    ''' marked "POS-", so that the ERP and the POS serials of one machine differ.
     ''' </summary>
-    Public Shared Function GetPc_Serial_Combined()
+    Public Shared Function GetPc_Serial_Combined(Optional ByVal IsPOS_ As Boolean = False)
         Dim autoGenPassword As String = "11718533"
         Dim M As String = GetMotherBoardID().Trim
         If M.Trim.Length = 0 Then M = "565872214" : autoGenPassword &= "11"
@@ -270,7 +271,7 @@ Public Class clsComputerInfo
         If P2.Trim.Length = 0 Then P2 = "464257"
 
         ' M2 and P2 are joined before hashing, so the two models share one ToSerial value.
-        Return ToSerial(M) & "-" & ToSerial(P) & "-" & ToSerial(M2 & P2) & "-" & autoGenPassword
+        Return If(IsPOS_, "POS-", "") & ToSerial(M) & "-" & ToSerial(P) & "-" & ToSerial(M2 & P2) & "-" & autoGenPassword
     End Function
 
 

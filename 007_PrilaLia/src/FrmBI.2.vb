@@ -1,10 +1,10 @@
 Imports System.Data.SqlClient
 Imports Janus.Windows.GridEX
-Imports AmirLibrary
-Imports AmirLibrary.Msg
-Imports AmirLibrary.OfficeReports
-Imports AmirLibrary.AmirValidation
-Imports AmirLibrary.DB
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.Msg
+Imports WelmeviaLibrary.OfficeReports
+Imports WelmeviaLibrary.WelmeviaValidation
+Imports WelmeviaLibrary.DB
 Imports Janus.Windows.GridEX.EditControls.FilterEditor
 Imports Janus.Windows.GridEX.Export
 Imports MelriRia.CasheText

@@ -21,13 +21,13 @@ Partial Public Class FrmBI
             ' form already shows. The field and filter lists below are still loaded for RowID_.
             If dt.Rows.Count > 0 Then
                 ' A null RowName becomes an empty text box and a null IsActive becomes unchecked.
-                Me.txtRowName.Text = AmirLibrary.AmirValidation.Validating.GetStringValue(dt.Rows(0).Item("RowName"), "")
-                Me.chkIsActive.Checked = AmirLibrary.AmirValidation.Validating.GetBooleanValue(dt.Rows(0).Item("IsActive"), False)
+                Me.txtRowName.Text = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt.Rows(0).Item("RowName"), "")
+                Me.chkIsActive.Checked = WelmeviaLibrary.WelmeviaValidation.Validating.GetBooleanValue(dt.Rows(0).Item("IsActive"), False)
 
                 ' A null view falls back to "Grid". The comparisons below are exact and
                 ' case-sensitive, so any other stored text leaves the view buttons and the chart
                 ' as they were.
-                Dim GridOrChartView As String = AmirLibrary.AmirValidation.Validating.GetStringValue(dt.Rows(0).Item("GridOrChartView"), "Grid")
+                Dim GridOrChartView As String = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt.Rows(0).Item("GridOrChartView"), "Grid")
                 If GridOrChartView = "Grid" Then
                     Me.btnChartView.Checked = False
                     Me.btnGridView.Checked = True
@@ -52,7 +52,7 @@ Partial Public Class FrmBI
 
                 ' A null value means the panel stays expanded. The button state and the panel
                 ' state are set from the same value so the toggle matches the layout.
-                Dim SplitContainer1_Panel1Collapsed As Boolean = AmirLibrary.AmirValidation.Validating.GetBooleanValue(dt.Rows(0).Item("SplitContainer1_Panel1Collapsed"), False)
+                Dim SplitContainer1_Panel1Collapsed As Boolean = WelmeviaLibrary.WelmeviaValidation.Validating.GetBooleanValue(dt.Rows(0).Item("SplitContainer1_Panel1Collapsed"), False)
                 Me.btnShowHideSplitContainer.Checked = SplitContainer1_Panel1Collapsed
                 Me.SplitContainer1.Panel1Collapsed = SplitContainer1_Panel1Collapsed
             End If
@@ -75,11 +75,11 @@ Partial Public Class FrmBI
             If dt_fields.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_fields.Rows.Count - 1
 
-                    FieldName = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields.Rows(i).Item("FieldName"), "")
-                    FieldCaption = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields.Rows(i).Item("FieldCaption"), "")
-                    FieldDataType = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields.Rows(i).Item("FieldDataType"), "")
+                    FieldName = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields.Rows(i).Item("FieldName"), "")
+                    FieldCaption = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields.Rows(i).Item("FieldCaption"), "")
+                    FieldDataType = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields.Rows(i).Item("FieldDataType"), "")
                     ' A null FilterTypeIndex is stored as 0.
-                    FilterTypeIndex = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_fields.Rows(i).Item("FilterTypeIndex"), 0)
+                    FilterTypeIndex = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_fields.Rows(i).Item("FilterTypeIndex"), 0)
 
                     row_rows = Me.dtColumns_Rows.NewRow
                     row_rows("FieldName") = FieldName
@@ -113,10 +113,10 @@ Partial Public Class FrmBI
             If dt_fields_Columns.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_fields_Columns.Rows.Count - 1
 
-                    FieldName_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Columns.Rows(i).Item("FieldName"), "")
-                    FieldCaption_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Columns.Rows(i).Item("FieldCaption"), "")
-                    FieldDataType_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Columns.Rows(i).Item("FieldDataType"), "")
-                    FilterTypeIndex_Columns = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_fields_Columns.Rows(i).Item("FilterTypeIndex"), 0)
+                    FieldName_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Columns.Rows(i).Item("FieldName"), "")
+                    FieldCaption_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Columns.Rows(i).Item("FieldCaption"), "")
+                    FieldDataType_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Columns.Rows(i).Item("FieldDataType"), "")
+                    FilterTypeIndex_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_fields_Columns.Rows(i).Item("FilterTypeIndex"), 0)
 
                     row_Columns = Me.dtColumns_Columns.NewRow
                     row_Columns("FieldName") = FieldName_Columns
@@ -147,10 +147,10 @@ Partial Public Class FrmBI
             If dt_fields_Filter.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_fields_Filter.Rows.Count - 1
 
-                    FieldName_Filter = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Filter.Rows(i).Item("FieldName"), "")
-                    FieldCaption_Filter = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Filter.Rows(i).Item("FieldCaption"), "")
-                    FieldDataType_Filter = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Filter.Rows(i).Item("FieldDataType"), "")
-                    FilterTypeIndex_Filter = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_fields_Filter.Rows(i).Item("FilterTypeIndex"), 0)
+                    FieldName_Filter = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Filter.Rows(i).Item("FieldName"), "")
+                    FieldCaption_Filter = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Filter.Rows(i).Item("FieldCaption"), "")
+                    FieldDataType_Filter = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Filter.Rows(i).Item("FieldDataType"), "")
+                    FilterTypeIndex_Filter = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_fields_Filter.Rows(i).Item("FilterTypeIndex"), 0)
 
                     row_Filter = Me.dtColumns_Filter.NewRow
                     row_Filter("FieldName") = FieldName_Filter
@@ -181,12 +181,12 @@ Partial Public Class FrmBI
             If dt_fields_Data.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_fields_Data.Rows.Count - 1
 
-                    FieldName_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("FieldName"), "")
-                    FieldCaption_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("FieldCaption"), "")
-                    FieldDataType_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("FieldDataType"), "")
-                    FilterTypeIndex_Data = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_fields_Data.Rows(i).Item("FilterTypeIndex"), 0)
+                    FieldName_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("FieldName"), "")
+                    FieldCaption_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("FieldCaption"), "")
+                    FieldDataType_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("FieldDataType"), "")
+                    FilterTypeIndex_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_fields_Data.Rows(i).Item("FilterTypeIndex"), 0)
                     ' A null AggregateFunction is stored as an empty string.
-                    Dim AggregateFunction_ As String = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("AggregateFunction"), "")
+                    Dim AggregateFunction_ As String = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_fields_Data.Rows(i).Item("AggregateFunction"), "")
 
                     row_Data = Me.dtColumns_Data.NewRow
                     row_Data("FieldName") = FieldName_Data
@@ -221,8 +221,8 @@ Partial Public Class FrmBI
             If dt_BasicFilter_Rows.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_BasicFilter_Rows.Rows.Count - 1
 
-                    FieldName_BasicFilter_Rows = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Rows.Rows(i).Item("FieldName"), "")
-                    FilterValue = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Rows.Rows(i).Item("FilterValue"), "")
+                    FieldName_BasicFilter_Rows = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Rows.Rows(i).Item("FieldName"), "")
+                    FilterValue = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Rows.Rows(i).Item("FilterValue"), "")
 
                     BasicFilter_Rows = Me.dtColumns_Rows_BasicFilter.NewRow
                     BasicFilter_Rows("FieldName") = FieldName_BasicFilter_Rows
@@ -248,8 +248,8 @@ Partial Public Class FrmBI
             If dt_BasicFilter_Columns.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_BasicFilter_Columns.Rows.Count - 1
 
-                    FieldName_BasicFilter_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Columns.Rows(i).Item("FieldName"), "")
-                    FilterValue2 = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Columns.Rows(i).Item("FilterValue"), "")
+                    FieldName_BasicFilter_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Columns.Rows(i).Item("FieldName"), "")
+                    FilterValue2 = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Columns.Rows(i).Item("FilterValue"), "")
 
                     BasicFilter_Columns = Me.dtColumns_Columns_BasicFilter.NewRow
                     BasicFilter_Columns("FieldName") = FieldName_BasicFilter_Columns
@@ -274,8 +274,8 @@ Partial Public Class FrmBI
             If dt_BasicFilter_Filters.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_BasicFilter_Filters.Rows.Count - 1
 
-                    FieldName_BasicFilter_Filters = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Filters.Rows(i).Item("FieldName"), "")
-                    FilterValue_Filters = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Filters.Rows(i).Item("FilterValue"), "")
+                    FieldName_BasicFilter_Filters = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Filters.Rows(i).Item("FieldName"), "")
+                    FilterValue_Filters = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Filters.Rows(i).Item("FilterValue"), "")
 
                     BasicFilter_Filters = Me.dtColumns_Filter_BasicFilter.NewRow
                     BasicFilter_Filters("FieldName") = FieldName_BasicFilter_Filters
@@ -299,8 +299,8 @@ Partial Public Class FrmBI
             If dt_BasicFilter_Data.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_BasicFilter_Data.Rows.Count - 1
 
-                    FieldName_BasicFilter_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Data.Rows(i).Item("FieldName"), "")
-                    FilterValue_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_BasicFilter_Data.Rows(i).Item("FilterValue"), "")
+                    FieldName_BasicFilter_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Data.Rows(i).Item("FieldName"), "")
+                    FilterValue_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_BasicFilter_Data.Rows(i).Item("FilterValue"), "")
 
                     BasicFilter_Data = Me.dtColumns_Data_BasicFilter.NewRow
                     BasicFilter_Data("FieldName") = FieldName_BasicFilter_Data
@@ -329,13 +329,13 @@ Partial Public Class FrmBI
             If dt_AdvancedFilter_Rows.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_AdvancedFilter_Rows.Rows.Count - 1
 
-                    FieldName_AdvancedFilter_Rows = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Rows.Rows(i).Item("FieldName"), "")
+                    FieldName_AdvancedFilter_Rows = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Rows.Rows(i).Item("FieldName"), "")
                     ' A null ConditionType becomes -1, which is outside the 0 to 6 range of
                     ' AdvancedFilterConditionType, so such a row matches no defined condition.
-                    ConditionType_Rows = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_AdvancedFilter_Rows.Rows(i).Item("ConditionType"), -1)
+                    ConditionType_Rows = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_AdvancedFilter_Rows.Rows(i).Item("ConditionType"), -1)
                     ' Null filter values become empty strings.
-                    FilterValue1_Rows = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Rows.Rows(i).Item("FilterValue1"), "")
-                    FilterValue2_Rows = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Rows.Rows(i).Item("FilterValue2"), "")
+                    FilterValue1_Rows = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Rows.Rows(i).Item("FilterValue1"), "")
+                    FilterValue2_Rows = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Rows.Rows(i).Item("FilterValue2"), "")
 
                     AdvancedFilter_Rows = Me.dtColumns_Rows_AdvancedFilter.NewRow
                     AdvancedFilter_Rows("FieldName") = FieldName_AdvancedFilter_Rows
@@ -363,11 +363,11 @@ Partial Public Class FrmBI
             If dt_AdvancedFilter_Columns.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_AdvancedFilter_Columns.Rows.Count - 1
 
-                    FieldName_AdvancedFilter_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Columns.Rows(i).Item("FieldName"), "")
+                    FieldName_AdvancedFilter_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Columns.Rows(i).Item("FieldName"), "")
                     ' Same -1 default as the row filters when ConditionType is null.
-                    ConditionType_Columns = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_AdvancedFilter_Columns.Rows(i).Item("ConditionType"), -1)
-                    FilterValue1_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Columns.Rows(i).Item("FilterValue1"), "")
-                    FilterValue2_Columns = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Columns.Rows(i).Item("FilterValue2"), "")
+                    ConditionType_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_AdvancedFilter_Columns.Rows(i).Item("ConditionType"), -1)
+                    FilterValue1_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Columns.Rows(i).Item("FilterValue1"), "")
+                    FilterValue2_Columns = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Columns.Rows(i).Item("FilterValue2"), "")
 
                     AdvancedFilter_Columns = Me.dtColumns_Columns_AdvancedFilter.NewRow
                     AdvancedFilter_Columns("FieldName") = FieldName_AdvancedFilter_Columns
@@ -395,11 +395,11 @@ Partial Public Class FrmBI
             If dt_AdvancedFilter_Filters.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_AdvancedFilter_Filters.Rows.Count - 1
 
-                    FieldName_AdvancedFilter_Filters = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Filters.Rows(i).Item("FieldName"), "")
+                    FieldName_AdvancedFilter_Filters = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Filters.Rows(i).Item("FieldName"), "")
                     ' Same -1 default when ConditionType is null.
-                    ConditionType_Filters = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_AdvancedFilter_Filters.Rows(i).Item("ConditionType"), -1)
-                    FilterValue1_Filters = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Filters.Rows(i).Item("FilterValue1"), "")
-                    FilterValue2_Filters = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Filters.Rows(i).Item("FilterValue2"), "")
+                    ConditionType_Filters = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_AdvancedFilter_Filters.Rows(i).Item("ConditionType"), -1)
+                    FilterValue1_Filters = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Filters.Rows(i).Item("FilterValue1"), "")
+                    FilterValue2_Filters = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Filters.Rows(i).Item("FilterValue2"), "")
 
                     AdvancedFilter_Filters = Me.dtColumns_Filter_AdvancedFilter.NewRow
                     AdvancedFilter_Filters("FieldName") = FieldName_AdvancedFilter_Filters
@@ -426,11 +426,11 @@ Partial Public Class FrmBI
             If dt_AdvancedFilter_Data.Rows.Count > 0 Then
                 For i As Integer = 0 To dt_AdvancedFilter_Data.Rows.Count - 1
 
-                    FieldName_AdvancedFilter_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Data.Rows(i).Item("FieldName"), "")
+                    FieldName_AdvancedFilter_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Data.Rows(i).Item("FieldName"), "")
                     ' Same -1 default when ConditionType is null.
-                    ConditionType_Data = AmirLibrary.AmirValidation.Validating.GetNumericValue(dt_AdvancedFilter_Data.Rows(i).Item("ConditionType"), -1)
-                    FilterValue1_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Data.Rows(i).Item("FilterValue1"), "")
-                    FilterValue2_Data = AmirLibrary.AmirValidation.Validating.GetStringValue(dt_AdvancedFilter_Data.Rows(i).Item("FilterValue2"), "")
+                    ConditionType_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_AdvancedFilter_Data.Rows(i).Item("ConditionType"), -1)
+                    FilterValue1_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Data.Rows(i).Item("FilterValue1"), "")
+                    FilterValue2_Data = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(dt_AdvancedFilter_Data.Rows(i).Item("FilterValue2"), "")
 
                     AdvancedFilter_Data = Me.dtColumns_Data_AdvancedFilter.NewRow
                     AdvancedFilter_Data("FieldName") = FieldName_AdvancedFilter_Data
@@ -448,7 +448,7 @@ Partial Public Class FrmBI
         Catch ex As Exception
             ' Only the message text is shown. Loading stops at the first failure, with no retry
             ' and no rollback of the tables already filled.
-            AmirLibrary.Msg.Err(ex.Message, "خطا")
+            WelmeviaLibrary.Msg.Err(ex.Message, "خطا")
         End Try
     End Sub
 #Region "Load and Save Settings"

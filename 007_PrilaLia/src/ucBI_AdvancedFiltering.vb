@@ -1,5 +1,5 @@
-Imports AmirLibrary
-Imports AmirLibrary.AmirValidation.Validating
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.WelmeviaValidation.Validating
 
 Public Class ucBI_AdvancedFiltering
 

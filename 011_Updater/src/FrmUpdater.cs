@@ -53,6 +53,7 @@ namespace Updater
             {
                 ProjectData.SetProjectError(projectError);
                 Exception ex = projectError;
+                this.txtErrorResults.Text = this.txtErrorResults.Text + ex.Message + "\r\n";
                 ProjectData.ClearProjectError();
             }
             if (sqlConnection.State == ConnectionState.Open)
@@ -132,7 +133,7 @@ namespace Updater
             return result;
         }
 
-        private int GetFileName_ReturnScriptCount(string FileName_Value)
+        internal int GetFileName_ReturnScriptCount(string FileName_Value)
         {
             string text = "";
             text = Strings.Split(File.ReadAllText(Application.StartupPath + "\\Scripts\\" + FileName_Value + ".txt"), "####", -1, CompareMethod.Binary)[1];
@@ -154,9 +155,9 @@ namespace Updater
         {
             try
             {
-                if (File.Exists("CnString.txt"))
+                if (File.Exists(Application.StartupPath + "\\CnString.txt"))
                 {
-                    this.CnString = File.ReadAllText("CnString.txt");
+                    this.CnString = File.ReadAllText(Application.StartupPath + "\\CnString.txt");
                 }
                 if (File.Exists("CnStringEnc.txt"))
                 {
@@ -174,7 +175,7 @@ namespace Updater
             }
         }
 
-        private string Return_Selected_Script_By_Number(int Script_FirstID, string FileName_Value)
+        internal string Return_Selected_Script_By_Number(int Script_FirstID, string FileName_Value)
         {
             string result = "";
             string text = "";

@@ -2,9 +2,9 @@ Imports ERP_Common.Enums
 Imports ERP_Common.Common
 Imports ERP_Common.Security
 Imports ERP_Common.PublicVariables
-Imports AmirLibrary
-Imports AmirLibrary.AmirSetting
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.AmirSetting
+Imports WelmeviaLibrary.WelmeviaValidation
 
 ''' <summary>
 ''' Main window. Shows the SMS queue of the selected company, runs the send engine, queues birthday
@@ -313,7 +313,7 @@ Public Class FrmMain
                 Dim CustomerSMSContent As String = L_AppSettingTr.Get_BN_BirthDateSMS_Text()
                 ' The template is read once per customer. The "**نام_مشتری**" placeholder is
                 ' replaced with the customer's name.
-                CustomerSMSContent = AmirLibrary.AmirValidation.Validating.GetFarsi(CustomerSMSContent)
+                CustomerSMSContent = WelmeviaLibrary.WelmeviaValidation.Validating.GetFarsi(CustomerSMSContent)
                 CustomerSMSContent = GetStringValue(Replace(CustomerSMSContent, "**نام_مشتری**", CustomerName), "")
 
                 ' A new identifier is generated for every queued row.

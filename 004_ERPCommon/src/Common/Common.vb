@@ -1,13 +1,13 @@
 Imports System.Windows
-Imports AmirLibrary.ImproveClassEx
+Imports WelmeviaLibrary.ImproveClassEx
 Imports Newtonsoft.Json
-Imports AmirLibrary
-Imports AmirLibrary.AmirSQL
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
 Imports System.Text
 Imports System.IO
-Imports AmirLibrary.AmirPicBox
+Imports WelmeviaLibrary.AmirPicBox
 Imports ERP_Library
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary.WelmeviaValidation
 Imports Microsoft.Win32
 
 Namespace Common
@@ -556,7 +556,7 @@ Public Class Common
 
             ' Returns an empty string when the query fails or returns no rows.
             If dt.Rows.Count > 0 Then
-                Result = AmirValidation.Validating.GetStringValue(dt.Rows(0)(0), "").Trim()
+                Result = WelmeviaValidation.Validating.GetStringValue(dt.Rows(0)(0), "").Trim()
             End If
 
         Catch ex As Exception
@@ -658,7 +658,7 @@ Label_1:
     Public Shared Function ReturnSupportRemainedDays() As String
         Dim result As String = ""
         Try
-            Dim value As String = AmirValidation.Validating.GetStringValue(RegValue(RegistryHive.CurrentUser, PublicVariables.RegisteryKeyLocationToRead, "SupportStartFDate"), "")
+            Dim value As String = WelmeviaValidation.Validating.GetStringValue(RegValue(RegistryHive.CurrentUser, PublicVariables.RegisteryKeyLocationToRead, "SupportStartFDate"), "")
 
             value = value.Trim
             If FarsiDate.Test_Date(value) = "" Then

@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports AmirLibrary
+Imports WelmeviaLibrary
 
 Namespace BI_DbLayer
 Public Class PrilaLia_BasicFilter
@@ -192,7 +192,7 @@ Public Class PrilaLia_BasicFilter
                                            , UniqueIdentifierValue_ _
                                            }
 
-            Command = AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, Fields, Fieldsvalue)
+            Command = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, Fields, Fieldsvalue)
             With Command
                 .CommandTimeout = 300
                 .Connection = Connection_
@@ -224,7 +224,7 @@ Public Class PrilaLia_BasicFilter
             Dim Fields() As Object = {RowID}
             Dim Fieldsvalue() As Object = {RowID_}
 
-            Command = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields, Fieldsvalue)
+            Command = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields, Fieldsvalue)
             With Command
                 .CommandTimeout = 300
                 .Connection = Connection_
@@ -256,7 +256,7 @@ Public Class PrilaLia_BasicFilter
             Dim Fields() As Object = {PrilaLia_Report_ID}
             Dim Fieldsvalue() As Object = {PrilaLia_Report_ID_}
 
-            Command = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields, Fieldsvalue)
+            Command = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields, Fieldsvalue)
             With Command
                 .CommandTimeout = 300
                 .Connection = Connection_
@@ -290,7 +290,7 @@ Public Class PrilaLia_BasicFilter
 
             Connection.Open()
 
-            Command = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            Command = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
 
             With Command
                 .CommandTimeout = 2000

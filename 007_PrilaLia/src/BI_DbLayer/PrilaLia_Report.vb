@@ -1,11 +1,11 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports AmirLibrary
+Imports WelmeviaLibrary
 
 
-Imports AmirLibrary.AmirValidation.Validating
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.Common.Common
+Imports WelmeviaLibrary.WelmeviaValidation.Validating
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.Common.Common
 
 
 
@@ -201,7 +201,7 @@ Public Class PrilaLia_Report
                                            InsertedBy_, FDateInsert_, FTimeInsert_, _
                                            UniqueIdentifierValue_}
 
-            Command = AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldsList, ValuesList)
+            Command = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldsList, ValuesList)
 
             With Command
                 .CommandTimeout = 300
@@ -256,7 +256,7 @@ Public Class PrilaLia_Report
                                            UpdateServerDateTime_, RowUpdateVersion_}
 
 
-            Command = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, FieldsList, ValuesList, "(" & RowID & " = @" & RowID & ")")
+            Command = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, FieldsList, ValuesList, "(" & RowID & " = @" & RowID & ")")
 
             With Command
                 .CommandTimeout = 300
@@ -295,7 +295,7 @@ Public Class PrilaLia_Report
             Dim ValuesList() As Object = {RowID_}
 
 
-            Command = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, FieldsList, ValuesList)
+            Command = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, FieldsList, ValuesList)
 
             With Command
                 .CommandTimeout = 300
@@ -333,7 +333,7 @@ Public Class PrilaLia_Report
             Connection.Open()
 
 
-            Command = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            Command = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
 
             With Command
                 .CommandTimeout = 2000

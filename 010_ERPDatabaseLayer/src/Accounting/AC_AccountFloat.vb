@@ -63,7 +63,7 @@ Namespace Accounting
 
             Try
                 Dim GN_Company_ID_ As Integer = CurrentCompanyInfo_.RowID
-                Dim RowCodeSort_ As String = Common.GetRowCodeSort(RowCode_, 10)
+                Dim RowCodeSort_ As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
                 Dim InsertedBy_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
                 Dim FTimeInsert_ As String = WelmeviaLibrary.Common.MyFormatTime()
@@ -105,7 +105,7 @@ Namespace Accounting
             Dim SqlException_ As SqlException
 
             Try
-                Dim RowCodeSort_ As String = Common.GetRowCodeSort(RowCode_, 10)
+                Dim RowCodeSort_ As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
                 Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
                 Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.MyFormatTime()
@@ -153,7 +153,7 @@ Namespace Accounting
             Dim SqlException_ As SqlException
 
             Try
-                Dim RowCodeSort_ As String = Common.GetRowCodeSort(RowCode_, 10)
+                Dim RowCodeSort_ As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
                 Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
                 Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.MyFormatTime()

@@ -52,7 +52,7 @@ Namespace Accounting
 
                 ' Both rows share this AutoDocRowID and the withdrawal id, which together identify
                 ' the rows generated for this withdrawal.
-                Dim AC_DocD_AutoDocRowID_ As AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_BankTransaction_OUT
+                Dim AC_DocD_AutoDocRowID_ As Enums.AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_BankTransaction_OUT
 
                 Dim AC_DocD As New AC_DocD(Transaction_, Connection_)
 
@@ -74,12 +74,12 @@ Namespace Accounting
                         AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                         AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                         AC_DocD_RowNo_ += 1
-                        If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_AccountTree_ID_, -1, -1, -1, GN_Fix_Systems.Treasury, Tot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, TR_BankTransaction_2_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                        If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_AccountTree_ID_, -1, -1, -1, Enums.GN_Fix_Systems.Treasury, Tot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, TR_BankTransaction_2_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
 
                         AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                         AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                         AC_DocD_RowNo_ += 1
-                        If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_WaitingLayer_AccountTree_ID_, -1, -1, -1, GN_Fix_Systems.Treasury, 0, Tot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, TR_BankTransaction_2_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                        If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_WaitingLayer_AccountTree_ID_, -1, -1, -1, Enums.GN_Fix_Systems.Treasury, 0, Tot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, TR_BankTransaction_2_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
 
                     Case AutoDocMode.UPDATE
 
@@ -105,7 +105,7 @@ Namespace Accounting
             Dim ret_ As Boolean = False
             Try
                 ' This stays 0 unless the receipt or payment type below sets it.
-                Dim AC_DocD_AutoDocRowID_ As AC_Fix_AutoDoc = 0
+                Dim AC_DocD_AutoDocRowID_ As Enums.AC_Fix_AutoDoc = 0
                 Dim TR_RecPayH_No_ As Long = -1
                 Dim TR_Fix_RecPayType_ID_ As Integer = -1
                 Dim Title As String = ""
@@ -125,10 +125,10 @@ Namespace Accounting
                 Select Case TR_Fix_RecPayType_ID_
                     Case 1
                         Title = "رسید دریافت شماره " & TR_RecPayH_No_.ToString & " "
-                        AC_DocD_AutoDocRowID_ = AC_Fix_AutoDoc.TR_RecPay_IN
+                        AC_DocD_AutoDocRowID_ = Enums.AC_Fix_AutoDoc.TR_RecPay_IN
                     Case 2
                         Title = "اعلامیه پرداخت شماره " & TR_RecPayH_No_.ToString & " "
-                        AC_DocD_AutoDocRowID_ = AC_Fix_AutoDoc.TR_RecPay_OUT
+                        AC_DocD_AutoDocRowID_ = Enums.AC_Fix_AutoDoc.TR_RecPay_OUT
                 End Select
 
                 Dim TR_RecPayD As New TR_RecPayD
@@ -230,7 +230,7 @@ Namespace Accounting
                     ' Row numbers restart at 1 for the regrouped lines of this receipt. The sort
                     ' position is still fetched from the voucher for every inserted row.
                     AC_DocD_RowNo_ += 1
-                    If Not AC_DocD.Insert_(AC_DocH_ID_, AC_AccountTree_ID_, AC_AccountFloat_ID_, AC_ExpenseCenter_ID_, AC_Project_ID_, GN_Fix_Systems.Treasury, Sum_BedTot, Sum_BesTot, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, TR_RecPayH_ID_, AC_DocD_RowNo_, Title, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                    If Not AC_DocD.Insert_(AC_DocH_ID_, AC_AccountTree_ID_, AC_AccountFloat_ID_, AC_ExpenseCenter_ID_, AC_Project_ID_, Enums.GN_Fix_Systems.Treasury, Sum_BedTot, Sum_BesTot, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, TR_RecPayH_ID_, AC_DocD_RowNo_, Title, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                 Next
 
                 ret_ = True
@@ -250,7 +250,7 @@ Namespace Accounting
         Public Function PR_InvoiceH_1(ByVal PR_InvoiceH_ID_ As Long, ByVal AC_DocH_ID_ As Long, ByVal AutoDocMode_ As AutoDocMode) As Boolean
             Dim ret_ As Boolean = False
             Try
-                Dim AC_DocD_AutoDocRowID_ As AC_Fix_AutoDoc = 0
+                Dim AC_DocD_AutoDocRowID_ As Enums.AC_Fix_AutoDoc = 0
                 Dim PR_InvoiceH_DocNo_ As Long = -1
                 Dim PR_InvoiceH_FDate_ As String = ""
                 Dim PR_InvoiceH_DiscountTot_ As Decimal = 0
@@ -330,7 +330,7 @@ Namespace Accounting
                 ' number and its date string.
                 AC_DocD_Description_ &= "فاکتور خرید شماره " & PR_InvoiceH_DocNo_ & " به تاریخ " & PR_InvoiceH_FDate_
 
-                AC_DocD_AutoDocRowID_ = AC_Fix_AutoDoc.PR_InvoiceH_OUT
+                AC_DocD_AutoDocRowID_ = Enums.AC_Fix_AutoDoc.PR_InvoiceH_OUT
 
                 Select Case AutoDocMode_
                     Case AutoDocMode.INSERT
@@ -339,7 +339,7 @@ Namespace Accounting
                             AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                             AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                             AC_DocD_RowNo_ += 1
-                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Purchase_AccountTree_ID, -1, -1, -1, GN_Fix_Systems.Purchase, PR_InvoiceH_SumItemTot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Purchase_AccountTree_ID, -1, -1, -1, Enums.GN_Fix_Systems.Purchase, PR_InvoiceH_SumItemTot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                         End If
 
                         ' Debit side of the invoice: item total, tax, and each increase line.
@@ -351,7 +351,7 @@ Namespace Accounting
                             AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                             AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                             AC_DocD_RowNo_ += 1
-                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Tax_AccountTree_ID, -1, -1, -1, GN_Fix_Systems.Purchase, PR_InvoiceH_TaxTot_ + PR_InvoiceH_SumTaxItemTot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Tax_AccountTree_ID, -1, -1, -1, Enums.GN_Fix_Systems.Purchase, PR_InvoiceH_TaxTot_ + PR_InvoiceH_SumTaxItemTot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                         End If
 
                         Dim PR_InvoiceIncrease As New PR_InvoiceIncrease
@@ -372,7 +372,7 @@ Namespace Accounting
                                 AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                                 AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                                 AC_DocD_RowNo_ += 1
-                                If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Others_Plus_AccountTree_ID, -1, -1, -1, GN_Fix_Systems.Purchase, IncreaseTot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                                If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Others_Plus_AccountTree_ID, -1, -1, -1, Enums.GN_Fix_Systems.Purchase, IncreaseTot_, 0, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                             Next
                         End With
 
@@ -380,7 +380,7 @@ Namespace Accounting
                             AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                             AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                             AC_DocD_RowNo_ += 1
-                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Dis_AccountTree_ID, -1, -1, -1, GN_Fix_Systems.Purchase, 0, PR_InvoiceH_DiscountTot_ + PR_InvoiceH_SumDiscountItemTot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Dis_AccountTree_ID, -1, -1, -1, Enums.GN_Fix_Systems.Purchase, 0, PR_InvoiceH_DiscountTot_ + PR_InvoiceH_SumDiscountItemTot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                         End If
 
                         Dim PR_InvoiceDecrease As New PR_InvoiceDecrease
@@ -397,7 +397,7 @@ Namespace Accounting
                                 AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                                 AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                                 AC_DocD_RowNo_ += 1
-                                If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Others_Minus_AccountTree_ID, -1, -1, -1, GN_Fix_Systems.Purchase, 0, DecreaseTot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                                If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Creditor_Others_Minus_AccountTree_ID, -1, -1, -1, Enums.GN_Fix_Systems.Purchase, 0, DecreaseTot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                             Next
                         End With
 
@@ -407,7 +407,7 @@ Namespace Accounting
                             AC_DocD_UniqueIdentifier_ = Get_UniqueIdentifier.ToString
                             AC_DocD_SortInDocH_ = AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                             AC_DocD_RowNo_ += 1
-                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Debtor_Creditors_AccountTree_ID, AC_DocD_Debtor_Creditors_AccountFloat_ID, -1, -1, GN_Fix_Systems.Purchase, 0, PR_InvoiceH_PayableTot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
+                            If Not AC_DocD.Insert_(AC_DocH_ID_, AC_DocD_Debtor_Creditors_AccountTree_ID, AC_DocD_Debtor_Creditors_AccountFloat_ID, -1, -1, Enums.GN_Fix_Systems.Purchase, 0, PR_InvoiceH_PayableTot_, AC_DocD_SortInDocH_, AC_DocD_AutoDocRowID_, PR_InvoiceH_ID_, AC_DocD_RowNo_, AC_DocD_Description_, AC_DocD_UniqueIdentifier_, True) Then Exit Try
                         End If
 
                     Case AutoDocMode.UPDATE

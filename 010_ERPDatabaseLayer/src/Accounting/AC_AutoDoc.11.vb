@@ -2,7 +2,7 @@ Imports ERP_Common
 Imports System.Data
 Imports ERP_DatabaseLayer.Purchase
 Imports ERP_DatabaseLayer.General
-Imports AmirLibrary
+Imports WelmeviaLibrary
 Imports ERP_DatabaseLayer.Sale
 Imports ERP_DatabaseLayer.Stock
 Namespace Accounting
@@ -35,16 +35,16 @@ Partial Public Class AC_AutoDoc
             If DT.Rows.Count > 0 Then
                 ' Only the first row is read. A null field falls back to -1 for ids and 0 for
                 ' amounts, so a null DocNo shows as -1 in the description.
-                FNo_ = Convert.ToInt64(AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("DocNo"), -1))
-                FDate_ = AmirValidation.Validating.GetStringValue(DT.Rows(0).Item("FDate"), "")
-                FDiscountTot_ = AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("DiscountTot"), 0)
-                FDiscountItemTot_ = AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumDiscountItemTot"), 0)
-                FTaxTot_ = AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("TaxTot"), 0)
-                FTaxItemTot_ = AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumTaxItemTot"), 0)
-                FSumItemTot_ = AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumItemTot"), 0)
-                FPayableTot_ = AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("PayableTot"), 0)
-                GN_Person_GN_Fix_PersonType_ID_Vendor_ = Convert.ToInt64(AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("GN_Person_GN_Fix_PersonType_ID_Vendor"), -1))
-                PR_AccDocPatternType_InvoiceReturnH_ID_ = Convert.ToInt64(AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("PR_AccDocPatternType_InvoiceReturnH_ID"), -1))
+                FNo_ = Convert.ToInt64(WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("DocNo"), -1))
+                FDate_ = WelmeviaValidation.Validating.GetStringValue(DT.Rows(0).Item("FDate"), "")
+                FDiscountTot_ = WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("DiscountTot"), 0)
+                FDiscountItemTot_ = WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumDiscountItemTot"), 0)
+                FTaxTot_ = WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("TaxTot"), 0)
+                FTaxItemTot_ = WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumTaxItemTot"), 0)
+                FSumItemTot_ = WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumItemTot"), 0)
+                FPayableTot_ = WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("PayableTot"), 0)
+                GN_Person_GN_Fix_PersonType_ID_Vendor_ = Convert.ToInt64(WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("GN_Person_GN_Fix_PersonType_ID_Vendor"), -1))
+                PR_AccDocPatternType_InvoiceReturnH_ID_ = Convert.ToInt64(WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("PR_AccDocPatternType_InvoiceReturnH_ID"), -1))
             Else
                 Err_.ErrDesc = "فاکتور برگشت از خرید در پایگاه داده یافت نشد"
                 Exit Function
@@ -132,8 +132,8 @@ Partial Public Class AC_AutoDoc
                     ' Unlike the header totals, every decrease row is posted whatever its amount,
                     ' including zero. Its account is looked up by its decrease type.
                     For J As Int32 = 0 To DT_FactorDecreases.Rows.Count - 1
-                        Dim PR_InvoiceDecreaseType_ID As Int64 = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("PR_InvoiceDecreaseType_ID"), -1))
-                        Dim DecreaseTot As Decimal = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("DecreaseTot"), 0)
+                        Dim PR_InvoiceDecreaseType_ID As Int64 = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("PR_InvoiceDecreaseType_ID"), -1))
+                        Dim DecreaseTot As Decimal = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("DecreaseTot"), 0)
                         Dim AC_AccountTree_ID_PR_InvoiceReturnDecrease_ As Int64 = OBJ_ACCOUNTTREE.Get_AC_AccountTree_ID(21, PR_InvoiceDecreaseType_ID)
                         ' This check runs after earlier rows may already be inserted. A missing
                         ' account here therefore leaves a partial set of lines unless the caller
@@ -163,8 +163,8 @@ Partial Public Class AC_AutoDoc
                     ' up by its increase type. A missing account aborts mid-way, as with
                     ' decreases.
                     For J As Int32 = 0 To DT_FactorIncreases.Rows.Count - 1
-                        Dim PR_InvoideIncreaseType_ID As Int64 = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("PR_InvoiceIncreaseType_ID"), -1))
-                        Dim IncreaseTot As Decimal = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("IncreaseTot"), 0)
+                        Dim PR_InvoideIncreaseType_ID As Int64 = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("PR_InvoiceIncreaseType_ID"), -1))
+                        Dim IncreaseTot As Decimal = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("IncreaseTot"), 0)
                         Dim AC_AccountTree_ID_PR_InvoiceIncrease_ As Int64 = OBJ_ACCOUNTTREE.Get_AC_AccountTree_ID(20, PR_InvoideIncreaseType_ID)
                         If AC_AccountTree_ID_PR_InvoiceIncrease_ = -1 Then
                             Err_.ErrDesc = "سر فصل مربوط به اضافات برگشت از خرید یافت نشد"
@@ -223,16 +223,16 @@ Partial Public Class AC_AutoDoc
             If DT.Rows.Count > 0 Then
                 ' Only the first row is read. Null ids become -1, null amounts become 0, and a
                 ' null DocNo shows as -1 in the description.
-                FNo_ = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("DocNo"), -1))
-                FDate_ = AmirLibrary.AmirValidation.Validating.GetStringValue(DT.Rows(0).Item("FDate"), "")
-                FDiscountTot_ = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("DiscountTot"), 0)
-                FDiscountItemTot_ = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumDiscountItemTot"), 0)
-                FTaxTot_ = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("TaxTot"), 0)
-                FTaxItemTot_ = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumTaxItemTot"), 0)
-                FSumItemTot_ = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumItemTot"), 0)
-                FPayableTot_ = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("PayableTot"), 0)
-                GN_Person_GN_Fix_PersonType_ID_Customer_ = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("GN_Person_GN_Fix_PersonType_ID_Customer"), -1))
-                SL_AccDocPatternType_InvoiceH_ID_ = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT.Rows(0).Item("SL_AccDocPatternType_InvoiceH_ID"), -1))
+                FNo_ = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("DocNo"), -1))
+                FDate_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(DT.Rows(0).Item("FDate"), "")
+                FDiscountTot_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("DiscountTot"), 0)
+                FDiscountItemTot_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumDiscountItemTot"), 0)
+                FTaxTot_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("TaxTot"), 0)
+                FTaxItemTot_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumTaxItemTot"), 0)
+                FSumItemTot_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SumItemTot"), 0)
+                FPayableTot_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("PayableTot"), 0)
+                GN_Person_GN_Fix_PersonType_ID_Customer_ = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("GN_Person_GN_Fix_PersonType_ID_Customer"), -1))
+                SL_AccDocPatternType_InvoiceH_ID_ = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT.Rows(0).Item("SL_AccDocPatternType_InvoiceH_ID"), -1))
             Else
                 Err_.ErrDesc = "فاکتور فروش در پایگاه داده یافت نشد"
                 Exit Function
@@ -311,8 +311,8 @@ Partial Public Class AC_AutoDoc
                     ' Each decrease row is posted even at zero. A missing account stops the loop
                     ' after earlier rows are written.
                     For J As Int32 = 0 To DT_FactorDecreases.Rows.Count - 1
-                        Dim SL_InvoiceDecreaseType_ID As Int64 = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("SL_InvoiceDecreaseType_ID"), -1))
-                        Dim DecreaseTot As Decimal = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("DecreaseTot"), 0)
+                        Dim SL_InvoiceDecreaseType_ID As Int64 = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("SL_InvoiceDecreaseType_ID"), -1))
+                        Dim DecreaseTot As Decimal = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorDecreases.Rows(J).Item("DecreaseTot"), 0)
                         Dim AC_AccountTree_ID_SL_InvoiceDecrease_ As Int64 = OBJ_ACCOUNTTREE.Get_AC_AccountTree_ID(26, SL_InvoiceDecreaseType_ID)
                         If AC_AccountTree_ID_SL_InvoiceDecrease_ = -1 Then
                             Err_.ErrDesc = "سر فصل مربوط به کسورات فروش یافت نشد"
@@ -337,8 +337,8 @@ Partial Public Class AC_AutoDoc
                     ' Each increase row is posted even at zero. A missing account stops the loop
                     ' after earlier rows are written.
                     For J As Int32 = 0 To DT_FactorIncreases.Rows.Count - 1
-                        Dim SL_InvoiceIncreaseType_ID As Int64 = Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("SL_InvoiceIncreaseType_ID"), -1))
-                        Dim IncreaseTot As Decimal = AmirLibrary.AmirValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("IncreaseTot"), 0)
+                        Dim SL_InvoiceIncreaseType_ID As Int64 = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("SL_InvoiceIncreaseType_ID"), -1))
+                        Dim IncreaseTot As Decimal = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(DT_FactorIncreases.Rows(J).Item("IncreaseTot"), 0)
                         Dim AC_AccountTree_ID_SL_InvoiceIncrease_ As Int64 = OBJ_ACCOUNTTREE.Get_AC_AccountTree_ID(25, SL_InvoiceIncreaseType_ID)
                         If AC_AccountTree_ID_SL_InvoiceIncrease_ = -1 Then
                             Err_.ErrDesc = "سر فصل مربوط به اضافات فروش یافت نشد"

@@ -25,7 +25,7 @@ Partial Public Class AC_AutoDoc
     Public Function BN_AccountTransaction_7(ByVal BN_AccountTransaction_ID_ As Long, _
                                             ByVal AC_DocH_ID_ As Long, ByVal AutoDocMode_ As AutoDocMode) As Boolean
         Try
-            Dim AC_Fix_AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AC_Fix_AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
 
 
             Dim BN_Account_ID_ As Long = -1
@@ -120,7 +120,7 @@ Partial Public Class AC_AutoDoc
                     Des_ &= "برداشت از حساب " & BN_Fix_AccountType1_Caption_ & " " & AccountNo_ & " به شماره سند " & DocSerial_ & " "
                     Des_ &= "و انتقال به حساب " & PayToBank_ & " " & PayToBranch_ & " " & PayToAccountNo_ & " بنام " & PayToPersonName_ & " بشماره حواله " & PayToNo_
 
-                    AC_Fix_AutoDoc_ = AC_Fix_AutoDoc.Banking_INTernal_TRN ' 40
+                    AC_Fix_AutoDoc_ = Enums.AC_Fix_AutoDoc.Banking_INTernal_TRN ' 40
                     ' Every line carries the source transaction ID, which ties it back to
                     ' BN_AccountTransaction_ID_.
                     Dim GN_Fix_TransactionType_ID_AccCode_ As Long = BN_AccountTransaction_ID_
@@ -319,7 +319,7 @@ Partial Public Class AC_AutoDoc
     Public Function BN_AccountTransaction_8(ByVal BN_Loan_ID_ As Long, _
                                             ByVal AC_DocH_ID_ As Long, ByVal AutoDocMode_ As AutoDocMode) As Boolean
         Try
-            Dim AC_Fix_AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AC_Fix_AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
 
 
             Dim BN_Account_ID_ As Long = -1
@@ -408,7 +408,7 @@ Partial Public Class AC_AutoDoc
 
                     Des_ &= "واریز مبلغ وام به حساب " & BN_Fix_AccountType1_Caption_ & " " & AccountNo_ & " مربوط به شماره وام " & LoanNo_
 
-                    AC_Fix_AutoDoc_ = AC_Fix_AutoDoc.Banking_Loan_BNAllocatePayment ' 41
+                    AC_Fix_AutoDoc_ = Enums.AC_Fix_AutoDoc.Banking_Loan_BNAllocatePayment ' 41
                     Dim GN_Fix_TransactionType_ID_AccCode_ As Long = BN_Loan_ID_
 
                     Select Case AutoDocMode_
@@ -486,7 +486,7 @@ Partial Public Class AC_AutoDoc
     Public Function BN_AccountTransaction_9(ByVal BN_AccountTransaction_ID_ As Long, _
                                             ByVal AC_DocH_ID_ As Long, ByVal AutoDocMode_ As AutoDocMode) As Boolean
         Try
-            Dim AC_Fix_AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AC_Fix_AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
 
 
             Dim BN_Account_ID_ As Long = -1
@@ -538,7 +538,7 @@ Partial Public Class AC_AutoDoc
 
                     Des_ &= "واریز سود سپرده به حساب " & BN_Fix_AccountType1_Caption_ & " " & AccountNo_
 
-                    AC_Fix_AutoDoc_ = AC_Fix_AutoDoc.Banking_PayWage ' 46
+                    AC_Fix_AutoDoc_ = Enums.AC_Fix_AutoDoc.Banking_PayWage ' 46
                     Dim GN_Fix_TransactionType_ID_AccCode_ As Long = BN_AccountTransaction_ID_
 
                     Select Case AutoDocMode_

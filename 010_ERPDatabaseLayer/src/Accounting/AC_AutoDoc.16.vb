@@ -27,7 +27,7 @@ Partial Public Class AC_AutoDoc
         ' False.
         Dim Res_ As Boolean = False
         Try
-            Dim Doc_ As AC_Fix_AutoDoc
+            Dim Doc_ As Enums.AC_Fix_AutoDoc
             Dim BN_Account_ID_ As Int64 = -1
             Dim BN_Account_Caption_ As String = ""
             Dim BN_Fix_AccountType1_ID_ As Integer = -1
@@ -89,7 +89,7 @@ Partial Public Class AC_AutoDoc
             End If
 
             Dim AC_AccountTree_ID_2 As Int64 = -1
-            AC_AccountTree_ID_2 = AC_AccountTree_DB.Get_AC_AccountTree_ID(Fix_AC_AccountTree.درآمد_اشتراک_آبونمان, GN_Fix_Systems.پیامک)
+            AC_AccountTree_ID_2 = AC_AccountTree_DB.Get_AC_AccountTree_ID(Fix_AC_AccountTree.درآمد_اشتراک_آبونمان, Enums.GN_Fix_Systems.پیامک)
             If AC_AccountTree_ID_2 = -1 Then
                 PublicVariables.Err_.ErrDesc = "سر فصل مربوط به درآمد آبونمان پیامک یافت نشد"
                 Exit Try
@@ -124,7 +124,7 @@ Partial Public Class AC_AutoDoc
             InDocH_Comments_ &= "به شماره سند " & DocSerial_ & " "
             InDocH_Comments_ &= "بابت آبونمان دورۀ پیامک "
 
-            Doc_ = AC_Fix_AutoDoc.پیام_1_حساب_بانک__برداشت_اشتراک_آبونمان
+            Doc_ = Enums.AC_Fix_AutoDoc.پیام_1_حساب_بانک__برداشت_اشتراک_آبونمان
 
             ' Stored on both lines with Doc_, so each line points back to the same source
             ' transaction row.
@@ -148,7 +148,7 @@ Partial Public Class AC_AutoDoc
                         ' The amount goes in the first amount position and 0 in the second. The
                         ' income line below swaps them, so the pair offsets. For example, with
                         ' OutPrice_ = 500000 the lines are (500000, 0) and (0, 500000).
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, GN_Fix_Systems.بانکذاری, OutPrice_, 0, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, Enums.GN_Fix_Systems.بانکذاری, OutPrice_, 0, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             ' If the first line fails, the second is not attempted. ErrDesc is not
                             ' set here, so any message comes from Insert_ itself.
                             Exit Try
@@ -160,7 +160,7 @@ Partial Public Class AC_AutoDoc
                         InDocH_ExtraData_ = General.Functions.Get_UniqueIdentifier.ToString
                         SortInDocH_ = AC_DocD_DB.Get_New_SortInDocH(AC_DocH_ID_)
                         InDocH_GN_Department_ID_ += 1
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, -1, -1, -1, GN_Fix_Systems.بانکذاری, 0, OutPrice_, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, -1, -1, -1, Enums.GN_Fix_Systems.بانکذاری, 0, OutPrice_, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
 
@@ -199,7 +199,7 @@ Partial Public Class AC_AutoDoc
             ByVal AutoDocMode_ As AutoDocMode) As Boolean
         Dim Res_ As Boolean = False
         Try
-            Dim Doc_ As AC_Fix_AutoDoc
+            Dim Doc_ As Enums.AC_Fix_AutoDoc
             Dim BN_Account_ID_ As Int64 = -1
             Dim BN_Account_ID_Destination_ As Int64 = -1
             Dim BN_Account_Caption_ As String = ""
@@ -284,7 +284,7 @@ Partial Public Class AC_AutoDoc
             ' One narration naming both the source and the destination is written on both lines.
             InDocH_Comments_ &= "برداشت از حساب، انتقال حساب به حساب، از " & BN_Fix_AccountType1_Caption_ & " " & BN_Account_Caption_ & " به " & BN_Fix_AccountType1_Caption_Destination_ & " " & BN_Account_Caption_Destination_ & " به شماره سند " & DocSerial_
 
-            Doc_ = AC_Fix_AutoDoc.پیام_1_حساب_بانک__برداشت_حساب_به_حساب
+            Doc_ = Enums.AC_Fix_AutoDoc.پیام_1_حساب_بانک__برداشت_حساب_به_حساب
 
             Dim ExtraCode_1_ As Int64 = BN_AccountTransaction_ID_
 
@@ -298,7 +298,7 @@ Partial Public Class AC_AutoDoc
                         InDocH_GN_Department_ID_ += 1
                         ' The source side takes the amount in the first position. The destination
                         ' line below takes it in the second, so the two offset.
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, GN_Fix_Systems.بانکذاری, OutPrice_, 0, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, Enums.GN_Fix_Systems.بانکذاری, OutPrice_, 0, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
                     End If
@@ -309,7 +309,7 @@ Partial Public Class AC_AutoDoc
                         InDocH_GN_Department_ID_ += 1
                         ' A failure here returns False after the source line has already been
                         ' inserted.
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, CType(AC_AccountFloat_ID_2, Object), -1, -1, GN_Fix_Systems.بانکذاری, 0, OutPrice_, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, CType(AC_AccountFloat_ID_2, Object), -1, -1, Enums.GN_Fix_Systems.بانکذاری, 0, OutPrice_, SortInDocH_, CType(Doc_, Object), CType(ExtraCode_1_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
                     End If
@@ -341,7 +341,7 @@ Partial Public Class AC_AutoDoc
         ByVal AutoDocMode_ As AutoDocMode) As Boolean
         Dim Res_ As Boolean = False
         Try
-            Dim Doc_ As AC_Fix_AutoDoc
+            Dim Doc_ As Enums.AC_Fix_AutoDoc
             Dim BN_Fix_LoanType_ID_ As Integer = -1
             Dim LoanPaymentTot_ As Decimal = 0
             Dim TR_Coffer_ID_ As Int64 = -1
@@ -426,7 +426,7 @@ Partial Public Class AC_AutoDoc
             ' heading in this method depends on them.
             InDocH_Comments_ &= " مربوط به وام شماره " & CType(LoanNo_, String) & " " & "حساب" & " " & BN_Fix_AccountType1_Caption_ & " " & BN_Account_Caption_
 
-            Doc_ = AC_Fix_AutoDoc.پیام_1_بانک__پرداخت_قسط
+            Doc_ = Enums.AC_Fix_AutoDoc.پیام_1_بانک__پرداخت_قسط
 
             ' The installment ID is used directly as the extra code on both lines.
             Select Case AutoDocMode_
@@ -438,7 +438,7 @@ Partial Public Class AC_AutoDoc
                         ' Here the cash box line is inserted first with the amount in the first
                         ' position. The loan line follows with it in the second. In the withdrawal
                         ' methods the bank line comes first.
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, -1, -1, -1, GN_Fix_Systems.بانکذاری, LoanPaymentTot_, 0, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, -1, -1, -1, Enums.GN_Fix_Systems.بانکذاری, LoanPaymentTot_, 0, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
 
@@ -448,7 +448,7 @@ Partial Public Class AC_AutoDoc
                         InDocH_ExtraData_ = General.Functions.Get_UniqueIdentifier.ToString
                         SortInDocH_ = AC_DocD_DB.Get_New_SortInDocH(AC_DocH_ID_)
                         InDocH_GN_Department_ID_ += 1
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, GN_Fix_Systems.بانکذاری, 0, LoanPaymentTot_, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, Enums.GN_Fix_Systems.بانکذاری, 0, LoanPaymentTot_, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
 
@@ -482,7 +482,7 @@ Partial Public Class AC_AutoDoc
         ByVal AutoDocMode_ As AutoDocMode) As Boolean
         Dim Res_ As Boolean = False
         Try
-            Dim Doc_ As AC_Fix_AutoDoc
+            Dim Doc_ As Enums.AC_Fix_AutoDoc
             Dim BN_Fix_LoanType_ID_ As Integer = -1
             Dim LoanPaymentTot_ As Decimal = 0
             Dim TR_BankAccountPOS_ID_ As Int64 = -1
@@ -567,7 +567,7 @@ Partial Public Class AC_AutoDoc
 
             InDocH_Comments_ &= " مربوط به وام شماره " & CType(LoanNo_, String) & " " & "حساب" & " " & BN_Fix_AccountType1_Caption_ & " " & BN_Account_Caption_
 
-            Doc_ = AC_Fix_AutoDoc.پیام_2_بانک__دریافت_قسط_با_پوز
+            Doc_ = Enums.AC_Fix_AutoDoc.پیام_2_بانک__دریافت_قسط_با_پوز
 
             Select Case AutoDocMode_
                 Case AutoDocMode.INSERT
@@ -577,7 +577,7 @@ Partial Public Class AC_AutoDoc
                         InDocH_GN_Department_ID_ += 1
                         ' The bank account line goes first with the amount in the first position.
                         ' The loan line follows with it in the second, as in the cash version.
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, -1, -1, -1, GN_Fix_Systems.بانکذاری, LoanPaymentTot_, 0, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2, -1, -1, -1, Enums.GN_Fix_Systems.بانکذاری, LoanPaymentTot_, 0, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
 
@@ -587,7 +587,7 @@ Partial Public Class AC_AutoDoc
                         InDocH_ExtraData_ = General.Functions.Get_UniqueIdentifier.ToString
                         SortInDocH_ = AC_DocD_DB.Get_New_SortInDocH(AC_DocH_ID_)
                         InDocH_GN_Department_ID_ += 1
-                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, GN_Fix_Systems.بانکذاری, 0, LoanPaymentTot_, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
+                        If Not AC_DocD_DB.Insert_(AC_DocH_ID_, AC_AccountTree_ID_1, CType(AC_AccountFloat_ID_1, Object), -1, -1, Enums.GN_Fix_Systems.بانکذاری, 0, LoanPaymentTot_, SortInDocH_, CType(Doc_, Object), CType(BN_LoanPayment_ID_, Object), CType(InDocH_GN_Department_ID_, Object), InDocH_Comments_, InDocH_ExtraData_, True) Then
                             Exit Try
                         End If
 

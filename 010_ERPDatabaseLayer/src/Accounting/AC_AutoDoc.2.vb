@@ -139,7 +139,7 @@ Namespace Accounting
                     GN_Person_AccountFloat_ID = CLng(Validating.GetNumericValue(GN_Person_DataTable_.Rows(0)("AC_AccountFloat_ID"), -1))
                 End If
 
-                Dim Fix_AutoDoc As AC_Fix_AutoDoc = 0
+                Dim Fix_AutoDoc As Enums.AC_Fix_AutoDoc = 0
                 Dim TR_RecPayH_DocNo As Long = -1
                 Dim TR_RecPayH_TR_Fix_RecPayType_ID As Integer = -1
                 ' In RecPayH mode, only RecPayType 1 and 2 set Fix_AutoDoc. For types 3 and 4, or
@@ -157,10 +157,10 @@ Namespace Accounting
                     Select Case TR_RecPayH_TR_Fix_RecPayType_ID
                         Case 1 'رسید دریافت
                             Dim str = "رسید دریافت شماره " & TR_RecPayH_DocNo.ToString & " "
-                            Fix_AutoDoc = AC_Fix_AutoDoc.رسید_دریافت
+                            Fix_AutoDoc = Enums.AC_Fix_AutoDoc.رسید_دریافت
                         Case 2 'اعلامیه پرداخت
                             Dim str = "اعلامیه پرداخت شماره " & TR_RecPayH_DocNo.ToString & " "
-                            Fix_AutoDoc = AC_Fix_AutoDoc.اعلامیه_پرداخت
+                            Fix_AutoDoc = Enums.AC_Fix_AutoDoc.اعلامیه_پرداخت
                         Case 3 'آگهی واریز بابت دریافت
                         Case 4 'آگهی برداشت بابت پرداخت
                     End Select
@@ -172,7 +172,7 @@ Namespace Accounting
                 ' Outside RecPayH mode, the lines are always tagged as a cheque return, whatever
                 ' value Fix_AutoDoc had before.
                 If TR_RecPayH_Mode = False Then
-                    Fix_AutoDoc = AC_Fix_AutoDoc.استرداد_چک
+                    Fix_AutoDoc = Enums.AC_Fix_AutoDoc.استرداد_چک
                 End If
 
                 Dim AC_DocD_RowGUID As String = ""
@@ -236,7 +236,7 @@ Namespace Accounting
                         ' This is the debit line, with Tot debit and 0 credit, and no float id.
                         ' The credit line that follows carries the same Tot, so the pair balances.
                         ' For example, Tot 5,000,000 gives debit 5,000,000 and credit 5,000,000.
-                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Obverse, -1, -1, -1, GN_Fix_Systems.Treasury, Tot, 0, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
+                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Obverse, -1, -1, -1, Enums.GN_Fix_Systems.Treasury, Tot, 0, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
 
                         AC_DocD_RowGUID = Functions.Get_UniqueIdentifier.ToString
                         DocD_SortInDocH = AC_DocD_As.Get_New_SortInDocH(AC_DocH_ID_)
@@ -245,7 +245,7 @@ Namespace Accounting
                         ' The float id goes on the credit side here, because the payee is the
                         ' credited account. If this insert fails, the debit line above is not
                         ' removed by this method.
-                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Reverse, GN_Person_AccountFloat_ID, -1, -1, GN_Fix_Systems.Treasury, 0, Tot, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
+                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Reverse, GN_Person_AccountFloat_ID, -1, -1, Enums.GN_Fix_Systems.Treasury, 0, Tot, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
                     Case AC_AutoDoc.AutoDocMode.UPDATE
                 End Select
                 Result_ = True
@@ -378,7 +378,7 @@ Exit_Function:
                     GN_Person_AccountFloat_ID = CLng(Validating.GetNumericValue(GN_Person_DataTable_.Rows(0)("AC_AccountFloat_ID"), -1))
                 End If
 
-                Dim Fix_AutoDoc As AC_Fix_AutoDoc = 0
+                Dim Fix_AutoDoc As Enums.AC_Fix_AutoDoc = 0
                 Dim TR_RecPayH_DocNo As Long = -1
                 Dim TR_RecPayH_TR_Fix_RecPayType_ID As Integer = -1
                 ' Only RecPayType 1 and 2 set Fix_AutoDoc. For other types, or a missing RecPayH
@@ -396,10 +396,10 @@ Exit_Function:
                     Select Case TR_RecPayH_TR_Fix_RecPayType_ID
                         Case 1 'رسید دریافت
                             Dim str = "رسید دریافت شماره " & TR_RecPayH_DocNo.ToString & " "
-                            Fix_AutoDoc = AC_Fix_AutoDoc.رسید_دریافت
+                            Fix_AutoDoc = Enums.AC_Fix_AutoDoc.رسید_دریافت
                         Case 2 'اعلامیه پرداخت
                             Dim str = "اعلامیه پرداخت شماره " & TR_RecPayH_DocNo.ToString & " "
-                            Fix_AutoDoc = AC_Fix_AutoDoc.اعلامیه_پرداخت
+                            Fix_AutoDoc = Enums.AC_Fix_AutoDoc.اعلامیه_پرداخت
                         Case 3 'آگهی واریز بابت دریافت
                         Case 4 'آگهی برداشت بابت پرداخت
                     End Select
@@ -410,7 +410,7 @@ Exit_Function:
 
                 ' Outside RecPayH mode, the lines are always tagged as a cheque hand-over.
                 If TR_RecPayH_Mode = False Then
-                    Fix_AutoDoc = AC_Fix_AutoDoc.واگذاری_چک
+                    Fix_AutoDoc = Enums.AC_Fix_AutoDoc.واگذاری_چک
                 End If
 
                 Dim AC_DocD_RowGUID As String = ""
@@ -463,7 +463,7 @@ Exit_Function:
 
                         ' The float id goes on the debit side here, because the payee is now the
                         ' debited account.
-                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Obverse, GN_Person_AccountFloat_ID, -1, -1, GN_Fix_Systems.Treasury, Tot, 0, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
+                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Obverse, GN_Person_AccountFloat_ID, -1, -1, Enums.GN_Fix_Systems.Treasury, Tot, 0, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
 
                         AC_DocD_RowGUID = Functions.Get_UniqueIdentifier.ToString
                         DocD_SortInDocH = AC_DocD_As.Get_New_SortInDocH(AC_DocH_ID_)
@@ -472,7 +472,7 @@ Exit_Function:
                         ' This credit line carries the same Tot as the debit above, so the pair
                         ' balances. If this insert fails, the debit line is not removed by this
                         ' method.
-                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Reverse, -1, -1, -1, GN_Fix_Systems.Treasury, 0, Tot, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
+                        If Not AC_DocD_As.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Reverse, -1, -1, -1, Enums.GN_Fix_Systems.Treasury, 0, Tot, DocD_SortInDocH, Fix_AutoDoc, AC_DocD_FK_ID, RowNumber, AC_DocD_Desc, AC_DocD_RowGUID, True) Then GoTo Exit_Function
                     Case AC_AutoDoc.AutoDocMode.UPDATE
                 End Select
                 Result_ = True

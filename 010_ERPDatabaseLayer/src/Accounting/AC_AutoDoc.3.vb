@@ -139,9 +139,9 @@ Namespace Accounting
                     ' document and TypeTwo to a payment notice.
                     Select Case TR_Fix_RecPayTypeID
                         Case CInt(TR_Fix_RecPayTypes.TypeOne) 'رسید دریافت
-                            DocTypeNahveSodoor = AC_Fix_AutoDoc.TR_ReceiptDoc
+                            DocTypeNahveSodoor = Enums.AC_Fix_AutoDoc.TR_ReceiptDoc
                         Case CInt(TR_Fix_RecPayTypes.TypeTwo) 'اعلامیه پرداخت
-                            DocTypeNahveSodoor = AC_Fix_AutoDoc.TR_NoticePaymentDoc
+                            DocTypeNahveSodoor = Enums.AC_Fix_AutoDoc.TR_NoticePaymentDoc
                     End Select
 
                 End If
@@ -154,7 +154,7 @@ Namespace Accounting
                 ' Outside RecPay mode the type is always TR_RecChequeHDoc, and TR_RecPayH_ID_ is
                 ' not read at all.
                 If TR_RecPayH_Mode = False Then   '-----------------------------------agar az tarigh asnad eltializi pardakht anjam shode bashad
-                    DocTypeNahveSodoor = AC_Fix_AutoDoc.TR_RecChequeHDoc
+                    DocTypeNahveSodoor = Enums.AC_Fix_AutoDoc.TR_RecChequeHDoc
                 End If
 
                 Dim AC_UnitID_Selectedd As String = ""
@@ -387,7 +387,7 @@ Namespace Accounting
 
                 ' Collection lines always use TR_RecChequeDDoc and point back to
                 ' TR_ChequeRecD_ID_.
-                Dim DocType As AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecChequeDDoc
+                Dim DocType As Enums.AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecChequeDDoc
 
                 Dim AC_UnitID_Selectedd As String = ""
                 Dim DocTitle As String = ""

@@ -115,7 +115,7 @@ Namespace Accounting
                         SortInDocH = Obj8.Get_New_SortInDocH(AC_DocH_ID_)
                         SubID = SubID + 1
                         '-----------------------------------------------
-                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Bank, -1, -1, -1, GN_Fix_Systems.نرم_افزار, Tot, 0, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
+                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Bank, -1, -1, -1, Enums.GN_Fix_Systems.نرم_افزار, Tot, 0, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
                             ' If the first line fails, the credit line is never written. Whether
                             ' the debit line stays depends on the caller's transaction.
                             GoTo L1
@@ -125,7 +125,7 @@ Namespace Accounting
                         SortInDocH = Obj8.Get_New_SortInDocH(AC_DocH_ID_)
                         SubID = SubID + 1
                         '-----------------------------------------------
-                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_BNS, -1, -1, -1, GN_Fix_Systems.نرم_افزار, 0, Tot, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
+                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_BNS, -1, -1, -1, Enums.GN_Fix_Systems.نرم_افزار, 0, Tot, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
                             GoTo L1
                         End If
                         '-----------------------------------------------
@@ -427,7 +427,7 @@ L1:
                         SortInDocH = Obj9.Get_New_SortInDocH(AC_DocH_ID_)
                         SubID = SubID + 1
                         '-----------------------------------------------
-                        If Obj9.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Deb, AC_AccountFloat_ID_CheReOz, -1, -1, GN_Fix_Systems.نرم_افزار, Tot, 0, SortInDocH, Fix_AutoDoc, RowID, SubID, Desc, UID, True) = False Then
+                        If Obj9.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Deb, AC_AccountFloat_ID_CheReOz, -1, -1, Enums.GN_Fix_Systems.نرم_افزار, Tot, 0, SortInDocH, Fix_AutoDoc, RowID, SubID, Desc, UID, True) = False Then
                             GoTo L3
                         End If
                         '-----------------------------------------------
@@ -437,7 +437,7 @@ L1:
                         SortInDocH = Obj9.Get_New_SortInDocH(AC_DocH_ID_)
                         SubID = SubID + 1
                         '-----------------------------------------------
-                        If Obj9.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Cre, -1, -1, -1, GN_Fix_Systems.نرم_افزار, 0, Tot, SortInDocH, Fix_AutoDoc, RowID, SubID, Desc, UID, True) = False Then
+                        If Obj9.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Cre, -1, -1, -1, Enums.GN_Fix_Systems.نرم_افزار, 0, Tot, SortInDocH, Fix_AutoDoc, RowID, SubID, Desc, UID, True) = False Then
                             GoTo L3
                         End If
                         '-----------------------------------------------
@@ -604,7 +604,7 @@ L3:
                         SortInDocH = Obj8.Get_New_SortInDocH(AC_DocH_ID_)
                         SubID = SubID + 1
                         '-----------------------------------------------
-                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Deb, AC_AccountFloat_ID_CheReOz, -1, -1, GN_Fix_Systems.نرم_افزار, Tot, 0, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
+                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Deb, AC_AccountFloat_ID_CheReOz, -1, -1, Enums.GN_Fix_Systems.نرم_افزار, Tot, 0, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
                             GoTo L1
                         End If
                         '-----------------------------------------------
@@ -612,7 +612,7 @@ L3:
                         SortInDocH = Obj8.Get_New_SortInDocH(AC_DocH_ID_)
                         SubID = SubID + 1
                         '-----------------------------------------------
-                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Cre, -1, -1, -1, GN_Fix_Systems.نرم_افزار, 0, Tot, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
+                        If Obj8.Insert_(AC_DocH_ID_, AC_AccountTree_ID_Cre, -1, -1, -1, Enums.GN_Fix_Systems.نرم_افزار, 0, Tot, SortInDocH, Fix_AutoDoc, TR_ChequeRecD_ID_, SubID, Desc, UID, True) = False Then
                             GoTo L1
                         End If
                         '-----------------------------------------------

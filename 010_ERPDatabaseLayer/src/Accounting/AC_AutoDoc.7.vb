@@ -83,7 +83,7 @@ Partial Public Class AC_AutoDoc
                 _AC_AccountFloat_ID = CLng(GetNumericValue(_GN_Person_DataTable.Rows(0)("AC_AccountFloat_ID"), -1))
             End If
             '--------------------------------------------------AC_DocD--------------------------------------------------
-            Dim _AC_Fix_AutoDoc As AC_Fix_AutoDoc = Nothing
+            Dim _AC_Fix_AutoDoc As Enums.AC_Fix_AutoDoc = Nothing
             Dim _DocNo As Long = -1
             Dim _TR_Fix_RecPayType_ID As Integer = -1
             Dim _TR_Fix_RecPayHType_ID As Integer = -1
@@ -103,12 +103,12 @@ Partial Public Class AC_AutoDoc
                         '----------------------------------------
                         Dim _CashDescription As String = _
                         "رسید دریافت شماره " & _DocNo.ToString & " "
-                        _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_RecPayH_Daryafti
+                        _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecPayH_Daryafti
                     Case Fix_TR_RecPayType.Eelamiyeh_Pardakhti
                         '----------------------------------------
                         Dim _CashDescription As String = _
                         "اعلامیه پرداخت شماره " & _DocNo.ToString & " "
-                        _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_RecPayH_Pardakhti
+                        _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecPayH_Pardakhti
                 End Select
             End If
 
@@ -118,7 +118,7 @@ Partial Public Class AC_AutoDoc
             ' Outside document mode the auto-doc kind is fixed to the note-receipt value. In
             ' document mode this line is skipped and the kind chosen above stands.
             If TR_RecPayH_Mode = False Then
-                _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_SafteH_Daryafti_1
+                _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_SafteH_Daryafti_1
             End If
             Dim _Comment As String = ""
             Dim _Description As String = ""
@@ -153,7 +153,7 @@ Partial Public Class AC_AutoDoc
                     ' The guarantee-type line carries _Tot in the first amount position and no
                     ' float. The second insert puts the same _Tot in the second position against
                     ' the counterparty account and float, so the pair always balances.
-                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_1_ID, -1, -1, -1, GN_Fix_Systems.SanadeAnzebati, _Tot, 0, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
+                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_1_ID, -1, -1, -1, Enums.GN_Fix_Systems.SanadeAnzebati, _Tot, 0, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
                         Exit Function
                     End If
                     '--------------------------------------------------safte_hoviat_daryafti--------------------------------------------------
@@ -165,7 +165,7 @@ Partial Public Class AC_AutoDoc
                     _SortInDocD = _SortInDocD + 1
                     ' The same _AC_Fix_AutoDoc and _AutoDocRecordID go on both lines, so the pair
                     ' can be found together through either value.
-                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_2_ID, _AC_AccountFloat_ID, -1, -1, GN_Fix_Systems.SanadeAnzebati, 0, _Tot, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
+                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_2_ID, _AC_AccountFloat_ID, -1, -1, Enums.GN_Fix_Systems.SanadeAnzebati, 0, _Tot, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
                         Exit Function
                     End If
 
@@ -233,7 +233,7 @@ Partial Public Class AC_AutoDoc
                 _AC_AccountFloat_ID = CLng(GetNumericValue(_GN_Person_DataTable.Rows(0)("AC_AccountFloat_ID"), -1))
             End If
             '--------------------------------------------------AC_DocD--------------------------------------------------
-            Dim _AC_Fix_AutoDoc As AC_Fix_AutoDoc = Nothing
+            Dim _AC_Fix_AutoDoc As Enums.AC_Fix_AutoDoc = Nothing
             Dim _DocNo As Long = -1
             Dim _TR_Fix_RecPayType_ID As Integer = -1
             Dim _TR_Fix_RecPayHType_ID As Integer = -1
@@ -250,12 +250,12 @@ Partial Public Class AC_AutoDoc
                         '----------------------------------------
                         Dim _CashDescription As String = _
                         "رسید دریافت شماره " & _DocNo.ToString & " "
-                        _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_RecPayH_Daryafti
+                        _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecPayH_Daryafti
                     Case Fix_TR_RecPayType.Eelamiyeh_Pardakhti
                         '----------------------------------------
                         Dim _CashDescription As String = _
                         "اعلامیه پرداخت شماره " & _DocNo.ToString & " "
-                        _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_RecPayH_Pardakhti
+                        _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecPayH_Pardakhti
                 End Select
             End If
 
@@ -264,7 +264,7 @@ Partial Public Class AC_AutoDoc
             Dim _SortInDocD As Integer = 0
             ' Outside document mode the kind is fixed to the note-payment value.
             If TR_RecPayH_Mode = False Then
-                _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_SafteH_Pardakhti_1
+                _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_SafteH_Pardakhti_1
             End If
             Dim _Comment As String = ""
             Dim _Description As String = ""
@@ -289,7 +289,7 @@ Partial Public Class AC_AutoDoc
                     ' The sides are the reverse of TR_SafteH_1. The counterparty line, with its
                     ' float, takes _Tot in the first amount position, and the guarantee-type line
                     ' below takes it in the second.
-                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_2_ID, _AC_AccountFloat_ID, -1, -1, GN_Fix_Systems.SanadeAnzebati, _Tot, 0, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
+                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_2_ID, _AC_AccountFloat_ID, -1, -1, Enums.GN_Fix_Systems.SanadeAnzebati, _Tot, 0, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
                         Exit Function
                     End If
                     '--------------------------------------------------safte_type_pardakhti--------------------------------------------------
@@ -298,7 +298,7 @@ Partial Public Class AC_AutoDoc
                     _SortInDocD = _SortInDocD + 1
                     ' This second line closes the pair. Its amount must stay equal to the first
                     ' line's _Tot for the voucher to balance.
-                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_1_ID, -1, -1, -1, GN_Fix_Systems.SanadeAnzebati, 0, _Tot, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
+                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_1_ID, -1, -1, -1, Enums.GN_Fix_Systems.SanadeAnzebati, 0, _Tot, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
                         Exit Function
                     End If
 
@@ -382,7 +382,7 @@ Partial Public Class AC_AutoDoc
                 _AC_AccountFloat_ID = CLng(GetNumericValue(_GN_Person_DataTable.Rows(0)("AC_AccountFloat_ID"), -1))
             End If
             '--------------------------------------------------AC_DocD--------------------------------------------------
-            Dim _AC_Fix_AutoDoc As AC_Fix_AutoDoc = Nothing
+            Dim _AC_Fix_AutoDoc As Enums.AC_Fix_AutoDoc = Nothing
             Dim _DocNo As Long = -1
             Dim _TR_Fix_RecPayType_ID As Integer = -1
             Dim _TR_Fix_RecPayHType_ID As Integer = -1
@@ -399,12 +399,12 @@ Partial Public Class AC_AutoDoc
                         '----------------------------------------
                         Dim _CashDescription As String = _
                         "رسید دریافت شماره " & _DocNo.ToString & " "
-                        _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_RecPayH_Daryafti
+                        _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecPayH_Daryafti
                     Case Fix_TR_RecPayType.Eelamiyeh_Pardakhti
                         '----------------------------------------
                         Dim _CashDescription As String = _
                         "اعلامیه پرداخت شماره " & _DocNo.ToString & " "
-                        _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_RecPayH_Pardakhti
+                        _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_RecPayH_Pardakhti
                 End Select
             End If
 
@@ -413,7 +413,7 @@ Partial Public Class AC_AutoDoc
             Dim _SortInDocD As Integer = 0
             ' Outside document mode the kind is fixed to the note-return value.
             If TR_RecPayH_Mode = False Then
-                _AC_Fix_AutoDoc = AC_Fix_AutoDoc.TR_SafteD_Pas_Dadan_1
+                _AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.TR_SafteD_Pas_Dadan_1
             End If
             Dim _Comment As String = ""
             Dim _Description As String = ""
@@ -442,14 +442,14 @@ Partial Public Class AC_AutoDoc
                     ' counterparty line takes _Tot in the first amount position and the
                     ' guarantee-type line takes it in the second, so posting both cancels the
                     ' receipt lines.
-                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_2_ID, _AC_AccountFloat_ID, -1, -1, GN_Fix_Systems.SanadeAnzebati, _Tot, 0, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
+                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_2_ID, _AC_AccountFloat_ID, -1, -1, Enums.GN_Fix_Systems.SanadeAnzebati, _Tot, 0, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
                         Exit Function
                     End If
                     '--------------------------------------------------safte_type_pas_zadan--------------------------------------------------
                     _Comment = Get_UniqueIdentifier.ToString
                     _SortInDocH = _AC_DocD.Get_New_SortInDocH(AC_DocH_ID_)
                     _SortInDocD = _SortInDocD + 1
-                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_1_ID, -1, -1, -1, GN_Fix_Systems.SanadeAnzebati, 0, _Tot, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
+                    If _AC_DocD.Insert_(AC_DocH_ID_, _AC_AccountTree_1_ID, -1, -1, -1, Enums.GN_Fix_Systems.SanadeAnzebati, 0, _Tot, _SortInDocH, _AC_Fix_AutoDoc, _AutoDocRecordID, _SortInDocD, _Description, _Comment, True) = False Then
                         Exit Function
                     End If
 

@@ -87,7 +87,7 @@ Partial Public Class AC_AutoDoc
                 AC_AccountFloat_ID_ = GetNumericValue(AC_AccountFloat_DT.Rows(0).Item("AC_AccountFloat_ID"), -1)
             End If
 
-            Dim AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
             Dim RecPayH_DocNo_ As Long = -1
             Dim RecPayH_Type_ As Int32 = -1
             Dim RecPayH_PardakhtType_ As Int32 = -1
@@ -106,10 +106,10 @@ Partial Public Class AC_AutoDoc
                 Select Case RecPayH_Type_
                     Case 1
                         Dim rpDesc As String = "رسید دریافت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
                     Case 2
                         Dim rpDesc As String = "اعلامیه پرداخت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
                 End Select
             End If
 
@@ -119,7 +119,7 @@ Partial Public Class AC_AutoDoc
             ' This runs after the voucher block. Without a voucher, the operation's own auto-doc
             ' code is used, and in voucher mode the type chosen above is kept.
             If TR_RecPayH_Mode = False Then
-                AutoDoc_ = AC_Fix_AutoDoc.TR_SafteD_424
+                AutoDoc_ = Enums.AC_Fix_AutoDoc.TR_SafteD_424
             End If
 
             Dim RecordUniqueID As String = ""
@@ -158,7 +158,7 @@ Partial Public Class AC_AutoDoc
                                         -1, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         Tot, _
                                         0, _
                                         SortInDocH_, _
@@ -181,7 +181,7 @@ Partial Public Class AC_AutoDoc
                                         AC_AccountFloat_ID_, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         0, _
                                         Tot, _
                                         SortInDocH_, _
@@ -269,7 +269,7 @@ Partial Public Class AC_AutoDoc
                 AC_AccountFloat_ID_ = GetNumericValue(AC_AccountFloat_DT.Rows(0).Item("AC_AccountFloat_ID"), -1)
             End If
 
-            Dim AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
             Dim RecPayH_DocNo_ As Long = -1
             Dim RecPayH_Type_ As Int32 = -1
             Dim RecPayH_PardakhtType_ As Int32 = -1
@@ -287,10 +287,10 @@ Partial Public Class AC_AutoDoc
                 Select Case RecPayH_Type_
                     Case 1
                         Dim rpDesc As String = "رسید دریافت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
                     Case 2
                         Dim rpDesc As String = "اعلامیه پرداخت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
                 End Select
             End If
 
@@ -298,7 +298,7 @@ Partial Public Class AC_AutoDoc
             Dim SortInDocH_ As Long = 0
             Dim PRI_ As Integer = 0
             If TR_RecPayH_Mode = False Then
-                AutoDoc_ = AC_Fix_AutoDoc.TR_Cash_425
+                AutoDoc_ = Enums.AC_Fix_AutoDoc.TR_Cash_425
             End If
 
             Dim RecordUniqueID As String = ""
@@ -328,7 +328,7 @@ Partial Public Class AC_AutoDoc
                                         -1, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         Tot, _
                                         0, _
                                         SortInDocH_, _
@@ -351,7 +351,7 @@ Partial Public Class AC_AutoDoc
                                         AC_AccountFloat_ID_, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         0, _
                                         Tot, _
                                         SortInDocH_, _
@@ -431,7 +431,7 @@ Partial Public Class AC_AutoDoc
                 AC_AccountFloat_ID_ = GetNumericValue(AC_AccountFloat_DT.Rows(0).Item("AC_AccountFloat_ID"), -1)
             End If
 
-            Dim AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
             Dim RecPayH_DocNo_ As Long = -1
             Dim RecPayH_Type_ As Int32 = -1
             Dim RecPayH_PardakhtType_ As Int32 = -1
@@ -447,10 +447,10 @@ Partial Public Class AC_AutoDoc
                 Select Case RecPayH_Type_
                     Case 1
                         Dim rpDesc As String = "رسید دریافت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
                     Case 2
                         Dim rpDesc As String = "اعلامیه پرداخت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
                 End Select
             End If
 
@@ -459,7 +459,7 @@ Partial Public Class AC_AutoDoc
             Dim PRI_ As Integer = 0
             ' Outside voucher mode, TR_Cash_426 is used.
             If TR_RecPayH_Mode = False Then
-                AutoDoc_ = AC_Fix_AutoDoc.TR_Cash_426
+                AutoDoc_ = Enums.AC_Fix_AutoDoc.TR_Cash_426
             End If
 
             Dim RecordUniqueID As String = ""
@@ -489,7 +489,7 @@ Partial Public Class AC_AutoDoc
                                         AC_AccountFloat_ID_, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         Tot, _
                                         0, _
                                         SortInDocH_, _
@@ -511,7 +511,7 @@ Partial Public Class AC_AutoDoc
                                         -1, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         0, _
                                         Tot, _
                                         SortInDocH_, _
@@ -589,7 +589,7 @@ Partial Public Class AC_AutoDoc
                 Exit Try
             End If
 
-            Dim AutoDoc_ As AC_Fix_AutoDoc = Nothing
+            Dim AutoDoc_ As Enums.AC_Fix_AutoDoc = Nothing
             Dim RecPayH_DocNo_ As Long = -1
             Dim RecPayH_Type_ As Int32 = -1
             Dim RecPayH_PardakhtType_ As Int32 = -1
@@ -605,10 +605,10 @@ Partial Public Class AC_AutoDoc
                 Select Case RecPayH_Type_
                     Case 1
                         Dim rpDesc As String = "رسید دریافت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._22_31__رسید_واریز_نقدی_به_بانک
                     Case 2
                         Dim rpDesc As String = "اعلامیه پرداخت شماره " & RecPayH_DocNo_.ToString & " "
-                        AutoDoc_ = AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
+                        AutoDoc_ = Enums.AC_Fix_AutoDoc._21_30__اعلامیه_واریز_نقدی_به_بانک
                 End Select
             End If
 
@@ -617,7 +617,7 @@ Partial Public Class AC_AutoDoc
             Dim PRI_ As Integer = 0
             If TR_RecPayH_Mode = False Then
                 ' Outside voucher mode, TR_BankTransaction_427 is used.
-                AutoDoc_ = AC_Fix_AutoDoc.TR_BankTransaction_427
+                AutoDoc_ = Enums.AC_Fix_AutoDoc.TR_BankTransaction_427
             End If
 
             Dim RecordUniqueID As String = ""
@@ -647,7 +647,7 @@ Partial Public Class AC_AutoDoc
                                         -1, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         Tot, _
                                         0, _
                                         SortInDocH_, _
@@ -669,7 +669,7 @@ Partial Public Class AC_AutoDoc
                                         -1, _
                                         -1, _
                                         -1, _
-                                        GN_Fix_Systems.Financial_Documents, _
+                                        Enums.GN_Fix_Systems.Financial_Documents, _
                                         0, _
                                         Tot, _
                                         SortInDocH_, _

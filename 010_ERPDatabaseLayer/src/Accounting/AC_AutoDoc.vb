@@ -63,7 +63,7 @@ Namespace Accounting
          ''' <summary>
         ''' درج آرتیکل های اسناد خودکار در سند
         ''' </summary>
-        Private Function AC_DocDForAutoDoc_1(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal AC_DocH_ID_ As Long) As Boolean
+        Private Function AC_DocDForAutoDoc_1(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal AC_DocH_ID_ As Long) As Boolean
         ' Copies every article row returned for this auto document type and id into the document
         ' header as a line, in table order. An empty table inserts nothing and returns True. The
         ' first failed insert stops the loop and returns False, leaving the earlier lines in the
@@ -292,7 +292,7 @@ Namespace Accounting
                     ' type 2 the receiver float replaces it below.
                     AC_AccountFloat_ID_ = GetNumericValue(DT_GN_Person.Rows(0).Item("AC_AccountFloat_ID"), -1)
                 End If
-                Dim AutoDoc_Recognition_ As AC_Fix_AutoDoc = Nothing
+                Dim AutoDoc_Recognition_ As Enums.AC_Fix_AutoDoc = Nothing
                 Dim TR_RecPayH_ID_new As Long = -1
                 Dim TR_Fix_RecPayType_ID_ As Integer = -1
                 Dim TR_Fix_ChequePayHType_ID_ As Integer = -1
@@ -321,11 +321,11 @@ Namespace Accounting
 
                         Case 1
                             AutoDoc_TextRow = "رسید دریافت شماره " + TR_RecPayH_ID_new.ToString + " "
-                            AutoDoc_Recognition_ = AC_Fix_AutoDoc.DaryafteRasid
+                            AutoDoc_Recognition_ = Enums.AC_Fix_AutoDoc.DaryafteRasid
 
                         Case 2
                             AutoDoc_TextRow = "اعلامیه پرداخت شماره " + TR_RecPayH_ID_new.ToString + " "
-                            AutoDoc_Recognition_ = AC_Fix_AutoDoc.PardakhteRasid
+                            AutoDoc_Recognition_ = Enums.AC_Fix_AutoDoc.PardakhteRasid
 
                     End Select
 
@@ -340,7 +340,7 @@ Namespace Accounting
 
                     ' Outside receipt mode the lines are tagged PardakhteCheck, with the cheque
                     ' row id set below.
-                    AutoDoc_Recognition_ = AC_Fix_AutoDoc.PardakhteCheck
+                    AutoDoc_Recognition_ = Enums.AC_Fix_AutoDoc.PardakhteCheck
 
                 End If
                 '---------------------------------------------
@@ -423,7 +423,7 @@ Namespace Accounting
                                                AC_AccountFloat_ID_, _
                                                 -1, _
                                                 -1, _
-                                               GN_Fix_Systems.Treasury, _
+                                               Enums.GN_Fix_Systems.Treasury, _
                                                Tot_, 0, SortInDocH_, AutoDoc_Recognition_, _
                                                RecognitionID_, Row_, RowDesc_, UniqueID_, _
                                                True) = False Then
@@ -442,7 +442,7 @@ Namespace Accounting
                                                -1, _
                                                 -1, _
                                                 -1, _
-                                               GN_Fix_Systems.Treasury, _
+                                               Enums.GN_Fix_Systems.Treasury, _
                                                0, Tot_, SortInDocH_, AutoDoc_Recognition_, _
                                                                    RecognitionID_, Row_, RowDesc_, UniqueID_, _
                                                True) = False Then
@@ -614,7 +614,7 @@ Namespace Accounting
                 Dim Row_ As Integer = 0
                 ' Every line of this entry is tagged PasKardanCheck with the cheque row id,
                 ' including the guaranty lines, which pass the enum value directly.
-                Dim AutoDoc_Recognition_ As AC_Fix_AutoDoc = AC_Fix_AutoDoc.PasKardanCheck
+                Dim AutoDoc_Recognition_ As Enums.AC_Fix_AutoDoc = Enums.AC_Fix_AutoDoc.PasKardanCheck
                 '------------------------------------------------------
                 Dim UniqueID_ As String = ""
                 Dim RowDesc_ As String = ""
@@ -667,8 +667,8 @@ Namespace Accounting
                                                    -1, _
                                                     -1, _
                                                     -1, _
-                                                   GN_Fix_Systems.Treasury, _
-                                                   Tot_, 0, SortInDocH_, AC_Fix_AutoDoc.PasKardanCheck, _
+                                                   Enums.GN_Fix_Systems.Treasury, _
+                                                   Tot_, 0, SortInDocH_, Enums.AC_Fix_AutoDoc.PasKardanCheck, _
                                                    TR_ChequePayD_ID_, Row_, RowDesc_, UniqueID_, _
                                                    True) = False Then
                                 ' Returning here keeps the earlier lines of this entry in the
@@ -685,8 +685,8 @@ Namespace Accounting
                                                    AC_AccountFloat_ID_, _
                                                     -1, _
                                                     -1, _
-                                                   GN_Fix_Systems.Treasury, _
-                                                   0, Tot_, SortInDocH_, AC_Fix_AutoDoc.PasKardanCheck, _
+                                                   Enums.GN_Fix_Systems.Treasury, _
+                                                   0, Tot_, SortInDocH_, Enums.AC_Fix_AutoDoc.PasKardanCheck, _
                                                 TR_ChequePayD_ID_, Row_, RowDesc_, UniqueID_, _
                                                    True) = False Then
                                 Exit Function
@@ -701,8 +701,8 @@ Namespace Accounting
                                                    AC_AccountFloat_ID_, _
                                                     -1, _
                                                     -1, _
-                                                   GN_Fix_Systems.Treasury, _
-                                                   Tot_, 0, SortInDocH_, AC_Fix_AutoDoc.PasKardanCheck, _
+                                                   Enums.GN_Fix_Systems.Treasury, _
+                                                   Tot_, 0, SortInDocH_, Enums.AC_Fix_AutoDoc.PasKardanCheck, _
                                                   TR_ChequePayD_ID_, Row_, RowDesc_, UniqueID_, _
                                                    True) = False Then
                                 Exit Function
@@ -716,8 +716,8 @@ Namespace Accounting
                                                    -1, _
                                                     -1, _
                                                     -1, _
-                                                   GN_Fix_Systems.Treasury, _
-                                                      0, Tot_, SortInDocH_, AC_Fix_AutoDoc.PasKardanCheck, _
+                                                   Enums.GN_Fix_Systems.Treasury, _
+                                                      0, Tot_, SortInDocH_, Enums.AC_Fix_AutoDoc.PasKardanCheck, _
                                                    TR_ChequePayD_ID_, Row_, RowDesc_, UniqueID_, _
                                                    True) = False Then
                                 Exit Function
@@ -737,7 +737,7 @@ Namespace Accounting
                                                -1, _
                                                 -1, _
                                                 -1, _
-                                               GN_Fix_Systems.Treasury, _
+                                               Enums.GN_Fix_Systems.Treasury, _
                                                Tot_, 0, SortInDocH_, AutoDoc_Recognition_, _
                                                TR_ChequePayD_ID_, Row_, RowDesc_, UniqueID_, _
                                                True) = False Then
@@ -753,7 +753,7 @@ Namespace Accounting
                                                -1, _
                                                 -1, _
                                                 -1, _
-                                               GN_Fix_Systems.Treasury, _
+                                               Enums.GN_Fix_Systems.Treasury, _
                                                   0, Tot_, SortInDocH_, AutoDoc_Recognition_, _
                                                TR_ChequePayD_ID_, Row_, RowDesc_, UniqueID_, _
                                                True) = False Then

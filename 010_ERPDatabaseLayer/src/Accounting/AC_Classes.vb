@@ -45,11 +45,11 @@ Namespace Accounting
                 Select Case AC_AutoDocCreateinMode
                     ' One header per system and date, shared by every transaction of that system
                     ' on that date.
-                    Case ERP_Common.Enums.Accounting.AC_AutoDocCreateinMode.Automatic
+                    Case ERP_Common.Enums.AC_AutoDocCreateinMode.Automatic
                         Ac_DocH_ID = Get_Ac_DocH_ID_IN_AutomaticMode(FDate_, GN_Fix_Systems_ID_)
 
                     ' One header per source transaction.
-                    Case ERP_Common.Enums.Accounting.AC_AutoDocCreateinMode.Manual
+                    Case ERP_Common.Enums.AC_AutoDocCreateinMode.Manual
                         ' First finds the header through lines already posted for this kind and
                         ' row. The second lookup matches the header's own kind and row fields, so
                         ' it still works when the header has no lines.
@@ -88,186 +88,186 @@ Namespace Accounting
                     Case ERP_Common.Enums.AC_Fix_AutoDoc.ChequePayRec
                         If Not TR_ChequePayD_0(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "چک پرداختی"
-                    Case AC_Fix_AutoDoc.ChequePayD
+                    Case Enums.AC_Fix_AutoDoc.ChequePayD
                         If Not TR_ChequePayD_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "پاس کردن چک پرداختی"
-                    Case AC_Fix_AutoDoc.ChequePayReturnD
+                    Case Enums.AC_Fix_AutoDoc.ChequePayReturnD
                         If Not TR_ChequePayD_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "استرداد چک پرداختی"
-                    Case AC_Fix_AutoDoc.ChequePayTransfer
+                    Case Enums.AC_Fix_AutoDoc.ChequePayTransfer
                         If Not TR_ChequePayD_3(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "واگذاری چک پرداختی"
-                    Case AC_Fix_AutoDoc.ChequeRecH
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecH
                         If Not TR_ChequeRecH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "ثبت چک دریافتی"
-                    Case AC_Fix_AutoDoc.ChequeRecD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecD
                         If Not TR_ChequeRecD_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "وصول کردن چک دریافتی"
-                    Case AC_Fix_AutoDoc.ChequeRecAcceptD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecAcceptD
                         If Not TR_ChequeRecD_3(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "واگذار کردن چک دریافتی"
-                    Case AC_Fix_AutoDoc.ChequeRecTransfarD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecTransfarD
                         If Not TR_ChequeRecD_4(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "به حساب خواباندن چک دریافتی"
-                    Case AC_Fix_AutoDoc.ChequeRecReturnD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecReturnD
                         If Not TR_ChequeRecD_5(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "استرداد چک دریافتی واگذار شده"
-                    Case AC_Fix_AutoDoc.ChequeRecRetD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecRetD
                         If Not TR_ChequeRecD_6(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "برگشت زدن چک دریافتی به حساب خوابانده شده"
-                    Case AC_Fix_AutoDoc.ChequeRecCollectD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecCollectD
                         If Not TR_ChequeRecD_7(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "وصول کردن چک دریافتی به حساب خوابانده شده"
-                    Case AC_Fix_AutoDoc.ChequeRecRerD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecRerD
                         If Not TR_ChequeRecD_8(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "عودت دادن چک دریافتی"
-                    Case AC_Fix_AutoDoc.ChequeRecDamageD
+                    Case Enums.AC_Fix_AutoDoc.ChequeRecDamageD
                         If Not TR_ChequeRecD_9(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "سوخت شده چک دریافتی"
-                    Case AC_Fix_AutoDoc.SafteH
+                    Case Enums.AC_Fix_AutoDoc.SafteH
                         If Not TR_SafteH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "دریافت سفته"
-                    Case AC_Fix_AutoDoc.SafteD
+                    Case Enums.AC_Fix_AutoDoc.SafteD
                         If Not TR_SafteH_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "پرداخت سفته"
-                    Case AC_Fix_AutoDoc.SafteRerD
+                    Case Enums.AC_Fix_AutoDoc.SafteRerD
                         If Not TR_SafteD_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "عودت دادن سفته دریافتی"
-                    Case AC_Fix_AutoDoc.SafteReturnD
+                    Case Enums.AC_Fix_AutoDoc.SafteReturnD
                         If Not TR_SafteD_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "استرداد سفته پرداختی"
-                    Case AC_Fix_AutoDoc.CashDRec
+                    Case Enums.AC_Fix_AutoDoc.CashDRec
                         If Not TR_Cash_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "دریافت وجه نقد"
-                    Case AC_Fix_AutoDoc.CashDPay
+                    Case Enums.AC_Fix_AutoDoc.CashDPay
                         If Not TR_Cash_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "پرداخت وجه نقد"
-                    Case AC_Fix_AutoDoc.BankTransactionD
+                    Case Enums.AC_Fix_AutoDoc.BankTransactionD
                         If Not TR_BankTransaction_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "واریز به حساب بانکی از صندوق"
-                    Case AC_Fix_AutoDoc.BankTransactionReturnD
+                    Case Enums.AC_Fix_AutoDoc.BankTransactionReturnD
                         If Not TR_BankTransaction_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "برداشت از حساب بانکی به صندوق"
-                    Case AC_Fix_AutoDoc.BankToBankH_1
+                    Case Enums.AC_Fix_AutoDoc.BankToBankH_1
                         If Not TR_BankToBank_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "انتقال وجه بین حسابهای بانکی"
-                    Case AC_Fix_AutoDoc.CofferToCofferH_1
+                    Case Enums.AC_Fix_AutoDoc.CofferToCofferH_1
                         If Not TR_CofferToCoffer_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT, False, -1) Then Exit Function
                         RowDesc = "انتقال وجه بین صندوق ها"
-                    Case AC_Fix_AutoDoc.DraftD
+                    Case Enums.AC_Fix_AutoDoc.DraftD
                         If Not TR_Draft_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "حواله های واریزی به بانک"
-                    Case AC_Fix_AutoDoc.BankTransactionD_1
+                    Case Enums.AC_Fix_AutoDoc.BankTransactionD_1
                         If Not TR_BankTransaction_2_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز به بانک"
-                    Case AC_Fix_AutoDoc.BankTransactionD_2
+                    Case Enums.AC_Fix_AutoDoc.BankTransactionD_2
                         If Not TR_BankTransaction_2_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "برداشت از بانک"
-                    Case AC_Fix_AutoDoc.DebtorInform
+                    Case Enums.AC_Fix_AutoDoc.DebtorInform
                         ' DebtorInform and RecPayH_1 post through the same routine; only the
                         ' description differs.
                         If Not TR_RecPayH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "اعلامیه بدهکار"
-                    Case AC_Fix_AutoDoc.RecPayH_1
+                    Case Enums.AC_Fix_AutoDoc.RecPayH_1
                         If Not TR_RecPayH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "رسید دریافت"
-                    Case AC_Fix_AutoDoc.PurchaseInvoiceH
+                    Case Enums.AC_Fix_AutoDoc.PurchaseInvoiceH
                         If Not PR_InvoiceH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "فاکتور خرید"
-                    Case AC_Fix_AutoDoc.PurchaseInvoiceReturnH
+                    Case Enums.AC_Fix_AutoDoc.PurchaseInvoiceReturnH
                         If Not PR_InvoiceReturnH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "فاکتور برگشت از خرید"
-                    Case AC_Fix_AutoDoc.SaleInvoiceH
+                    Case Enums.AC_Fix_AutoDoc.SaleInvoiceH
                         If Not SL_InvoiceH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "فاکتور فروش"
-                    Case AC_Fix_AutoDoc.SaleInvoiceReturnH
+                    Case Enums.AC_Fix_AutoDoc.SaleInvoiceReturnH
                         If Not SL_InvoiceReturnH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "فاکتور برگشت از فروش"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Cash
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Cash
                         If Not BN_AccountTransaction_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز نقدی به حساب بانکی"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_POS
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_POS
                         If Not BN_AccountTransaction_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز از طریق پوز به حساب بانکی"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Draft
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Draft
                         If Not BN_AccountTransaction_3(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز از طریق حواله به حساب بانکی"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Draft_Cash
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Draft_Cash
                         If Not BN_AccountTransaction_4(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "برداشت نقدی از حساب بانکی"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Draft_Cheque
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Draft_Cheque
                         If Not BN_AccountTransaction_5(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "برداشت از حساب بانکی، پرداخت چک"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Draft_Transfer
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Draft_Transfer
                         If Not BN_AccountTransaction_11(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "برداشت از حساب بانکی، انتقال از حساب به حساب"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Bank_To_Account_Operation_Fee
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Bank_To_Account_Operation_Fee
                         If Not BN_AccountTransaction_12(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "دریافت کارمزد عملیات بانکی، برداشت از حساب"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Cheque
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Cheque
                         If Not BN_AccountTransaction_6(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز به حساب بانکی، دریافت چک"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_PayDraft
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_PayDraft
                         If Not BN_AccountTransaction_7(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "ثبت نهایی حواله های پرداختی"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Loan
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Loan
                         If Not BN_AccountTransaction_8(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز مبلغ وام به حساب بانکی"
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Deposit_Profit
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Deposit_Profit
                         If Not BN_AccountTransaction_9(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "واریز سود سپرده به حساب بانکی"
 
-                    Case AC_Fix_AutoDoc.BN_AccountTransaction_Monthly_SMS_Fee
+                    Case Enums.AC_Fix_AutoDoc.BN_AccountTransaction_Monthly_SMS_Fee
                         If Not BN_AccountTransaction_10(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "برداشت از حساب بانکی بابت آبونمان دورۀ پیامک"
 
-                    Case AC_Fix_AutoDoc.BN_LoanPayment_Cash
+                    Case Enums.AC_Fix_AutoDoc.BN_LoanPayment_Cash
                         If Not BN_LoanPayment_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "دریافت قسط نقدی"
-                    Case AC_Fix_AutoDoc.BN_LoanPayment_POS
+                    Case Enums.AC_Fix_AutoDoc.BN_LoanPayment_POS
                         If Not BN_LoanPayment_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "دریافت قسط پوز بانکی"
-                    Case AC_Fix_AutoDoc.BN_LoanPayment_Draft
+                    Case Enums.AC_Fix_AutoDoc.BN_LoanPayment_Draft
                         If Not BN_LoanPayment_3(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "دریافت قسط حواله بانکی"
-                    Case AC_Fix_AutoDoc.BN_LoanPayment_Cheque
+                    Case Enums.AC_Fix_AutoDoc.BN_LoanPayment_Cheque
                         If Not BN_LoanPayment_4(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "دریافت قسط، دریافت چک"
-                    Case AC_Fix_AutoDoc.BN_LoanPayment_Transfer
+                    Case Enums.AC_Fix_AutoDoc.BN_LoanPayment_Transfer
                         If Not BN_LoanPayment_5(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "دریافت قسط، برداشت از حساب"
-                    Case AC_Fix_AutoDoc.AssetOperation_1
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_1
                         If Not FA_AssetOperation_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "ثبت اولیۀ دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_2
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_2
                         If Not FA_AssetOperation_2(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "تعمیر اساسی دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_3
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_3
                         If Not FA_AssetOperation_3(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "افزایش قیمت دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_4
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_4
                         If Not FA_AssetOperation_4(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "کاهش قیمت دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_5
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_5
                         If Not FA_AssetOperation_5(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "کنار گذاری دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_6
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_6
                         If Not FA_AssetOperation_6(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "فروش دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_7
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_7
                         If Not FA_AssetOperation_7(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "اهداء دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_8
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_8
                         If Not FA_AssetOperation_8(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "اسقاط دارایی"
-                    Case AC_Fix_AutoDoc.AssetOperation_9
+                    Case Enums.AC_Fix_AutoDoc.AssetOperation_9
                         If Not FA_AssetOperation_9(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "محاسبه استهلاک دارایی"
 
-                    Case AC_Fix_AutoDoc.WarehouseInputDoc
+                    Case Enums.AC_Fix_AutoDoc.WarehouseInputDoc
                         If Not WH_InputDocH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "رسید انبار"
-                    Case AC_Fix_AutoDoc.WarehouseOutputDoc
+                    Case Enums.AC_Fix_AutoDoc.WarehouseOutputDoc
                         If Not WH_OutputDocH_1(RowID_, Ac_DocH_ID, AutoDocMode.INSERT) Then Exit Function
                         RowDesc = "حواله انبار"
 
@@ -276,7 +276,7 @@ Namespace Accounting
                 ' In automatic mode the header is shared by many transactions, so no single
                 ' transaction's text is written to it and it keeps the empty description it was
                 ' created with.
-                If AC_AutoDocCreateinMode = ERP_Common.Enums.Accounting.AC_AutoDocCreateinMode.Manual Then
+                If AC_AutoDocCreateinMode = ERP_Common.Enums.AC_AutoDocCreateinMode.Manual Then
                     If Not AC_DocH_.Update_RowDesc(Ac_DocH_ID, RowDesc) Then Exit Function
                 End If
 

@@ -447,7 +447,7 @@ Public Class AC_DocD
             cm.Dispose()
         End Try
     End Function
-    Public Function Delete_2(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, Optional ByVal DisableValidation_ As Boolean = False) As Boolean
+    Public Function Delete_2(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, Optional ByVal DisableValidation_ As Boolean = False) As Boolean
         Delete_2 = False
         Dim cm As New SqlClient.SqlCommand
         Try
@@ -515,7 +515,7 @@ Public Class AC_DocD
             cm.Dispose()
         End Try
     End Function
-    Public Function Delete_3(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long) As Boolean
+    Public Function Delete_3(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long) As Boolean
         Delete_3 = False
         Dim cm As New SqlClient.SqlCommand
         Try
@@ -610,7 +610,7 @@ Public Class AC_DocD
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
     End Function
-    Public Function Get_AC_DocH_ID(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long) As Long
+    Public Function Get_AC_DocH_ID(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long) As Long
         Get_AC_DocH_ID = 1
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim CM As New SqlClient.SqlCommand
@@ -666,7 +666,7 @@ Public Class AC_DocD
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
     End Function
-    Public Function Get_RowID(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal AutoDoc_Recognition_ As Long) As Long
+    Public Function Get_RowID(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal AutoDoc_Recognition_ As Long) As Long
         Get_RowID = 1
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim CM As New SqlClient.SqlCommand
@@ -698,7 +698,7 @@ Public Class AC_DocD
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
     End Function
-    Public Function Select_AutoDoc_Articles(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal Where_ As String) As DataTable
+    Public Function Select_AutoDoc_Articles(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal Where_ As String) As DataTable
         Dim DS As New DataSet
         Dim DA As New SqlClient.SqlDataAdapter
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
@@ -769,7 +769,7 @@ Public Class AC_DocD
 
         Return DS.Tables(0)
     End Function
-    Public Function Select_AutoDoc_Articles_Grouped(ByVal AC_Fix_AutoDoc_ID_ As AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal Where_ As String) As DataTable
+    Public Function Select_AutoDoc_Articles_Grouped(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal Where_ As String) As DataTable
         Dim DS As New DataSet
         Dim DA As New SqlClient.SqlDataAdapter
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)

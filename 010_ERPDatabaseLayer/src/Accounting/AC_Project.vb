@@ -79,7 +79,7 @@ Public Class AC_Project
             Dim _RowCodeSort As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
             Dim _InsertedBy As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim _FDateInsert As String = FarsiDate.strFarsiDate
-            Dim _FTimeInsert As String = Common.MyFormatTime()
+            Dim _FTimeInsert As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim _UniqueIdentifierValue As String = UniqueIdentifierValue_
 
             Dim ColumnNames(9) As Object
@@ -147,7 +147,7 @@ Public Class AC_Project
             Dim _RowCodeSort As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
             Dim _UpdatedBy As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim _FDateUpdate As String = FarsiDate.strFarsiDate
-            Dim _FTimeUpdate As String = Common.MyFormatTime()
+            Dim _FTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim _UpdateServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
             Dim _RowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

@@ -16,10 +16,10 @@ Namespace Accounting
                             , IsShowAllAC_FinancialYear_ As Boolean _
                             , ByVal SearchDocs_ As SearchDocs _
                             , Where_ As String) _
-                            As General.SelectOutPuts
+                            As ERP_Common.General.SelectOutPuts
 
 
-            Dim OutPut_ As New General.SelectOutPuts
+            Dim OutPut_ As New ERP_Common.General.SelectOutPuts
             Dim dt As New DataTable
             Dim Adp As New SqlDataAdapter
             Dim Cn As New SqlConnection(CnString)

@@ -13,10 +13,10 @@ Partial Public Class AC_Reports
 
     Public Function Rozname_1(FDate_1_ As String,
         FDate_2_ As String, DocNo_1_ As Long, DocNo_2_ As Long,
-        SearchDocs_ As SearchDocs, Where_ As String, SortFileds_ As String) As General.SelectOutPuts
+        SearchDocs_ As SearchDocs, Where_ As String, SortFileds_ As String) As ERP_Common.General.SelectOutPuts
         'مشترک
 
-        Dim _Ans As New General.SelectOutPuts
+        Dim _Ans As New ERP_Common.General.SelectOutPuts
 
         Dim DT_ As New DataTable
         Dim DA_ As New SqlDataAdapter

@@ -102,10 +102,10 @@ Namespace Accounting
    , ByVal Where_ As String _
    , ByVal SortFileds_ As String _
    ) _
-   As General.SelectOutPuts
+   As ERP_Common.General.SelectOutPuts
 
 
-    Dim out As New General.SelectOutPuts
+    Dim out As New ERP_Common.General.SelectOutPuts
     Dim dt As New DataTable
     Dim da As New SqlClient.SqlDataAdapter
     Dim cn As New SqlClient.SqlConnection(PublicVariables.CnString)

@@ -3,7 +3,7 @@ Option Explicit On
 
 
 Imports System.Data.SqlClient
-Imports AmirLibrary
+Imports WelmeviaLibrary
 Imports ERP_Common
 Imports ERP_Common.Enums
 

@@ -88,7 +88,7 @@ Namespace Archive
                 Dim CompanyID_ As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
                 Dim UserID_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 cmd = Build_Insert_Command(TableName_ _
          , New Object() {GN_Company_ID _
@@ -150,7 +150,7 @@ Namespace Archive
 
                 Dim UserID_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -138,7 +138,7 @@ Public Class BN_Account
             Dim _GN_Company_ID As Int32 = PublicVariables.CurrentCompanyInfo_.RowID
             Dim _InsertedBy As Int32 = PublicVariables.CurrentUserInfo_.RowID
             Dim _FDateInsert As String = FarsiDate.strFarsiDate
-            Dim _FTimeInsert As String = Common.Common.MyFormatTime
+            Dim _FTimeInsert As String = WelmeviaLibrary.Common.Common.MyFormatTime
 
             Dim FildsName_ As Object() = {GN_Company_ID, BN_Fix_AccountType1_ID, BN_Fix_AccountType2_ID, BN_Fix_AccountPaymentType_ID _
             , BN_Fix_LegalAccountType_ID, BN_LegalAccountType_ID, BN_Customer_ID, AccountNo, FDateOpen, BankMellatID, PaymentTypeInfo _
@@ -220,7 +220,7 @@ Public Class BN_Account
 
             Dim _UpdatedBy As Int32 = PublicVariables.CurrentUserInfo_.RowID
             Dim _FDateUpdate As String = FarsiDate.strFarsiDate
-            Dim _FTimeUpdate As String = Common.Common.MyFormatTime
+            Dim _FTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim _UpdateServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
             Dim _RowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

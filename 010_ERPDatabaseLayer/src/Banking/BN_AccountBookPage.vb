@@ -78,7 +78,7 @@ Public Class BN_AccountBookPage
             Dim CompanyID_ As Integer = CType(PublicVariables.CurrentCompanyInfo_.RowID, Integer)
             Dim InsertedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
 
             Dim ParamName_(7) As Object
             ParamName_(0) = GN_Company_ID
@@ -135,7 +135,7 @@ Public Class BN_AccountBookPage
         Try
             Dim UpdatedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -202,7 +202,7 @@ Public Class BN_AccountBookPage
         Try
             Dim UpdatedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -260,7 +260,7 @@ Public Class BN_AccountBookPage
         Try
             Dim UpdatedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -318,7 +318,7 @@ Public Class BN_AccountBookPage
         Try
             Dim UpdatedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -377,7 +377,7 @@ Public Class BN_AccountBookPage
         Try
             Dim UpdatedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -438,7 +438,7 @@ Public Class BN_AccountBookPage
         Try
             Dim UpdatedBy_ As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -57,7 +57,7 @@ Public Class BN_AccountOwner
          Dim CurrentCompany As Int32 = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
          Dim CurrentUserID As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
          Dim StrFarsiDate_ As String = FarsiDate.strFarsiDate
-         Dim MyFormatTime_ As String = Common.Common.MyFormatTime()
+         Dim MyFormatTime_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
          Dim Fields() As Object = {GN_Company_ID, BN_Account_ID, BN_Customer_ID, LegalPost, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
          Dim Values() As Object = {CurrentCompany, BN_Account_ID_, BN_Customer_ID_, LegalPost_, RowDesc_, CurrentUserID, StrFarsiDate_, MyFormatTime_, UniqueIdentifierValue_}
 
@@ -92,7 +92,7 @@ Public Class BN_AccountOwner
       Try
          Dim CurrentUserID As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
          Dim StrFarsiDate_ As String = FarsiDate.strFarsiDate
-         Dim MyFormatTime_ As String = Common.Common.MyFormatTime()
+         Dim MyFormatTime_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
          Dim ServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
          Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

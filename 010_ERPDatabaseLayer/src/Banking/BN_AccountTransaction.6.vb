@@ -276,7 +276,7 @@ Namespace Banking
                     .Parameters.AddWithValue("@BN_Loan_ID", BN_Loan_ID_)
                     ' AddWithValue infers the parameter type from the enum's underlying integer
                     ' type, not from the enum itself.
-                    .Parameters.AddWithValue("@BN_Fix_AccountTransactionType_ID", BN_Fix_AccountTransactionType.BN_Loan_Loan)
+                    .Parameters.AddWithValue("@BN_Fix_AccountTransactionType_ID", Enums.BN_Fix_AccountTransactionType.BN_Loan_Loan)
                 End With
                 RetVal = CLng(Validating.GetNumericValue(cmd.ExecuteScalar(), -1))
             Catch ex As SqlException

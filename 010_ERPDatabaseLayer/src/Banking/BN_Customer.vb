@@ -67,7 +67,7 @@ Public Class BN_Customer
             Dim GN_Company_ID_v As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
             Dim InsertedBy_v As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateInsert_v As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_v As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_v As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim RowDesc_v As String = ""
             Dim ColNames_v() As Object = {GN_Company_ID, GN_Person_ID, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
             Dim Values_v() As Object = {GN_Company_ID_v, GN_Person_ID_, RowDesc_v, UniqueIdentifierValue_, InsertedBy_v, FDateInsert_v, FTimeInsert_v}
@@ -99,7 +99,7 @@ Public Class BN_Customer
         Try
             Dim UpdatedBy_v As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateUpdate_v As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_v As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_v As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_v As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_v As String = "<<Sql_Keyword>> (" & RowUpdateVersion & " + 1) "
             Dim ColNames_v() As Object = {UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}

@@ -66,7 +66,7 @@ Public Class BN_CustomersRelations
 			GN_Company_ID_Value = CurrentCompanyInfo_.RowID
 			Dim Me_InsertedBy_Value As Int32 = CurrentUserInfo_.RowID
 			Dim FDateInsertValue As String = FarsiDate.strFarsiDate
-			Dim FTimeInsertValue As String = Common.Common.MyFormatTime()
+			Dim FTimeInsertValue As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 			Dim Columns_() As Object = {GN_Company_ID, BN_Customer_ID_1, BN_Customer_ID_2, RelationToCustomer1, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
 			Dim Values_() As Object = {GN_Company_ID_Value, BN_Customer_ID_1_, BN_Customer_ID_2_, RelationToCustomer1_, RowDesc_, UniqueIdentifierValue_, Me_InsertedBy_Value, FDateInsertValue, FTimeInsertValue}
@@ -103,7 +103,7 @@ Public Class BN_CustomersRelations
 			Dim Me_UpdatedBy_Value As Int32
 			Me_UpdatedBy_Value = CurrentUserInfo_.RowID
 			Dim FDateUpdateValue As String = FarsiDate.strFarsiDate
-			Dim FTimeUpdateValue As String = Common.Common.MyFormatTime()
+			Dim FTimeUpdateValue As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 			Dim GetDateSql As String
 			Dim IncrementSql As String
 			GetDateSql = "<<Sql_Keyword>> " & "GETDATE() "

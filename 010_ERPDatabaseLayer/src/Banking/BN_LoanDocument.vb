@@ -96,7 +96,7 @@ Namespace Banking
                 Dim CompID As Integer = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim UserID As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert__ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert__ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert__ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim FieldsList() As Object = {GN_Company_ID, _
                                              BN_Loan_ID, _
@@ -167,7 +167,7 @@ Namespace Banking
             Try
                 Dim UserID As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateUpdate__ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate__ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate__ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime__ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion__ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -234,7 +234,7 @@ Namespace Banking
             Try
                 Dim UserID As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateUpdate__ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate__ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate__ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime__ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion__ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -303,7 +303,7 @@ Namespace Banking
 
                 Dim UserID As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateUpdate__ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate__ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate__ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime__ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion__ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -1,5 +1,5 @@
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary
 Imports System.Data.SqlClient
 Imports ERP_Common
 
@@ -115,7 +115,7 @@ Namespace Banking
                                             , FTimeInsert_ _
                                             , UniqueIdentifierValue_ _
                                            }
-                Command_ = AmirSQL.SQL_Builder.Build_Insert_Command(BN_LoanFollow.TableName_, Fields_, Values_)
+                Command_ = WelmeviaSQL.SQL_Builder.Build_Insert_Command(BN_LoanFollow.TableName_, Fields_, Values_)
                 Command_.Connection = Connection_
                 Command_.Transaction = Transaction_
                 Command_.CommandTimeout = 300
@@ -191,7 +191,7 @@ Namespace Banking
                                             , SQL_GetDate_ _
                                             , SQL_Increment _
                                             }
-                Command_ = AmirSQL.SQL_Builder.Build_Update_Command(BN_LoanFollow.TableName_, Fields_, Values_, "(" & BN_LoanFollow.RowID & " = @" & BN_LoanFollow.RowID & ")")
+                Command_ = WelmeviaSQL.SQL_Builder.Build_Update_Command(BN_LoanFollow.TableName_, Fields_, Values_, "(" & BN_LoanFollow.RowID & " = @" & BN_LoanFollow.RowID & ")")
                 Command_.Connection = Connection_
                 Command_.Transaction = Transaction_
                 Command_.Parameters.AddWithValue("@" & BN_LoanFollow.RowID, RowID_)
@@ -223,7 +223,7 @@ Namespace Banking
             Try
                 Dim Fields_() As Object = {BN_LoanFollow.RowID}
                 Dim Values_() As Object = {RowID_}
-                Command_ = AmirSQL.SQL_Builder.Build_Delete_Command(BN_LoanFollow.TableName_, Fields_, Values_)
+                Command_ = WelmeviaSQL.SQL_Builder.Build_Delete_Command(BN_LoanFollow.TableName_, Fields_, Values_)
                 Command_.Connection = Connection_
                 Command_.Transaction = Transaction_
                 Command_.CommandTimeout = 300
@@ -254,7 +254,7 @@ Namespace Banking
             Try
                 Dim Fields_() As Object = {BN_LoanFollow.BN_Loan_ID}
                 Dim Values_() As Object = {BN_Loan_ID_}
-                Command_ = AmirSQL.SQL_Builder.Build_Delete_Command(BN_LoanFollow.TableName_, Fields_, Values_)
+                Command_ = WelmeviaSQL.SQL_Builder.Build_Delete_Command(BN_LoanFollow.TableName_, Fields_, Values_)
                 Command_.Connection = Connection_
                 Command_.Transaction = Transaction_
                 Command_.CommandTimeout = 300
@@ -289,7 +289,7 @@ Namespace Banking
             Dim Cm_ As New SqlClient.SqlCommand
             Try
                 Cn_.Open()
-                Cm_ = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_ _
+                Cm_ = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_ _
                                                                         , " RowID = @RowID ")
                 Cm_.Connection = Cn_
                 Cm_.CommandTimeout = 2000

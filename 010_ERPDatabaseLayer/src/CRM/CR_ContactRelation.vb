@@ -68,7 +68,7 @@ Public Class CR_ContactRelation
             Dim iGN_Company_ID As Integer = CurrentCompanyInfo_.RowID
             Dim iInsertedBy As Integer = CurrentUserInfo_.RowID
             Dim iFDateInsert As String = FarsiDate.strFarsiDate
-            Dim iFTimeInsert As String = Common.Common.MyFormatTime
+            Dim iFTimeInsert As String = WelmeviaLibrary.Common.Common.MyFormatTime
             SQLC = WelmeviaSQL.SQL_Builder.Build_Insert_Command( _
                 TableName_, _
                 New Object() {GN_Company_ID, CR_Contact_ID_1, CR_Contact_ID_2, JobTitle, IsPrimary, SortIndex, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}, _
@@ -98,7 +98,7 @@ Public Class CR_ContactRelation
         Try
             Dim iUpdatedBy As Integer = CurrentUserInfo_.RowID
             Dim iFDateUpdate As String = FarsiDate.strFarsiDate
-            Dim iFTimeUpdate As String = Common.Common.MyFormatTime
+            Dim iFTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim iUpdateServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
             Dim iRowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
             SQLC = WelmeviaSQL.SQL_Builder.Build_Update_Command( _

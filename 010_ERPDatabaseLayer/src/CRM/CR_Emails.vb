@@ -733,7 +733,7 @@ Namespace CRM
             If Select_By_RowID(RowID_).Rows.Count = 0 Then
                 PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
 
-            ElseIf Not General.Functions.IsAccess(General.Enums.EnumUserForms.CR_SearchContacts_Edit_All, False) _
+            ElseIf Not General.Functions.IsAccess(ERP_Common.Enums.EnumUserForms.CR_SearchContacts_Edit_All, False) _
             AndAlso Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
                 PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                     "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
@@ -758,7 +758,7 @@ Namespace CRM
             If Select_By_RowID(RowID_).Rows.Count = 0 Then
                 PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
 
-            ElseIf Not General.Functions.IsAccess(General.Enums.EnumUserForms.CR_SearchContacts_Delete_All, False) _
+            ElseIf Not General.Functions.IsAccess(ERP_Common.Enums.EnumUserForms.CR_SearchContacts_Delete_All, False) _
             AndAlso Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
                 PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                     "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"

@@ -88,7 +88,7 @@ Namespace CRM
         Dim GN_Company_ID_ As Int32 = CInt(CurrentCompanyInfo_.RowID)
         Dim InsertedBy_ As Int32 = CInt(CurrentUserInfo_.RowID)
         Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-        Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+        Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
         Dim FieldsName_() As Object = {GN_Company_ID, _
                                        CR_Contact_ID, _
@@ -158,7 +158,7 @@ Namespace CRM
       Try
         Dim UpdatedBy_ As Int32 = CInt(CurrentUserInfo_.RowID)
         Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-        Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+        Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
         Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
         Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -762,7 +762,7 @@ Namespace CRM
         GoTo Finish
       End If
 
-      If (Not General.Functions.IsAccess(General.Enums.eAccessConstants.CRM_Cont_Address_Edit_All, False)) AndAlso _
+      If (Not General.Functions.IsAccess(ERP_Common.Enums.eAccessConstants.CRM_Cont_Address_Edit_All, False)) AndAlso _
          (Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID) Then
         PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                                        "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
@@ -785,7 +785,7 @@ Finish:
         GoTo Finish
       End If
 
-      If (Not General.Functions.IsAccess(General.Enums.eAccessConstants.CRM_Cont_Address_Delete_All, False)) AndAlso _
+      If (Not General.Functions.IsAccess(ERP_Common.Enums.eAccessConstants.CRM_Cont_Address_Delete_All, False)) AndAlso _
          (Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID) Then
         PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                                        "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"

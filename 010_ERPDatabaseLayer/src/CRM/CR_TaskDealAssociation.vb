@@ -1,7 +1,7 @@
 Imports WelmeviaLibrary
 Imports ERP_Common
 Imports System.Data.SqlClient
-Imports WelmeviaLibrary.amirsql
+Imports WelmeviaLibrary.WelmeviaSQL
 
 
 Namespace CRM
@@ -74,7 +74,7 @@ Namespace CRM
                 Dim CompanyRowID As Integer = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim UserRowID As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim Columns As Object() = _
                 {GN_Company_ID, CR_Deal_ID, CR_Task_ID, SortIndex, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
@@ -113,7 +113,7 @@ Namespace CRM
             Try
                 Dim UserRowID As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = welmeviaLibrary.FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim IncRowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -223,7 +223,7 @@ Namespace CRM
 
                 Cn.Open()
 
-                MyCommand = amirsql.SQL_Builder.Build_SelectAll_Command(TableName_, _
+                MyCommand = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, _
                 "RowID = @RowID")
 
                 MyCommand.Connection = Cn

@@ -86,7 +86,7 @@ Public Class CR_TicketCategoryType
             Dim GN_Company_ID_ As Integer = CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Integer = CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim Cols() As Object = {GN_Company_ID, RowName, RowNameEn, SortIndex, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
             Dim Values() As Object = {GN_Company_ID_, RowName_, RowNameEn_, SortIndex_, RowDesc_, InsertedBy_, FDateInsert_, FTimeInsert_, UniqueIdentifierValue_}
@@ -142,7 +142,7 @@ Public Class CR_TicketCategoryType
 
             Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "" & Sql_Keyword & " GETDATE() "
             Dim RowUpdateVersion_ As String = "" & Sql_Keyword & " (RowUpdateVersion + 1) "
 

@@ -86,7 +86,7 @@ Namespace CommodityManagement
 
                 Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim ParamNames_() As Object = {GN_Company_ID, CM_Fix_InventoryValuationMethod_ID, RowName, RowDesc, UniqueIdentifierValue _
                                                    , InsertedBy, FDateInsert, FTimeInsert}
@@ -139,7 +139,7 @@ Namespace CommodityManagement
             Try
                 Dim UpdatedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (" & RowUpdateVersion & " + 1) "                     ' RowUpdateVersion + 1 
 

@@ -78,7 +78,7 @@ Public Class BN_Customer_Photo
         Try
             Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim SQLstr As String = ""
 
             'Modifications_____________________________________________
@@ -148,7 +148,7 @@ Public Class BN_Customer_Photo
         Try
             Dim UpdatedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim SQLstr As String = ""
 
             'Modifications_____________________________________________

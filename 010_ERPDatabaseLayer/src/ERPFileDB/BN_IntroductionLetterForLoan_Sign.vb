@@ -1,7 +1,7 @@
-Imports AmirLibrary.Common
-Imports AmirLibrary.DateOpration
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary.Common
+Imports WelmeviaLibrary.DateOpration
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.WelmeviaValidation
 Imports ERP_Common.PublicVariables
 Imports System.Data
 Imports System.Data.SqlClient
@@ -90,7 +90,7 @@ Public Class BN_IntroductionLetterForLoan_Sign
             ' Integer.MaxValue, so the insert returns False.
             Dim myInsertedBy As Integer = CType(CurrentUserInfo_.RowID, Integer)
             ' Date and time are stored as formatted strings.
-            Dim myFDateInsert As String = AmirLibrary.FarsiDate.strFarsiDate
+            Dim myFDateInsert As String = WelmeviaLibrary.FarsiDate.strFarsiDate
             Dim myFTimeInsert As String = Common.MyFormatTime()
             Dim sql As String = ""
             sql &= "INSERT INTO BN_IntroductionLetterForLoan_Sign" & vbCrLf
@@ -144,7 +144,7 @@ Public Class BN_IntroductionLetterForLoan_Sign
         Dim cmd As New SqlCommand
         Try
             Dim myUpdatedBy As Integer = CType(CurrentUserInfo_.RowID, Integer)
-            Dim myFDateUpdate As String = AmirLibrary.FarsiDate.strFarsiDate
+            Dim myFDateUpdate As String = WelmeviaLibrary.FarsiDate.strFarsiDate
             Dim myFTimeUpdate As String = Common.MyFormatTime()
             Dim sql As String = ""
             sql &= "UPDATE BN_IntroductionLetterForLoan_Sign" & vbCrLf
@@ -200,7 +200,7 @@ Public Class BN_IntroductionLetterForLoan_Sign
         Dim blnReturn As Boolean = False
         Dim cmd As New SqlCommand
         Try
-            cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, _
+            cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, _
                     New Object() {RowID}, New Object() {RowID_})
             cmd.Connection = Connection_
             cmd.Transaction = Transaction_
@@ -237,7 +237,7 @@ Public Class BN_IntroductionLetterForLoan_Sign
         Dim cmd As New SqlCommand
         Try
             cn.Open()
-            cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
             cmd.Connection = cn
             cmd.Parameters.AddWithValue("@RowID", RowID_)
             da.SelectCommand = cmd
@@ -328,7 +328,7 @@ Public Class BN_IntroductionLetterForLoan_Sign
             ' ExecuteScalar returns only the first column of the first row, so if a letter has
             ' more than one signature row the RowID picked is whichever the server returns first.
             ' -1 is the fallback for no row and also the result after any error.
-            Res = CType(AmirLibrary.AmirValidation.Validating.GetNumericValue(cmd.ExecuteScalar, -1D), Int64)
+            Res = CType(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(cmd.ExecuteScalar, -1D), Int64)
         Catch ex As SqlException
             With Err_
                 .ErrDesc = ex.Message

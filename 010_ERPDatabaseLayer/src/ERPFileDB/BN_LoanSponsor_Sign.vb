@@ -2,7 +2,7 @@ Imports System
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Math
-Imports AmirLibrary
+Imports WelmeviaLibrary
 Imports ERP_Common
 Imports System.IO
 
@@ -82,7 +82,7 @@ Public Class BN_LoanSponsor_Sign
         Try
             Dim UserID As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim strFarsiDate As String = FarsiDate.strFarsiDate
-            Dim strTime As String = Common.Common.MyFormatTime()
+            Dim strTime As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim strSQL As String = ""
             strSQL &= "INSERT INTO BN_LoanSponsor_Sign" & vbCrLf
@@ -142,7 +142,7 @@ Public Class BN_LoanSponsor_Sign
         Try
             Dim UserID As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim strFarsiDate As String = FarsiDate.strFarsiDate
-            Dim strTime As String = Common.Common.MyFormatTime()
+            Dim strTime As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim strSQL As String = ""
             strSQL &= "UPDATE BN_LoanSponsor_Sign" & vbCrLf
@@ -203,7 +203,7 @@ Public Class BN_LoanSponsor_Sign
         Dim cmd As New SqlClient.SqlCommand
         Try
             ' The returned command replaces cmd, so the Finally block disposes the built command.
-            cmd = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, New Object() {RowID}, New Object() {RowID_})
+            cmd = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, New Object() {RowID}, New Object() {RowID_})
             cmd.Connection = Connection_
             cmd.Transaction = Transaction_
             cmd.ExecuteNonQuery()
@@ -240,7 +240,7 @@ Public Class BN_LoanSponsor_Sign
         Dim cmd As New SqlCommand
         Try
             cn_server.Open()
-            cmd = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            cmd = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
             cmd.Connection = cn_server
             cmd.Parameters.AddWithValue("@RowID", RowID_)
 
@@ -341,7 +341,7 @@ Public Class BN_LoanSponsor_Sign
             cmd.CommandType = CommandType.Text
             cmd.CommandText = strSQL
             cmd.Parameters.AddWithValue("@BN_LoanSponsor_ID", BN_LoanSponsor_ID_)
-            Get_RowID_By_BN_LoanSponsor_ID = Convert.ToInt64(AmirValidation.Validating.GetNumericValue(cmd.ExecuteScalar(), -1D))
+            Get_RowID_By_BN_LoanSponsor_ID = Convert.ToInt64(WelmeviaValidation.Validating.GetNumericValue(cmd.ExecuteScalar(), -1D))
         Catch Exp As SqlException
             With PublicVariables.Err_
                 .ErrDesc = Exp.Message
@@ -386,7 +386,7 @@ Public Class BN_LoanSponsor_Sign
             cmd.CommandType = CommandType.Text
             cmd.CommandText = strSQL
             cmd.Parameters.AddWithValue("@BN_LoanSponsor_ID", BN_LoanSponsor_ID_)
-            Get_FileExtension_By_BN_LoanSponsor_ID = AmirValidation.Validating.GetStringValue(cmd.ExecuteScalar(), "")
+            Get_FileExtension_By_BN_LoanSponsor_ID = WelmeviaValidation.Validating.GetStringValue(cmd.ExecuteScalar(), "")
         Catch Exp As SqlException
             With PublicVariables.Err_
                 .ErrDesc = Exp.Message

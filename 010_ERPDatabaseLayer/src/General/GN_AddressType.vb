@@ -92,7 +92,7 @@ Public Class GN_AddressType
             Dim GN_Company_ID_ As Integer = CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Integer = CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
 
             Dim SqlFields() As Object = {ERP_DatabaseLayer.General.GN_AddressType.GN_Company_ID, _
                                          ERP_DatabaseLayer.General.GN_AddressType.RowName, _
@@ -159,7 +159,7 @@ Public Class GN_AddressType
         Try
             Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -14,7 +14,6 @@ Namespace General
         ''' the column name out again rather than using these constants, so renaming a column
         ''' means changing both places.
         ''' </summary>
-        Public Const RowID As String = "RowID"
 
 #End Region
 

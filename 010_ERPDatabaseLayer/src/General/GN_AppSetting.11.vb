@@ -13,7 +13,6 @@ Namespace General
         ''' their own text, so renaming a column means changing both the constant and the SQL
         ''' string.
         ''' </summary>
-        Public Const RowID As String = "RowID"
 
 #End Region
 

@@ -9,7 +9,6 @@ Partial Public Class GN_AppSetting
     ''' Column names of GN_AppSetting. Each getter below spells its column literally in SQL rather
     ''' than using these constants, so a renamed column has to change in both places.
     ''' </summary>
-    Public Const RowID As String = "RowID"
 
 #End Region
 

@@ -17,7 +17,6 @@ Namespace General
         ''' These names match the table's columns, but the queries below spell the column names as
         ''' string literals. Renaming a constant here does not change any query.
         ''' </summary>
-        Public Const RowID As String = "RowID"
 
 #End Region
 

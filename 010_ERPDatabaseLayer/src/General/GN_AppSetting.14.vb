@@ -8,7 +8,6 @@ Partial Public Class GN_AppSetting
 #Region "Constant"
 
     '------------------------------------------------
-    Public Const RowID As String = "RowID"
 
     '------------joziyHa
 

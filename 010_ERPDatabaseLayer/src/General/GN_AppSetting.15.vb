@@ -9,7 +9,6 @@ Namespace General
         ''' These are column names of GN_AppSetting. The queries below spell the same names as
         ''' literals, so renaming a column means changing both places.
         ''' </summary>
-        Public Const RowID As String = "RowID"
 
         ''' <summary>
         ''' Returns the stamps-and-inquiries fee percent for the current company. On a failed read

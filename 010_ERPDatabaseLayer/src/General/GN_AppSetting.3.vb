@@ -8,7 +8,6 @@ Namespace General
 Partial Public Class GN_AppSetting
 
 #Region "Constants"
-    Public Const RowID As String = "RowID"
 
 #End Region
 

@@ -11,7 +11,6 @@ Partial Public Class GN_AppSetting
     ''' as literals in their SQL. Renaming a column means changing both the constant and the
     ''' matching query text.
     ''' </summary>
-    Public Const RowID As String = "RowID"
 #End Region
 
 #Region "Methods"

@@ -12,7 +12,6 @@ Partial Public Class GN_AppSetting
     ''' These names match the GN_AppSetting column names, but the queries below spell the columns
     ''' out literally, so renaming a column means changing both the constant and the SELECT text.
     ''' </summary>
-    Public Const RowID As String = "RowID"
 #End Region
 
 #Region "Get"

@@ -17,7 +17,6 @@ Namespace General
         ''' GN_Company_ID. The queries below spell these names out instead of using the constants,
         ''' so renaming a column means changing both the constant and the matching SQL text.
         ''' </summary>
-        Public Const RowID As String = "RowID", GN_Company_ID As String = "GN_Company_ID"
 #End Region
         ''' <summary>
         ''' Returns the template path for the current company. An empty string means there is no

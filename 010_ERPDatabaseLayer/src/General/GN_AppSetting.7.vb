@@ -11,7 +11,6 @@ Imports ERP_Common
 Namespace General
     Partial Public Class GN_AppSetting
 
-        Public Const RowID As String = "RowID"
 
         ''' <summary>
         ''' Each getter opens its own connection from PublicVariables.CnString, so it runs outside
@@ -142,7 +141,7 @@ Namespace General
                 ' FDateUpdate and FTimeUpdate come from the client clock, while
                 ' UpdateServerDateTime comes from the server. The two may disagree.
                 Dim Str_FDateUpdate As String = FarsiDate.strFarsiDate
-                Dim Str_FTimeUpdate As String = Common.Common.MyFormatTime
+                Dim Str_FTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime
                 ' The <<Sql_Keyword>> prefix marks these values as SQL expressions for SQL_Builder
                 ' rather than plain strings. RowUpdateVersion is then computed from the row's own
                 ' current value, e.g. 4 becomes 5.
@@ -377,7 +376,7 @@ Namespace General
 
                 Dim Int_UpdatedBy As Int32 = PublicVariables.CurrentUserInfo_.RowID
                 Dim Str_FDateUpdate As String = FarsiDate.strFarsiDate
-                Dim Str_FTimeUpdate As String = Common.Common.MyFormatTime
+                Dim Str_FTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime
                 Dim Str_UpdateServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
                 Dim Str_RowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -10,7 +10,6 @@ Partial Public Class GN_AppSetting
 
 #Region "Variables"
 
-  Public Const RowID As String = "RowID"
 
 #End Region
 

@@ -8,7 +8,6 @@ Partial Public Class GN_AppSetting
     ''' names out as literals instead of using these constants, so renaming a column means changing
     ''' both places.
     ''' </summary>
-    Public Const RowID As String = "RowID"
 
     Public Function Get_BN_CountRadifsPerPage() As Integer
         ' Assigning to the function name sets the return value early. If anything throws before

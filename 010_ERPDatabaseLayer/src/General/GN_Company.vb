@@ -1,7 +1,7 @@
 Imports ERP_Common
-Imports AmirLibrary
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.WelmeviaValidation
 Namespace General
 Public Class GN_Company
     Private Const ClassFullName_ As String = "ERP_DatabaseLayer.General.GN_Company."

@@ -76,7 +76,7 @@ Namespace General
                 Dim UserID As Integer = CurrentCompanyInfo_.RowID
                 Dim UserName As Integer = CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 '-----------------------------
                 Dim fds() As Object = {GN_Company_ID, GN_Language_ID, RowName, RowNameEn, SortIndex, CountryCallingCode _
                                        , RowDesc, InsertedBy, FDateInsert, FTimeInsert _
@@ -114,7 +114,7 @@ Namespace General
                 If GN_Language_ID_ = -1 Then GN_Language_ID_ = DBNull.Value
                 Dim UserID_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
                 '-----------------------------

@@ -76,7 +76,7 @@ Namespace General
                 Dim CompanyID_ As Integer = CurrentCompanyInfo_.RowID
                 Dim UserID_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim ColName_() As Object = {
                     GN_Company_ID,
                     FDate,

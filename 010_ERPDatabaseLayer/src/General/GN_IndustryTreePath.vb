@@ -1,4 +1,4 @@
-Imports AmirLibrary.AmirSQL
+Imports WelmeviaLibrary.WelmeviaSQL
 Imports System.Data.SqlClient
 Imports ERP_Common.PublicVariables
 
@@ -57,7 +57,7 @@ Public Class GN_IndustryTreePath
         Try
             Dim ColumnsVariables As Object() = {GN_IndustryTree_ID, RowLevel, GN_IndustryTree_ID_RowLevel, UniqueIdentifierValue}
             Dim ValuesVariables As Object() = {GN_IndustryTree_ID_, RowLevel_, GN_IndustryTree_ID_RowLevel_, UniqueIdentifierValue_}
-            cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, ColumnsVariables, ValuesVariables)
+            cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, ColumnsVariables, ValuesVariables)
             ' The caller owns the connection. It must already be open, and Transaction must belong
             ' to it.
             cmd.Connection = Connection_
@@ -94,7 +94,7 @@ Public Class GN_IndustryTreePath
             Dim ColumnsVariables As Object() = {RowID}
             Dim ValuesVariables As Object() = {RowID_}
 
-            cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, ColumnsVariables, ValuesVariables)
+            cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, ColumnsVariables, ValuesVariables)
             cmd.Connection = Connection_
             cmd.Transaction = Transaction_
             cmd.CommandTimeout = 300

@@ -79,7 +79,7 @@ Public Class GN_Note
             Dim GN_Company_ID_ As Int32 = PublicVariables.CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Int32 = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 
             ' QryFldName and FldValue are matched by position, so an entry added to one array
@@ -144,7 +144,7 @@ Public Class GN_Note
         Try
             Dim UpdatedBy_ As Int32 = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             ' These two values carry the builder's SQL-keyword marker, so the server sets the
             ' column from the expression. For example, RowUpdateVersion 4 becomes 5 on each
             ' update.

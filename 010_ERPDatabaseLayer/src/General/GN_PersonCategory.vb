@@ -331,9 +331,9 @@ Namespace General
                     Case ERP_Common.Enums.IsActive.NotSet
                         IsActive_T = ""
                     Case ERP_Common.Enums.IsActive.FALSE_
-                        IsActive_T = "and (A." & IsActive & "=1)"
-                    Case ERP_Common.Enums.IsActive.TRUE_
                         IsActive_T = "and (A." & IsActive & "=0)"
+                    Case ERP_Common.Enums.IsActive.TRUE_
+                        IsActive_T = "and (A." & IsActive & "=1)"
                 End Select
 
                 Dim Query_ As String = ""

@@ -1,11 +1,11 @@
 Imports ERP_Common.Enums
 Imports ERP_Common.PublicVariables
 Imports ERP_Common.Executed
-Imports AmirLibrary
-Imports AmirLibrary.AmirSQL
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
 Imports System.Data.SqlClient
-Imports AmirLibrary.AmirSQL.SQL_Builder
-Imports AmirLibrary.Common.ConvertFarsiNumToEng
+Imports WelmeviaLibrary.WelmeviaSQL.SQL_Builder
+Imports WelmeviaLibrary.Common.ConvertFarsiNumToEng
 Imports ERP_Common
 
 Namespace General

@@ -80,7 +80,7 @@ Namespace General
                 Dim GN_Company_ID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim Fields_() As Object = {GN_Company_ID, GN_Fix_SMSQueueType_ID, Batch_ID, MobileNumberTo, MobileNumberFrom, _
                  CallCenterNumber, SMS_Text, FDate, FTime, IsSended, IsDelivered, RowDesc, UniqueIdentifierValue, _
@@ -126,7 +126,7 @@ Namespace General
 
                 Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = Sql_Keyword & "GETDATE() "
                 Dim RowUpdateVersion_ As String = Sql_Keyword & "(RowUpdateVersion + 1) "
 

@@ -64,7 +64,7 @@ Public Class AT_Device
             Dim iCompanyID As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim iUserID As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim strtodays_date = FarsiDate.strFarsiDate
-            Dim strtime = Common.Common.MyFormatTime
+            Dim strtime = WelmeviaLibrary.Common.Common.MyFormatTime
 
             Dim Col() = {ERP_DatabaseLayer.PRIVABEX.AT_Device.GN_Company_ID, ERP_DatabaseLayer.PRIVABEX.AT_Device.RowCode, ERP_DatabaseLayer.PRIVABEX.AT_Device.RowName, ERP_DatabaseLayer.PRIVABEX.AT_Device.StandardNumber, ERP_DatabaseLayer.PRIVABEX.AT_Device.RowDesc, ERP_DatabaseLayer.PRIVABEX.AT_Device.InsertedBy, ERP_DatabaseLayer.PRIVABEX.AT_Device.FDateInsert, ERP_DatabaseLayer.PRIVABEX.AT_Device.FTimeInsert, ERP_DatabaseLayer.PRIVABEX.AT_Device.UniqueIdentifierValue}
             Dim Value() = {iCompanyID, RowCode_, RowName_, StandardNumber_, RowDesc_, iUserID, strtodays_date, strtime, UniqueIdentifierValue_}
@@ -101,7 +101,7 @@ Public Class AT_Device
         Try
             Dim iUserID As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim strtodays_date = FarsiDate.strFarsiDate
-            Dim strtime = Common.Common.MyFormatTime
+            Dim strtime = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim RowUpdateServerDateTime_Value = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_Value = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

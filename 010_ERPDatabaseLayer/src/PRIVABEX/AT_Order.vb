@@ -2,8 +2,8 @@ Option Strict On
 Option Explicit On
 Option Infer Off
 
-Imports AmirLibrary
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.WelmeviaValidation
 Imports ERP_Common
 
 Namespace PRIVABEX
@@ -97,12 +97,12 @@ Namespace PRIVABEX
                 Dim GN_Company_ID_ As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
                 Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = AmirLibrary.Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim FieldList_() As Object = {GN_Company_ID, GN_Person_GN_Fix_PersonType_ID, AT_Device_ID, OrderNumber, OrderFDate, OrderMDate, CustomerRequest, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
                 Dim ValueList_() As Object = {GN_Company_ID_, GN_Person_GN_Fix_PersonType_ID_, AT_Device_ID_, OrderNumber_, OrderFDate_, OrderMDate_, CustomerRequest_, RowDesc_, InsertedBy_, FDateInsert_, FTimeInsert_, UniqueIdentifierValue_}
 
-                cmd = AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldList_, ValueList_)
+                cmd = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldList_, ValueList_)
 
                 cmd.Connection = Connection_
                 cmd.Transaction = Transaction_
@@ -139,7 +139,7 @@ Namespace PRIVABEX
                 Dim OrderMDate_ As Date = CDate(FarsiDate.En_Date(OrderFDate_))
                 Dim UpdatedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = AmirLibrary.Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim tmpUpdateServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
                 Dim tmpRowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -148,7 +148,7 @@ Namespace PRIVABEX
                 Dim ValueList_() As Object = {GN_Person_GN_Fix_PersonType_ID_, AT_Device_ID_, OrderNumber_, OrderFDate_, OrderMDate_, CustomerRequest_, RowDesc_, UpdatedBy_, FDateUpdate_, FTimeUpdate_, tmpUpdateServerDateTime, tmpRowUpdateVersion}
                 Dim Where_ As String = "(" & RowID & " = @" & RowID & ")"
 
-                cmd = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, FieldList_, ValueList_, Where_)
+                cmd = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, FieldList_, ValueList_, Where_)
                 cmd.Connection = Connection_
                 cmd.Transaction = Transaction_
 
@@ -187,7 +187,7 @@ Namespace PRIVABEX
                 Dim ValueList_() As Object = {ArchivePath_}
                 Dim Where_ As String = "(" & RowID & " = @" & RowID & ")"
 
-                cmd = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, FieldList_, ValueList_, Where_)
+                cmd = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, FieldList_, ValueList_, Where_)
                 cmd.Connection = Connection_
                 cmd.Transaction = Transaction_
 
@@ -226,7 +226,7 @@ Namespace PRIVABEX
                 Dim WhereFields_() As Object = {RowID}
                 Dim WhereValues_() As Object = {RowID_}
 
-                cmd = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, WhereFields_, WhereValues_)
+                cmd = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, WhereFields_, WhereValues_)
                 cmd.Connection = Connection_
                 cmd.Transaction = Transaction_
 
@@ -265,7 +265,7 @@ Namespace PRIVABEX
 
             Try
                 cn.Open()
-                cmd = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, RowID & " = @" & RowID)
+                cmd = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, RowID & " = @" & RowID)
                 cmd.Connection = cn
                 cmd.Parameters.AddWithValue("@" & AT_Order.RowID, RowID_)
                 da.SelectCommand = cmd

@@ -3,15 +3,15 @@ Imports ERP_Common.PublicVariables
 
 Imports System.Data.SqlClient
 
-Imports AmirLibrary
-Imports AmirLibrary.Common
-Imports AmirLibrary.AmirSQL.SQL_Builder
-Imports AmirLibrary.Collection
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.Common
+Imports WelmeviaLibrary.WelmeviaSQL.SQL_Builder
+Imports WelmeviaLibrary.Collection
 
-Imports AmirLibrary.AmirValidation
-Imports AmirLibrary.AmirValidation.Validating
+Imports WelmeviaLibrary.WelmeviaValidation
+Imports WelmeviaLibrary.WelmeviaValidation.Validating
 
-Imports AmirLibrary.FarsiDate
+Imports WelmeviaLibrary.FarsiDate
 Namespace PRIVABEX
     Public Class AT_OrderDetails
         Private Const ClassFullName_ As String = "ERP_DatabaseLayer.PRIVABEX.AT_OrderDetails."

@@ -57,7 +57,7 @@ Namespace PRIVABEX
                 Dim __GN_Company_ID As Integer = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim __InsertedBy As Integer = Erp_Common.PublicVariables.CurrentUserInfo_.RowID
                 Dim __FDateInsert As String = FarsiDate.strFarsiDate
-                Dim __FTimeInsert As String = Common.Common.MyFormatTime()
+                Dim __FTimeInsert As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim __Fields() As Object = {GN_Company_ID _
                                                 , RowName _
                                                 , RowDesc _
@@ -103,7 +103,7 @@ Namespace PRIVABEX
             Try
                 Dim __UpdatedBy_ As Integer = Erp_Common.PublicVariables.CurrentUserInfo_.RowID
                 Dim __FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim __FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim __FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim __UpdateServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
                 Dim __RowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

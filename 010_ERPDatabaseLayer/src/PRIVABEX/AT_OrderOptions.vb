@@ -61,11 +61,11 @@ Public Class AT_OrderOptions
         Try
             Dim GN_Company_ID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
-            Dim FDateInsert_ As String = AmirLibrary.FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = AmirLibrary.Common.Common.MyFormatTime
+            Dim FDateInsert_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim Fields_() As Object = {GN_Company_ID, AT_Order_ID, AT_OrderOptionType_ID, IsCheck, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
             Dim Values_() As Object = {GN_Company_ID_, AT_Order_ID_, AT_OrderOptionType_ID_, IsCheck_, RowDesc_, InsertedBy_, FDateInsert_, FTimeInsert_, UniqueIdentifierValue_}
-            Sql_ = AmirLibrary.AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, Fields_, Values_)
+            Sql_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, Fields_, Values_)
             Sql_.Connection = Connection_
             Sql_.Transaction = Transaction_
             Sql_.ExecuteNonQuery()
@@ -88,13 +88,13 @@ Public Class AT_OrderOptions
         Dim Sql_ As New SqlClient.SqlCommand
         Try
             Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
-            Dim FDateUpdate_ As String = AmirLibrary.FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = AmirLibrary.Common.Common.MyFormatTime
+            Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim agar_dar_data_center_mizashti_harif_get_date__Insert_mikardi As String = "<<Sql_Keyword>> GETDATE() "
             Dim agar_dar_data_center_mizashti_harif_get_date__Update_mikardi As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
             Dim Fields_() As Object = {IsActive, IsCheck, RowDesc, UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}
             Dim Values_() As Object = {IsActive_, IsCheck_, RowDesc_, UpdatedBy_, FDateUpdate_, FTimeUpdate_, agar_dar_data_center_mizashti_harif_get_date__Insert_mikardi, agar_dar_data_center_mizashti_harif_get_date__Update_mikardi}
-            Sql_ = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, Fields_, Values_, "(RowID = @RowID)")
+            Sql_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, Fields_, Values_, "(RowID = @RowID)")
             Sql_.Connection = Connection_
             Sql_.Transaction = Transaction_
             Sql_.Parameters.AddWithValue("@RowID", RowID_)
@@ -120,7 +120,7 @@ Public Class AT_OrderOptions
         Try
             Dim Fields_() As Object = {RowID}
             Dim Values_() As Object = {RowID_}
-            Sql_ = AmirLibrary.AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields_, Values_)
+            Sql_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields_, Values_)
             Sql_.Connection = Connection_
             Sql_.Transaction = Transaction_
             If Sql_.ExecuteNonQuery > 0 Then
@@ -145,7 +145,7 @@ Public Class AT_OrderOptions
         Try
             Dim Fields_() As Object = {AT_Order_ID}
             Dim Values_() As Object = {AT_Order_ID_}
-            Sql_ = AmirLibrary.AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields_, Values_)
+            Sql_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, Fields_, Values_)
             Sql_.Connection = Connection_
             Sql_.Transaction = Transaction_
             If Sql_.ExecuteNonQuery > 0 Then
@@ -171,7 +171,7 @@ Public Class AT_OrderOptions
         Dim Sql_ As New SqlClient.SqlCommand
         Try
             Cn_.Open()
-            Sql_ = AmirLibrary.AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            Sql_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
             Sql_.Connection = Cn_
             Sql_.Parameters.AddWithValue("@RowID", RowID_)
             DA_.SelectCommand = Sql_

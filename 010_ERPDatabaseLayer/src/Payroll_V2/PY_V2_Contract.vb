@@ -118,7 +118,7 @@ Public Class PY_V2_Contract
             Dim GN_Company_ID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim ColumnNames_() As Object = New Object() {GN_Company_ID, _
                  GN_Person_GN_Fix_PersonType_ID, _
@@ -238,7 +238,7 @@ Public Class PY_V2_Contract
 
             Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (" & RowUpdateVersion & " + 1) "
 

@@ -97,7 +97,7 @@ Namespace Payroll_V2
                 Dim GN_Company_ID_ As Int32 = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim InsertedBy_ As Int32 = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim Fields() As Object = {GN_Company_ID, _
                                           PY_V2_Fix_TaxGroup_ID, _
                                           RowName, _
@@ -163,7 +163,7 @@ Namespace Payroll_V2
                 Dim MDate_ As Date = FarsiDate.En_Date(FDate_)
                 Dim UpdatedBy_ As Int32 = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
                 Dim Fields() As Object = {PY_V2_Fix_TaxGroup_ID, _

@@ -2,10 +2,10 @@ Imports System.Data.SqlClient
 Imports ERP_Common.Enums
 Imports ERP_Common.DatabaseHelper
 Imports ERP_Common
-Imports AmirLibrary.Common
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.AmirValidation
-Imports AmirLibrary
+Imports WelmeviaLibrary.Common
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.WelmeviaValidation
+Imports WelmeviaLibrary
 
 Namespace Purchase
 
@@ -66,7 +66,7 @@ Public Class PR_AccDocPatternType_InvoiceH
             Dim GN_Company_ID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = AmirLibrary.Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 
             Dim SqlCCs_ As Object() = {GN_Company_ID, RowName, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
@@ -97,7 +97,7 @@ Public Class PR_AccDocPatternType_InvoiceH
         Try
             Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = AmirLibrary.Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -265,11 +265,11 @@ Public Class PR_AccDocPatternType_InvoiceH
             With Sql_Command_
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@RowName", RowName_)
-                .Parameters.AddWithValue("@RowName_Farsi", AmirLibrary.AmirValidation.Validating.GetFarsi(RowName_))
-                .Parameters.AddWithValue("@RowName_Arabic", AmirLibrary.AmirValidation.Validating.GetArabic(RowName_))
+                .Parameters.AddWithValue("@RowName_Farsi", WelmeviaLibrary.WelmeviaValidation.Validating.GetFarsi(RowName_))
+                .Parameters.AddWithValue("@RowName_Arabic", WelmeviaLibrary.WelmeviaValidation.Validating.GetArabic(RowName_))
                 .Parameters.AddWithValue("@RowID", RowID_)
 
-                Dim ExRet_ As Long = AmirLibrary.AmirValidation.Validating.GetNumericValue(Sql_Command_.ExecuteScalar, 0)
+                Dim ExRet_ As Long = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Sql_Command_.ExecuteScalar, 0)
                 If ExRet_ = 0 Then
                     Result_ = True
                 Else

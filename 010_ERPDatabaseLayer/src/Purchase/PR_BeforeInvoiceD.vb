@@ -102,7 +102,7 @@ Namespace Purchase
                         Dim Q As Decimal = (Quantity_ * ComponentQuantity)
 
                         If Not Insert_2(PR_BeforeInvoiceH_ID_, CM_Good_ID_Component, -1, CM_MeasureUnit_ID, _
-                                        PR_BeforeInvoiceD_ID, ERP_Common.CNS_Fix_PercentOrPrice_ID.GheymatSabet, ERP_Common.CNS_Fix_PercentOrPrice_ID.GheymatSabet, _
+                                        PR_BeforeInvoiceD_ID, ERP_Common.Enums.PR_Fix_PercentOrPrice.GheymatSabet, ERP_Common.Enums.PR_Fix_PercentOrPrice.GheymatSabet, _
                                         0, 0, 0, 0, Q, 0, "", UniqueIdentifierValue) Then
 
                             GoTo Err1
@@ -272,7 +272,7 @@ Err1:
                         Dim Q As Decimal = (Quantity_ * ComponentQuantity)
 
                         If Not Insert_2(PR_BeforeInvoiceH_ID, CM_Good_ID_Component, -1, CM_MeasureUnit_ID, _
-                                        PR_BeforeInvoiceD_ID, ERP_Common.CNS_Fix_PercentOrPrice_ID.GheymatSabet, ERP_Common.CNS_Fix_PercentOrPrice_ID.GheymatSabet, _
+                                        PR_BeforeInvoiceD_ID, ERP_Common.Enums.PR_Fix_PercentOrPrice.GheymatSabet, ERP_Common.Enums.PR_Fix_PercentOrPrice.GheymatSabet, _
                                         0, 0, 0, 0, Q, 0, "", UniqueIdentifierValue) Then
 
                             GoTo Err1

@@ -80,7 +80,7 @@ Namespace Purchase
                 Dim GN_Company_ID_ As Int32 = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
                 Dim InsertedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 'Initialize Values
                 Dim DiscountPercent__ As Decimal = 0
                 Dim DiscountTot__ As Decimal = 0
@@ -180,7 +180,7 @@ Namespace Purchase
                 'Initialize
                 Dim UpdatedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
                 'Initialize Values
@@ -249,7 +249,7 @@ Namespace Purchase
                 'Initialize
                 Dim UpdatedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -315,7 +315,7 @@ Namespace Purchase
                 'Initialize
                 Dim UpdatedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -378,7 +378,7 @@ Namespace Purchase
                 'Initialize
                 Dim UpdatedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -433,7 +433,7 @@ Namespace Purchase
                 'Initialize
                 Dim UpdatedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

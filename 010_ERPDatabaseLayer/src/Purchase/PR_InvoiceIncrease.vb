@@ -70,7 +70,7 @@ Namespace Purchase
                 Dim GN_Company_ID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim ColumnsName_() As Object = { _
                     GN_Company_ID, _

@@ -117,7 +117,7 @@ Public Class PR_InvoiceReturnH
             Dim GN_Company_ID_Value_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim InsertedBy_Value_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateInsert_Value_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_Value_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_Value_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim RowUpdateVersion_Value_ As Integer = 0
 
             Dim DiscountPercent_Value_ As Decimal = 0.0
@@ -209,7 +209,7 @@ Public Class PR_InvoiceReturnH
             '-------------------------
             Dim UpdatedBy_Value_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_Value_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_Value_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_Value_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_Value_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_Value_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -289,7 +289,7 @@ Public Class PR_InvoiceReturnH
 
             Dim UpdatedBy_Value_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_Value_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_Value_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_Value_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_Value_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_Value_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -370,7 +370,7 @@ Public Class PR_InvoiceReturnH
 
             Dim UpdatedBy_Value_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_Value_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_Value_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_Value_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_Value_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_Value_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -445,7 +445,7 @@ Public Class PR_InvoiceReturnH
             '-------------------------
             Dim UpdatedBy_Value_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_Value_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_Value_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_Value_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_Value_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_Value_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -518,7 +518,7 @@ Public Class PR_InvoiceReturnH
             '-------------------------
             Dim UpdatedBy_Value_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_Value_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_Value_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_Value_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_Value_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_Value_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -1542,7 +1542,7 @@ Public Class PR_InvoiceReturnH
         Dim AC_DocH_ID_ As Long
 
         'check if exists AC_DocD row for current voucher type
-        AC_DocH_ID_ = AC_DocD_.Get_AC_DocH_ID(AC_Fix_AutoDoc.PR_InvoiceReturnH, RowID_)
+        AC_DocH_ID_ = AC_DocD_.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.PR_InvoiceReturnH, RowID_)
 
         If AC_DocH_ID_ <> -1 Then 'is Exists AC_DocD row
 
@@ -1607,7 +1607,7 @@ Line_End:
         'Check exists WH_OutputDocH row relating to PR_InvoiceReturnH
         '-------------------------------------------------------------
         Dim WH_OutputDocH_ As New WH_OutputDocH
-        Dim WH_OutputDocH_ID_ As Long = WH_OutputDocH_.Get_RowID(WH_Fix_OutputDocHType.PR_InvoiceReturnH, RowID_, False)
+        Dim WH_OutputDocH_ID_ As Long = WH_OutputDocH_.Get_RowID(Enums.WH_Fix_OutputDocHType.PR_InvoiceReturnH, RowID_, False)
         If WH_OutputDocH_ID_ <> -1 Then
             PublicVariables.Err_.ErrDesc = "برای این فاکتور حواله انبار ثبت شده است، امکان حذف وجود ندارد"
             GoTo Line_End
@@ -1624,7 +1624,7 @@ Line_End:
         Dim AC_DocH_ID_ As Long
 
         'check if exists AC_DocD row for current voucher type
-        AC_DocH_ID_ = AC_DocD_.Get_AC_DocH_ID(AC_Fix_AutoDoc.PR_InvoiceReturnH, RowID_)
+        AC_DocH_ID_ = AC_DocD_.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.PR_InvoiceReturnH, RowID_)
 
         If AC_DocH_ID_ <> -1 Then 'is Exists AC_DocD row
 

@@ -1,9 +1,9 @@
-Imports AmirLibrary
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.Common
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.Common
 Imports System.Data.SqlClient
 Imports ERP_Common
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary.WelmeviaValidation
 
 Namespace QuabeRen
     Public Class IN_KeywordType

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports ERP_Common
-Imports AmirLibrary
-Imports AmirLibrary.Common
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.Common
 
 Namespace QuabeRen
     Public Class IN_PublicationPeriod
@@ -92,7 +92,7 @@ Namespace QuabeRen
                                                RowDesc_, _CurrentUserRowID, _FDateInsert,
                                                _FTimeInsert, UniqueIdentifierValue_}
 
-                Sql = AmirSQL.SQL_Builder.Build_Insert_Command(TableName_,
+                Sql = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_,
                                                                FieldsName,
                                                                FieldsValue)
 
@@ -140,7 +140,7 @@ Namespace QuabeRen
                                                RowDesc_, _CurrentUserRowID, _FDateUpdate,
                                                _FTimeUpdate, Sql_Keyword_Update_ServerDateTime, Sql_Keyword_Update_RowUpdateVersion}
 
-                Sql = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, FieldsName, FieldsValue, "(RowID = @RowID)")
+                Sql = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, FieldsName, FieldsValue, "(RowID = @RowID)")
 
                 Sql.Connection = Connection_
                 Sql.Transaction = Transaction_
@@ -176,7 +176,7 @@ Namespace QuabeRen
                 Dim FieldsName As Object() = {RowID}
                 Dim FieldsValue As Object() = {RowID_}
 
-                Sql = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, FieldsName, FieldsValue)
+                Sql = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, FieldsName, FieldsValue)
 
                 Sql.Connection = Connection_
                 Sql.Transaction = Transaction_
@@ -211,7 +211,7 @@ Namespace QuabeRen
 
             Try
                 Cn.Open()
-                Sql = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+                Sql = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
                 Sql.Connection = Cn
 
                 Sql.Parameters.AddWithValue("@RowID", RowID_)

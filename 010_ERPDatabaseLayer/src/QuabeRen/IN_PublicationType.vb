@@ -8,8 +8,8 @@ Option Strict On
 #Region "Imports"
 
 Imports System.Data.SqlClient
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary
 Imports ERP_Common
 
 #End Region
@@ -114,7 +114,7 @@ Namespace QuabeRen
                 Dim _GN_Company_ID As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
                 Dim _InsertedBy As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim _FDateInsert As String = FarsiDate.strFarsiDate
-                Dim _FTimeInsert As String = AmirLibrary.Common.Common.MyFormatTime()
+                Dim _FTimeInsert As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim Cols() As Object = { _
                       GN_Company_ID _
@@ -193,7 +193,7 @@ Namespace QuabeRen
 
                 Dim _UpdatedBy As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim _FDateUpdate As String = FarsiDate.strFarsiDate
-                Dim _FTimeUpdate As String = AmirLibrary.Common.Common.MyFormatTime()
+                Dim _FTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim _UpdateServerDatetime As String = "<<Sql_Keyword>> GETDATE() "
                 Dim _RowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -459,7 +459,7 @@ Namespace QuabeRen
                 cmd_return.CommandType = CommandType.Text
                 cmd_return.CommandText = Qry
                 cmd_return.Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
-                result_ = CStr(AmirValidation.Validating.GetNumericValue(cmd_return.ExecuteScalar, -1D))
+                result_ = CStr(WelmeviaValidation.Validating.GetNumericValue(cmd_return.ExecuteScalar, -1D))
 
             Catch sql_ex As SqlClient.SqlException
 

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports ERP_Common
-Imports AmirLibrary
+Imports WelmeviaLibrary
 
 Namespace QuameFen
 Public Class SK_Act
@@ -104,7 +104,7 @@ Public Class SK_Act
             Dim GN_Company_ID_ As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
             Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = AmirLibrary.Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim CField() As Object = {RowName, Model, SerialNo, _
                                       IDCode, CalStatus, Manuf, _
@@ -128,7 +128,7 @@ Public Class SK_Act
                                         AllowedUserLab_, RowDesc_, _
                                         GN_Company_ID_, InsertedBy_, FDateInsert_, FTimeInsert_, UniqueIdentifierValue_}
 
-            Command_ = AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, CField, CValue)
+            Command_ = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, CField, CValue)
             Command_.Connection = Connection_
             Command_.Transaction = Transaction_
             Command_.ExecuteNonQuery()
@@ -165,7 +165,7 @@ Public Class SK_Act
         Try
             Dim UpdatedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = AmirLibrary.Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = Sql_Keyword & " GETDATE() "
 
             Dim RowUpdateVersion_ As String = Sql_Keyword & " (RowUpdateVersion + 1) "
@@ -192,7 +192,7 @@ Public Class SK_Act
                                       AllowedUserLab_, RowDesc_, _
                                       UpdatedBy_, FDateUpdate_, FTimeUpdate_, UpdateServerDateTime_, RowUpdateVersion_}
 
-            Command_ = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, CField, CValue, "(RowID = @RowID)")
+            Command_ = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, CField, CValue, "(RowID = @RowID)")
             Command_.Connection = Connection_
             Command_.Transaction = Transaction_
             Command_.Parameters.AddWithValue("@RowID", RowID_)
@@ -222,7 +222,7 @@ Public Class SK_Act
             Dim CFieldWhere() As Object = {RowID}
             Dim CValueWhere() As Object = {RowID_}
 
-            Command_ = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, CFieldWhere, CValueWhere)
+            Command_ = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, CFieldWhere, CValueWhere)
             Command_.Connection = Connection_
             Command_.Transaction = Transaction_
             If Command_.ExecuteNonQuery > 0 Then
@@ -253,7 +253,7 @@ Public Class SK_Act
         Dim Command_ As SqlCommand = New SqlCommand
         Try
             Connection_.Open()
-            Command_ = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            Command_ = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
             Command_.Connection = Connection_
             Command_.Parameters.AddWithValue("@RowID", RowID_)
 

@@ -1,7 +1,7 @@
 Imports ERP_Common
 Imports ERP_Common.Enums
 Imports ERP_Common.PublicVariables
-Imports AmirLibrary
+Imports WelmeviaLibrary
 
 Namespace QuameFen
 Public Class SK_CertificateH
@@ -162,10 +162,10 @@ Public Class SK_CertificateH
             Dim GN_Company_ID_ As Integer = CInt(CurrentCompanyInfo_.RowID)
             Dim InsertedBy_ As Integer = CInt(CurrentUserInfo_.RowID)
             Dim FDateInsert_ = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ = AmirLibrary.Common.Common.MyFormatTime()
+            Dim FTimeInsert_ = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim IsTransfered_ As Boolean = False
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, _
             New Object() {GN_Company_ID, SK_ReceiptD_ID, CertificateNo, WorkNo, IssueFDate, IssueDate, CalibrationFDate, CalibrationDate, DueFDate, DueDate _
             , Traceability, AmbientConditionTemperature, AmbientConditionHumidity, AmbientConditionDesc, Method, Reference, AccomplishedBy, ApprovedBy _
             , DocLanguage, GN_Person_GN_Fix_PersonType_ID, IsFinish, ReportPageCounts, DueDateDesc, RangeValue, Resolution, Location _
@@ -251,11 +251,11 @@ Public Class SK_CertificateH
 
             Dim UpdatedBy_ As Integer = CInt(CurrentUserInfo_.RowID)
             Dim FDateUpdate_ = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ = AmirLibrary.Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ = "<<Sql_Keyword>> " & "GETDATE()" & " "
             Dim RowUpdateVersion_ = "<<Sql_Keyword>> " & "(RowUpdateVersion + 1)" & " "
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, _
                    New Object() {SK_ReceiptD_ID, CertificateNo, WorkNo, IssueFDate, IssueDate, CalibrationFDate, CalibrationDate, DueFDate, DueDate _
                     , Traceability, AmbientConditionTemperature, AmbientConditionHumidity, AmbientConditionDesc, Method, Reference, AccomplishedBy, ApprovedBy _
                     , DocLanguage, GN_Person_GN_Fix_PersonType_ID, IsFinish, ReportPageCounts, DueDateDesc, RangeValue, Resolution, Location _
@@ -347,7 +347,7 @@ Public Class SK_CertificateH
                                       , IsTransfered_ _
                                 }
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, _
                                                                        LeftSide _
                                                                        , RightSide _
                                                                        , "(RowID = @RowID)")
@@ -384,7 +384,7 @@ Public Class SK_CertificateH
 
             Dim CalibrationDate_ = ERP_Common.Common.Common.MiladiDate_YYYY_MM_DD(CalibrationFDate_)
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, _
                    New Object() {CalibrationFDate, CalibrationDate}, _
                    New Object() {CalibrationFDate_, CalibrationDate_}, _
                    "(RowID = @RowID)")
@@ -418,7 +418,7 @@ Public Class SK_CertificateH
 
         Try
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, _
                    New Object() {IsHasExcel}, _
                    New Object() {IsHasExcel_}, _
                    "(RowID = @RowID)")
@@ -456,7 +456,7 @@ Public Class SK_CertificateH
 
         Try
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, _
                    New Object() {IsWaitingForCustomerFeedback, WaitingForCustomerFeedbackDesc1, WaitingForCustomerFeedbackDesc2, WaitingForIndex}, _
                    New Object() {IsWaitingForCustomerFeedback_, WaitingForCustomerFeedbackDesc1_, WaitingForCustomerFeedbackDesc2_, WaitingForIndex_}, _
                    "(RowID = @RowID)")
@@ -489,7 +489,7 @@ Public Class SK_CertificateH
 
         Try
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, _
                                                                       New Object() {RowID}, _
                                                                         New Object() {RowID_})
 
@@ -523,7 +523,7 @@ Public Class SK_CertificateH
 
             Cn.Open()
 
-            Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, _
+            Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, _
                                                                           "RowID = @RowID")
 
 
@@ -1194,12 +1194,12 @@ Public Class SK_CertificateH
                 With .Parameters
                     .AddWithValue("@GN_Company_ID", CurrentCompanyInfo_.RowID)
                     .AddWithValue("@CertificateNo", CertificateNo_)
-                    .AddWithValue("@CertificateNo_Farsi", AmirLibrary.AmirValidation.Validating.GetFarsi(CertificateNo_))
-                    .AddWithValue("@CertificateNo_Arabic", AmirLibrary.AmirValidation.Validating.GetArabic(CertificateNo_))
+                    .AddWithValue("@CertificateNo_Farsi", WelmeviaLibrary.WelmeviaValidation.Validating.GetFarsi(CertificateNo_))
+                    .AddWithValue("@CertificateNo_Arabic", WelmeviaLibrary.WelmeviaValidation.Validating.GetArabic(CertificateNo_))
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                If System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, 0)) = 0 Then
+                If System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, 0)) = 0 Then
                     MustReturn = True
                 Else
                     MustReturn = False
@@ -1257,7 +1257,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                If System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, 0)) = 0 Then
+                If System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, 0)) = 0 Then
                     MustReturn = True
                 Else
                     MustReturn = False
@@ -1311,7 +1311,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetStringValue(.ExecuteScalar, "")
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(.ExecuteScalar, "")
 
             End With
 
@@ -1360,7 +1360,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 
@@ -1411,7 +1411,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 
@@ -1461,7 +1461,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 
@@ -1510,7 +1510,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@SaaId", SaaId_)
                 End With
 
-                MustReturn = System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 
@@ -1559,7 +1559,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@CertificateNo", CertificateNo_)
                 End With
 
-                MustReturn = System.Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 
@@ -1608,7 +1608,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetStringValue(.ExecuteScalar, "")
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(.ExecuteScalar, "")
 
             End With
 
@@ -1657,7 +1657,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetStringValue(.ExecuteScalar, "")
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(.ExecuteScalar, "")
 
             End With
 
@@ -1706,7 +1706,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetStringValue(.ExecuteScalar, "")
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(.ExecuteScalar, "")
 
             End With
 
@@ -1756,7 +1756,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetStringValue(.ExecuteScalar, "")
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(.ExecuteScalar, "")
 
             End With
 
@@ -1806,7 +1806,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetStringValue(.ExecuteScalar, "")
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(.ExecuteScalar, "")
 
             End With
 
@@ -1855,7 +1855,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = AmirLibrary.AmirValidation.Validating.GetBooleanValue(.ExecuteScalar, False)
+                MustReturn = WelmeviaLibrary.WelmeviaValidation.Validating.GetBooleanValue(.ExecuteScalar, False)
 
             End With
 
@@ -1904,7 +1904,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@RowID", RowID_)
                 End With
 
-                MustReturn = System.Convert.ToInt32(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt32(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 
@@ -1960,7 +1960,7 @@ Public Class SK_CertificateH
                     .AddWithValue("@GN_Company_ID", CurrentCompanyInfo_.RowID)
                 End With
 
-                MustReturn = System.Convert.ToInt32(AmirLibrary.AmirValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
+                MustReturn = System.Convert.ToInt32(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(.ExecuteScalar, -1))
 
             End With
 

@@ -4,10 +4,10 @@ Imports System.Data.SqlTypes
 Imports ERP_Common
 Imports ERP_Common.PublicVariables
 Imports ERP_Common.Enums
-Imports AmirLibrary.Common
-Imports AmirLibrary.FarsiDate
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.AmirSQL.SQL_Builder
+Imports WelmeviaLibrary.Common
+Imports WelmeviaLibrary.FarsiDate
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.WelmeviaSQL.SQL_Builder
 
 Namespace QuameFen
 Public Class SK_CertificateHReference

@@ -68,7 +68,7 @@ Namespace QuameFen
                 Dim myCompanyRowID As Integer = PublicVariables.CurrentCompanyInfo_.RowID
                 Dim CurrentUserRowID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim FieldsName() As Object = {GN_Company_ID, RowName, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
                 Dim FieldsValue() As Object = {myCompanyRowID, RowName_, RowDesc_, UniqueIdentifierValue_, CurrentUserRowID_, FDateInsert_, FTimeInsert_}
@@ -103,7 +103,7 @@ Namespace QuameFen
             Try
                 Dim CurrentUserRowID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim ServerDateTime As String = "<<Sql_Keyword>> GETDATE() "
                 Dim UpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

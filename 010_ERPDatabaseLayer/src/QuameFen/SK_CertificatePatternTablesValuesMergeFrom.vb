@@ -81,7 +81,7 @@ Namespace QuameFen
             Dim InsertedBy_ As Integer = CurrentCompanyInfo_.RowID
             Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 
             Dim ColumnsArray() As Object = {GN_Company_ID _

@@ -63,8 +63,8 @@ Public Class SK_CertificateTables
 
       Dim CurrentCompanyRowID As Int32 = CurrentCompanyInfo_.RowID
       Dim CurrentUserRowID As Int32 = CurrentUserInfo_.RowID
-      Dim CurrentFDate As String = AmirLibrary.FarsiDate.strFarsiDate
-      Dim CurrentFTime As String = AmirLibrary.Common.Common.MyFormatTime()
+      Dim CurrentFDate As String = WelmeviaLibrary.FarsiDate.strFarsiDate
+      Dim CurrentFTime As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
       Dim FieldsArray() As Object = {GN_Company_ID, SK_CertificateH_ID, TableOrder, LevelCount, RowDesc, _
         InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
@@ -72,7 +72,7 @@ Public Class SK_CertificateTables
       Dim ParametersArray() As Object = {CurrentCompanyRowID, SK_CertificateH_ID_, TableOrder_, LevelCount_, RowDesc_, _
         CurrentUserRowID, CurrentFDate, CurrentFTime, UniqueIdentifierValue_}
 
-      Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldsArray, ParametersArray)
+      Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldsArray, ParametersArray)
       Cmd.Connection = Connection_
       Cmd.Transaction = Transaction_
       Cmd.ExecuteNonQuery()
@@ -97,15 +97,15 @@ Public Class SK_CertificateTables
     Try
 
       Dim CurrentUserRowID As Int32 = CurrentUserInfo_.RowID
-      Dim CurrentFDate As String = AmirLibrary.FarsiDate.strFarsiDate
-      Dim CurrentFTime As String = AmirLibrary.Common.Common.MyFormatTime()
+      Dim CurrentFDate As String = WelmeviaLibrary.FarsiDate.strFarsiDate
+      Dim CurrentFTime As String = WelmeviaLibrary.Common.Common.MyFormatTime()
       Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
       Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
       Dim FieldsArray() As Object = {LevelCount, IsActive, RowDesc, UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}
       Dim ParametersArray() As Object = {LevelCount_, IsActive_, RowDesc_, CurrentUserRowID, CurrentFDate, CurrentFTime, UpdateServerDateTime_, RowUpdateVersion_}
 
-      Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Update_Command(TableName_, FieldsArray, ParametersArray, "(RowID = @RowID)")
+      Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, FieldsArray, ParametersArray, "(RowID = @RowID)")
       Cmd.Connection = Connection_
       Cmd.Transaction = Transaction_
       Cmd.Parameters.AddWithValue("@RowID", RowID_)
@@ -134,7 +134,7 @@ Public Class SK_CertificateTables
       Dim FieldsArray() As Object = {RowID}
       Dim ParametersArray() As Object = {RowID_}
 
-      Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, FieldsArray, ParametersArray)
+      Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, FieldsArray, ParametersArray)
       Cmd.Connection = Connection_
       Cmd.Transaction = Transaction_
       If Cmd.ExecuteNonQuery() > 0 Then
@@ -161,7 +161,7 @@ Public Class SK_CertificateTables
     Dim Cmd As New SqlClient.SqlCommand
     Try
       Cn.Open()
-      Cmd = AmirLibrary.AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+      Cmd = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
       Cmd.Connection = Cn
       Cmd.Parameters.AddWithValue("@RowID", RowID_)
       Da.SelectCommand = Cmd
@@ -279,7 +279,7 @@ Public Class SK_CertificateTables
         .Parameters.AddWithValue("@RowID", RowID_)
       End With
 
-      If CLng(AmirLibrary.AmirValidation.Validating.GetNumericValue(Cmd.ExecuteScalar(), 0D)) = 0 Then
+      If CLng(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd.ExecuteScalar(), 0D)) = 0 Then
         IsUnique_TableOrder = True
       Else
         IsUnique_TableOrder = False
@@ -324,7 +324,7 @@ Public Class SK_CertificateTables
         .Parameters.AddWithValue("@SK_CertificateH_ID", SK_CertificateH_ID_)
       End With
 
-      Get_New_TableOrder = AmirLibrary.AmirValidation.Validating.GetNumericValue(Cmd.ExecuteScalar(), 1D)
+      Get_New_TableOrder = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd.ExecuteScalar(), 1D)
 
     Catch SqlExp As SqlClient.SqlException
       Err_.ErrDesc = SqlExp.Message

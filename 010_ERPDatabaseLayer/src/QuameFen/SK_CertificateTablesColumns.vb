@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports ERP_Common
-Imports AmirLibrary
+Imports WelmeviaLibrary
 Namespace QuameFen
 Public Class SK_CertificateTablesColumns
     Private Const ClassFullName_ As String = "ERP_DatabaseLayer.QuameFen.SK_CertificateTablesColumns."
@@ -77,7 +77,7 @@ Public Class SK_CertificateTablesColumns
             Dim LoginUserID As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
             Dim LoginVersion As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim SQLF_Feilds() As Object = {GN_Company_ID _
                                            , SK_CertificateTables_ID _
                                            , SK_CertificateTablesColumns_ID _
@@ -103,7 +103,7 @@ Public Class SK_CertificateTablesColumns
                                            , UniqueIdentifierValue_ _
                                            }
 
-            SQLC = AmirSQL.SQL_Builder.Build_Insert_Command(TableName_, SQLF_Feilds, SQLF_Values)
+            SQLC = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, SQLF_Feilds, SQLF_Values)
             SQLC.Connection = Connection_
             SQLC.Transaction = Transaction_
             SQLC.ExecuteNonQuery()
@@ -141,7 +141,7 @@ Public Class SK_CertificateTablesColumns
 
             Dim LoginVersion As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
             Dim SQLF_Feilds() As Object = {ColumnCaption _
@@ -159,7 +159,7 @@ Public Class SK_CertificateTablesColumns
                                            , RowUpdateVersion_ _
                                            }
 
-            SQLC = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, SQLF_Feilds, SQLF_Values, "(RowID = @RowID)")
+            SQLC = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, SQLF_Feilds, SQLF_Values, "(RowID = @RowID)")
             SQLC.Connection = Connection_
             SQLC.Transaction = Transaction_
             SQLC.Parameters.AddWithValue("@RowID", RowID_)
@@ -198,7 +198,7 @@ Public Class SK_CertificateTablesColumns
 
             Dim LoginVersion As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
             Dim SQLF_Feilds() As Object = {ColumnWidth _
@@ -216,7 +216,7 @@ Public Class SK_CertificateTablesColumns
                                            , RowUpdateVersion_ _
                                            }
 
-            SQLC = AmirSQL.SQL_Builder.Build_Update_Command(TableName_, SQLF_Feilds, SQLF_Values, "(RowID = @RowID)")
+            SQLC = WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, SQLF_Feilds, SQLF_Values, "(RowID = @RowID)")
             SQLC.Connection = Connection_
             SQLC.Transaction = Transaction_
             SQLC.Parameters.AddWithValue("@RowID", RowID_)
@@ -258,7 +258,7 @@ Public Class SK_CertificateTablesColumns
             Dim SQLW_Values() As Object = {RowID_ _
                                            }
 
-            SQLC = AmirSQL.SQL_Builder.Build_Delete_Command(TableName_, SQLW_Feilds, SQLW_Values)
+            SQLC = WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, SQLW_Feilds, SQLW_Values)
             SQLC.Connection = Connection_
             SQLC.Transaction = Transaction_
             If SQLC.ExecuteNonQuery > 0 Then
@@ -295,7 +295,7 @@ Public Class SK_CertificateTablesColumns
 
         Try
             SQLCN.Open()
-            SQLC = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
+            SQLC = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "RowID = @RowID")
 
             SQLC.Connection = SQLCN
             SQLC.Parameters.AddWithValue("@RowID", RowID_)
@@ -665,7 +665,7 @@ Public Class SK_CertificateTablesColumns
                 .Parameters.AddWithValue("@RowID", RowID_)
 
 
-                If CLng(AmirValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 0)) = 0 Then
+                If CLng(WelmeviaValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 0)) = 0 Then
                     Result = True
                 Else
                     Result = False
@@ -718,7 +718,7 @@ Public Class SK_CertificateTablesColumns
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@SK_CertificateTables_ID", SK_CertificateTables_ID_)
 
-                Result = CLng(AmirValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
+                Result = CLng(WelmeviaValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
             End With
         Catch ex As SqlException
             With PublicVariables.Err_
@@ -767,7 +767,7 @@ Public Class SK_CertificateTablesColumns
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@SK_CertificateTablesColumns_ID", SK_CertificateTablesColumns_ID_)
 
-                Result = CInt(AmirValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
+                Result = CInt(WelmeviaValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
             End With
         Catch ex As SqlException
             With PublicVariables.Err_
@@ -797,7 +797,7 @@ Public Class SK_CertificateTablesColumns
             Dim Count As Int32 = 0
             Dim DT_Child As DataTable = Select_All_2(Enums.IsActive.All, SK_CertificateTablesColumns_ID_, "")
             For I As Integer = 0 To DT_Child.Rows.Count - 1
-                Dim RowID_ As Int64 = CLng(AmirValidation.Validating.GetNumericValue(DT_Child.Rows(I).Item(RowID), -1))
+                Dim RowID_ As Int64 = CLng(WelmeviaValidation.Validating.GetNumericValue(DT_Child.Rows(I).Item(RowID), -1))
                 If Get_Count_Childs(RowID_) = 0 Then
                     Count = Count + 1
                 Else
@@ -849,7 +849,7 @@ Public Class SK_CertificateTablesColumns
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@SK_CertificateTables_ID", SK_CertificateTables_ID_)
                 .Parameters.AddWithValue("@ColumnOrder", ColumnOrder_)
-                Result = CLng(AmirValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
+                Result = CLng(WelmeviaValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
             End With
         Catch ex As SqlException
             With PublicVariables.Err_
@@ -895,7 +895,7 @@ Public Class SK_CertificateTablesColumns
             SQLC.CommandText = QueryStr
             SQLC.Parameters.AddWithValue("@RowID", RowID_)
 
-            Result = AmirValidation.Validating.GetStringValue(SQLC.ExecuteScalar, "")
+            Result = WelmeviaValidation.Validating.GetStringValue(SQLC.ExecuteScalar, "")
         Catch ex As SqlException
             With PublicVariables.Err_
                 .ErrDesc = ex.Message

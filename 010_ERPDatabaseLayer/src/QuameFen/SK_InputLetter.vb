@@ -77,7 +77,7 @@ Public Class SK_InputLetter
             Dim CurrentCompanyID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim CurrentUserID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim ColumnNames_() As Object = {GN_Company_ID, GN_Person_GN_Fix_PersonType_ID, SC_UserInfo_ID, LetterSubject, FDate, LetterNo, ReferenceNo, LetterSummary, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
             Dim Values_() As Object = {CurrentCompanyID_, GN_Person_GN_Fix_PersonType_ID_, SC_UserInfo_ID_, LetterSubject_, FDate_, LetterNo_, ReferenceNo_, LetterSummary_, RowDesc_, CurrentUserID_, FDateInsert_, FTimeInsert_, UniqueIdentifierValue_}
@@ -123,7 +123,7 @@ Public Class SK_InputLetter
 
             Dim CurrentUserID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -4,10 +4,10 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports ERP_Common
 Imports ERP_Common.Common
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.FarsiDate
-Imports AmirLibrary.AmirValidation
-Imports AmirLibrary
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.FarsiDate
+Imports WelmeviaLibrary.WelmeviaValidation
+Imports WelmeviaLibrary
 
 Namespace QuameFen
     Public Class SK_SaleBeforeInvoiceH
@@ -99,7 +99,7 @@ Namespace QuameFen
                 Dim F006 As Integer = CInt(CurrentCompanyInfo_.RowID)
                 Dim F007 As Integer = CInt(CurrentUserInfo_.RowID)
                 Dim F008 As String = strFarsiDate
-                Dim F009 As String = AmirLibrary.Common.Common.MyFormatTime
+                Dim F009 As String = WelmeviaLibrary.Common.Common.MyFormatTime
 
                 Dim ObjectField() As Object = { _
                                               GN_Company_ID, _
@@ -182,7 +182,7 @@ Namespace QuameFen
                 ' ========================================================================================
                 Dim UpdatedBy_ As Integer = CInt(CurrentUserInfo_.RowID)
                 Dim FDateUpdate_ As String = strFarsiDate
-                Dim FTimeUpdate_ As String = AmirLibrary.Common.Common.MyFormatTime
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -106,7 +106,7 @@ Public Class SK_SaleInvoiceD_ReceiptD
 			Dim _GN_Company_ID As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
 			Dim CurrentUserRowID_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
 			Dim CurrentFDate_ As String = FarsiDate.strFarsiDate
-			Dim CurrentFTime_ As String = Common.Common.MyFormatTime()
+			Dim CurrentFTime_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 			Dim F_() As Object
 			F_ = New Object() {GN_Company_ID, _

@@ -73,7 +73,7 @@ Public Class SK_Specialist
             Dim InsertedBy_ As Int32 = CurrentUserInfo_.RowID
 
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim Values() As Object = {GN_Company_ID, RowName, SC_UserInfo_ID, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
             Dim ParamValues() As Object = {GN_Company_ID_, RowName_, SC_UserInfo_ID_, RowDesc_, UniqueIdentifierValue_, InsertedBy_, FDateInsert_, FTimeInsert_}
@@ -111,7 +111,7 @@ Public Class SK_Specialist
 
             Dim UpdatedBy_ As Int32 = CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports ERP_Common
-Imports AmirLibrary
+Imports WelmeviaLibrary
 
 Namespace QuameFen
 Public Class SK_b_outbox
@@ -45,7 +45,7 @@ Public Class SK_b_outbox
         Dim Command_ As SqlCommand = New SqlCommand
         Try
             Connection_.Open()
-            Command_ = AmirSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "ID = @RowID")
+            Command_ = WelmeviaSQL.SQL_Builder.Build_SelectAll_Command(TableName_, "ID = @RowID")
             Command_.Connection = Connection_
             Command_.Parameters.AddWithValue("@RowID", RowID_)
 

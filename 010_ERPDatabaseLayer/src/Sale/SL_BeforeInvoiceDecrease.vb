@@ -71,7 +71,7 @@ Public Class SL_BeforeInvoiceDecrease
             Dim CurrentCompanyID As Integer = CType(PublicVariables.CurrentCompanyInfo_.RowID, Integer)
             Dim CurrentUserID As Integer = CType(PublicVariables.CurrentUserInfo_.RowID, Integer)
             Dim CurrentFDate As String = FarsiDate.strFarsiDate
-            Dim CurrentFTime As String = Common.Common.MyFormatTime
+            Dim CurrentFTime As String = WelmeviaLibrary.Common.Common.MyFormatTime
 
             Dim FieldsName_() As Object = {GN_Company_ID, SL_BeforeInvoiceH_ID, SL_InvoiceDecreaseType_ID, SL_Fix_PercentOrPrice_ID, DecreasePercent, DecreaseTot, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}
             Dim FiledsValue_() As Object = {CurrentCompanyID, SL_BeforeInvoiceH_ID_, SL_InvoiceDecreaseType_ID_, SL_Fix_PercentOrPrice_ID_, DecreasePercent_, DecreaseTot_, RowDesc_, CurrentUserID, CurrentFDate, CurrentFTime, UniqueIdentifierValue_}

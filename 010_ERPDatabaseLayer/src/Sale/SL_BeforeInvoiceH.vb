@@ -110,7 +110,7 @@ Public Class SL_BeforeInvoiceH
             Dim GN_Company_ID_ As Int32 = CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Int32 = CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim RowUpdateVersion_ As Int32 = 0
 
             Dim DiscountPercent_ As Decimal = 0
@@ -229,7 +229,7 @@ Public Class SL_BeforeInvoiceH
 
             Dim UpdatedBy_ As Int32 = CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -302,7 +302,7 @@ Public Class SL_BeforeInvoiceH
 
             Dim UpdatedBy_ As Int32 = CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -364,7 +364,7 @@ Public Class SL_BeforeInvoiceH
 
             Dim UpdatedBy_ As Int32 = CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -417,7 +417,7 @@ Public Class SL_BeforeInvoiceH
         Dim cmd As New SqlCommand
         Try
             Dim GN_Appendix As New GN_Appendix(Transaction_, Connection_)
-            If GN_Appendix.Delete_(GN_Fix_AppendixType.BeforeInvoice, RowID_) = False Then Return ReturnValue
+            If GN_Appendix.Delete_(GN_Fix_AppendixType.SL_BeforeInvoiceH, RowID_) = False Then Return ReturnValue
 
             Dim SL_BeforeInvoiceD As New SL_BeforeInvoiceD(Transaction_, Connection_)
             If SL_BeforeInvoiceD.Delete_4(RowID_) = False Then Return ReturnValue

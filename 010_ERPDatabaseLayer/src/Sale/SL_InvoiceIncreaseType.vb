@@ -103,7 +103,7 @@ Public Class SL_InvoiceIncreaseType
             Dim _InsertedBy As Integer = CurrentUserInfo_.RowID
 
             Dim _FDateInsert As String = FarsiDate.strFarsiDate
-            Dim _FTimeInsert As String = Common.Common.MyFormatTime()
+            Dim _FTimeInsert As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 
             Dim ColumnsArray As Object() = New Object(6) {GN_Company_ID, RowName, RowDesc, UniqueIdentifierValue, InsertedBy _
@@ -160,7 +160,7 @@ Public Class SL_InvoiceIncreaseType
             Dim _UpdatedBy As Integer = CurrentUserInfo_.RowID
 
             Dim _FDateUpdate As String = FarsiDate.strFarsiDate
-            Dim _FTimeUpdate As String = Common.Common.MyFormatTime()
+            Dim _FTimeUpdate As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim _nowTime As String = "<<Sql_Keyword>> GETDATE() "
             Dim _VersionPlus As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

@@ -65,7 +65,7 @@ Public Class SE_IndicatorBook
             Dim CompanyInfo_GN_Company_ID As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
             Dim UserInfo_SC_UserInfo_ID As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim DateInsert_FarsiDate As String = FarsiDate.strFarsiDate
-            Dim TimeInsert_FormatTime As String = Common.Common.MyFormatTime()
+            Dim TimeInsert_FormatTime As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim Fields_() As Object = _
                         {GN_Company_ID, _
                          SE_SecretariatUnit_ID, _
@@ -116,7 +116,7 @@ Public Class SE_IndicatorBook
         Try
             Dim UserInfo_SC_UserInfo_ID As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim DateUpdate_FarsiDate As String = FarsiDate.strFarsiDate
-            Dim TimeUpdate_FormatTime As String = Common.Common.MyFormatTime()
+            Dim TimeUpdate_FormatTime As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (" & RowUpdateVersion & " + 1) "

@@ -174,7 +174,7 @@ Public Class SC_AppUserSettings
     End Try
   End Function
 
-  Public Function Update_(ByVal RowID_ As Int64, ByVal TR_Coffer_ID_, ByVal IsFormOwnerActive_ As Boolean, ByVal GN_Person_GN_Fix_PersonType_ID_Personnel_, ByVal BN_IsCanForceDelete_ As Boolean, ByVal AC_IsCanDeleteAutomaticDocuments_ As Boolean, ByVal MobileForSMS_ As String, ByVal IsShowInMdiParent_ As Boolean) As Boolean
+  Public Function Update_(ByVal RowID_ As Int64, ByVal TR_Coffer_ID_ As Object, ByVal IsFormOwnerActive_ As Boolean, ByVal GN_Person_GN_Fix_PersonType_ID_Personnel_ As Object, ByVal BN_IsCanForceDelete_ As Boolean, ByVal AC_IsCanDeleteAutomaticDocuments_ As Boolean, ByVal MobileForSMS_ As String, ByVal IsShowInMdiParent_ As Boolean) As Boolean
     Update_ = False
     Dim Cmd As New SqlCommand
 
@@ -303,7 +303,7 @@ Public Class SC_AppUserSettings
   ''' Sets only the default secretariat unit. -1 becomes NULL. No audit fields or version are
   ''' written.
   ''' </summary>
-  Public Function Update_SE_SecretariatUnit_ID_Default(ByVal RowID_ As Int64, ByVal SE_SecretariatUnit_ID_Default_) As Boolean
+  Public Function Update_SE_SecretariatUnit_ID_Default(ByVal RowID_ As Int64, ByVal SE_SecretariatUnit_ID_Default_ As Object) As Boolean
     Update_SE_SecretariatUnit_ID_Default = False
     Dim Cmd As New SqlCommand
 
@@ -348,7 +348,7 @@ Public Class SC_AppUserSettings
   ''' Sets only the first default indicator book. -1 becomes NULL. No audit fields or version are
   ''' written.
   ''' </summary>
-  Public Function Update_SE_IndicatorBook_ID_Default(ByVal RowID_ As Int64, ByVal SE_IndicatorBook_ID_Default_) As Boolean
+  Public Function Update_SE_IndicatorBook_ID_Default(ByVal RowID_ As Int64, ByVal SE_IndicatorBook_ID_Default_ As Object) As Boolean
     Update_SE_IndicatorBook_ID_Default = False
     Dim Cmd As New SqlCommand
 
@@ -391,7 +391,7 @@ Public Class SC_AppUserSettings
   ''' Sets only the second default indicator book, independent of the first. -1 becomes NULL. No
   ''' audit fields or version are written.
   ''' </summary>
-  Public Function Update_SE_IndicatorBook_ID_Default_2(ByVal RowID_ As Int64, ByVal SE_IndicatorBook_ID_Default_2_) As Boolean
+  Public Function Update_SE_IndicatorBook_ID_Default_2(ByVal RowID_ As Int64, ByVal SE_IndicatorBook_ID_Default_2_ As Object) As Boolean
     Update_SE_IndicatorBook_ID_Default_2 = False
     Dim Cmd As New SqlCommand
 
@@ -433,7 +433,7 @@ Public Class SC_AppUserSettings
   ''' <summary>
   ''' Sets only the default archive unit. -1 becomes NULL. No audit fields or version are written.
   ''' </summary>
-  Public Function Update_AR_ArchiveUnit_ID_Default(ByVal RowID_ As Int64, ByVal AR_ArchiveUnit_ID_Default_) As Boolean
+  Public Function Update_AR_ArchiveUnit_ID_Default(ByVal RowID_ As Int64, ByVal AR_ArchiveUnit_ID_Default_ As Object) As Boolean
     Update_AR_ArchiveUnit_ID_Default = False
     Dim Cmd As New SqlCommand
 

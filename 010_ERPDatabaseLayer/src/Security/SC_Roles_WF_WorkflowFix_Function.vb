@@ -3,12 +3,12 @@ Option Explicit On
 
 Imports System.Data
 Imports System.Data.SqlClient
-Imports AmirLibrary.Msg
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.FarsiDate
+Imports WelmeviaLibrary.Msg
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.FarsiDate
 Imports ERP_Common.PublicVariables
-Imports AmirLibrary.AmirValidation
-Imports AmirLibrary.Common
+Imports WelmeviaLibrary.WelmeviaValidation
+Imports WelmeviaLibrary.Common
 
 Namespace Security
     Public Class SC_Roles_WF_WorkflowFix_Function

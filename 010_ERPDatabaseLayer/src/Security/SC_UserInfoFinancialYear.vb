@@ -64,7 +64,7 @@ Public Class SC_UserInfoFinancialYear
             Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
 
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim Arr_() As Object = {SC_UserInfo_ID, AC_FinancialYear_ID, InsertedBy, FDateInsert, FTimeInsert}
             Dim Vall_() As Object = {SC_UserInfo_ID_, AC_FinancialYear_ID_, InsertedBy_, FDateInsert_, FTimeInsert_}
             Com = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, Arr_, Vall_)

@@ -55,7 +55,7 @@ Namespace Security
             Try
                 Dim InsertedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Cmd = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_,
                          New Object() {[SC_UserInfo_ID], [GN_Company_ID], [InsertedBy], [FDateInsert], [FTimeInsert]},

@@ -60,7 +60,7 @@ Public Class SC_UserInfoRestrictedAccountTree
         Try
             Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim ColumnName(4) As Object
             ColumnName(0) = AC_AccountTree_ID

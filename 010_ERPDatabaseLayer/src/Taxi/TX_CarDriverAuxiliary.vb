@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
-Imports AmirLibrary.FarsiDate
-Imports AmirLibrary.Common.Common
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.AmirValidation
+Imports WelmeviaLibrary.FarsiDate
+Imports WelmeviaLibrary.Common.Common
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.WelmeviaValidation
 Imports ERP_Common
 Imports ERP_Common.PublicVariables
 
@@ -77,7 +77,7 @@ Public Class TX_CarDriverAuxiliary
             Dim IsCurrent_ As Boolean = False
             Dim GN_Company_ID_ As Int32 = CInt(CurrentCompanyInfo_.RowID)
             Dim InsertedBy_ As Int32 = CInt(CurrentUserInfo_.RowID)
-            Dim FDateInsert_ As String = AmirLibrary.FarsiDate.strFarsiDate
+            Dim FDateInsert_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
             Dim FTimeInsert_ As String = MyFormatTime()
 
             Dim FieldsArray_() As Object = {TX_Car_ID, TX_Driver_ID, FDateStartAuxiliary, FDateEndAuxiliary _
@@ -134,7 +134,7 @@ Public Class TX_CarDriverAuxiliary
         Try
 
             Dim UpdatedBy_ As Int32 = CInt(CurrentUserInfo_.RowID)
-            Dim FDateUpdate_ As String = AmirLibrary.FarsiDate.strFarsiDate
+            Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
             Dim FTimeUpdate_ As String = MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -191,7 +191,7 @@ Public Class TX_CarDriverAuxiliary
         Try
 
             Dim UpdatedBy_ As Int32 = CInt(CurrentUserInfo_.RowID)
-            Dim FDateUpdate_ As String = AmirLibrary.FarsiDate.strFarsiDate
+            Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
             Dim FTimeUpdate_ As String = MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -249,7 +249,7 @@ Public Class TX_CarDriverAuxiliary
 
             Dim IsCurrent_ As Boolean = False
             Dim UpdatedBy_ As Int32 = CInt(CurrentUserInfo_.RowID)
-            Dim FDateUpdate_ As String = AmirLibrary.FarsiDate.strFarsiDate
+            Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
             Dim FTimeUpdate_ As String = MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

@@ -387,7 +387,7 @@ Public Class TR_Draft
         Dim DD_ As New ERP_DatabaseLayer.Accounting.AC_DocD
         Dim DH_ As New ERP_DatabaseLayer.Accounting.AC_DocH
         Dim AC_DocH_ID_ As Long = -1
-        AC_DocH_ID_ = DD_.Get_AC_DocH_ID(AC_Fix_AutoDoc.Treasury_TR_Draft_DocRecordBack, RowID_)
+        AC_DocH_ID_ = DD_.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.Treasury_TR_Draft_DocRecordBack, RowID_)
         If AC_DocH_ID_ <> -1 Then
             Dim AC_DH_Temp As DataTable = DH_.Select_By_RowID(AC_DocH_ID_)
             Dim AC_FinancialYear_ID_ As Long = -1
@@ -425,7 +425,7 @@ EndProc:
         Dim DD_ As New ERP_DatabaseLayer.Accounting.AC_DocD
         Dim DH_ As New ERP_DatabaseLayer.Accounting.AC_DocH
         Dim AC_DocH_ID_ As Long = -1
-        AC_DocH_ID_ = DD_.Get_AC_DocH_ID(AC_Fix_AutoDoc.Treasury_TR_Draft_DocRecordBack, RowID_)
+        AC_DocH_ID_ = DD_.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.Treasury_TR_Draft_DocRecordBack, RowID_)
         If AC_DocH_ID_ <> -1 Then
             Dim AC_DH_Temp As DataTable = DH_.Select_By_RowID(AC_DocH_ID_)
             Dim AC_FinancialYear_ID_ As Long = -1

@@ -73,7 +73,7 @@ Public Class TR_BankAccount
             Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
 
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
 
             Dim Column() As Object = New Object() { _
@@ -142,7 +142,7 @@ Public Class TR_BankAccount
             Dim UpdatedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
 
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

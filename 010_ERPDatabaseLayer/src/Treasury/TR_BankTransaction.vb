@@ -733,10 +733,10 @@ Public Class TR_BankTransaction
         Dim AC_DocH_ID_ As Long = -1
         Select Case TR_Fix_BankTransactionType_ID_
             Case TR_Fix_BankTransactionType.دریافت
-                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(AC_Fix_AutoDoc.دریافت_نقدی, RowID_)
+                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.دریافت_نقدی, RowID_)
 
             Case TR_Fix_BankTransactionType.پرداخت
-                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(AC_Fix_AutoDoc.پرداخت_نقدی, RowID_)
+                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.پرداخت_نقدی, RowID_)
         End Select
         If AC_DocH_ID_ <> -1 Then
             Dim _DocH As DataTable = DocH.Select_By_RowID(AC_DocH_ID_)
@@ -789,10 +789,10 @@ ExitLine:
         Dim AC_DocH_ID_ As Long = -1
         Select Case TR_Fix_BankTransactionType_ID_
             Case TR_Fix_BankTransactionType.دریافت
-                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(AC_Fix_AutoDoc.دریافت_نقدی, RowID_)
+                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.دریافت_نقدی, RowID_)
 
             Case TR_Fix_BankTransactionType.پرداخت
-                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(AC_Fix_AutoDoc.پرداخت_نقدی, RowID_)
+                AC_DocH_ID_ = DocD.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.پرداخت_نقدی, RowID_)
         End Select
         If AC_DocH_ID_ <> -1 Then
             Dim _DocH As DataTable = DocH.Select_By_RowID(AC_DocH_ID_)

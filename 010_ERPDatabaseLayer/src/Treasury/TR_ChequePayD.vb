@@ -133,7 +133,7 @@ Public Class TR_ChequePayD
             Dim InsertedBy_ As Integer = ERP_Common.PublicVariables.CurrentUserInfo_.RowID
 
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             '--------------------------------------------------------------------------------------------------------------------------------------
             Dim StructNames(20 - 1) As Object
@@ -233,7 +233,7 @@ Public Class TR_ChequePayD
             Dim UpdatedBy_ As Integer = ERP_Common.PublicVariables.CurrentUserInfo_.RowID
 
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
@@ -307,7 +307,7 @@ Public Class TR_ChequePayD
             Dim UpdatedBy_ As Integer = ERP_Common.PublicVariables.CurrentUserInfo_.RowID
 
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

@@ -134,7 +134,7 @@ Public Class TR_ChequeRecH
             Dim GN_Company_ID_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim UserID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim Cols_Name() As Object = { _
             GN_Company_ID _
@@ -260,7 +260,7 @@ Public Class TR_ChequeRecH
             End If
             Dim UserID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim ControlDate As String = "<<Sql_Keyword>> GETDATE() "
             Dim ControlVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -358,7 +358,7 @@ Public Class TR_ChequeRecH
 
             Dim UserID_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
             Dim ControlDate As String = "<<Sql_Keyword>> GETDATE() "
             Dim ControlVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -100,7 +100,7 @@ Public Class TR_RecPayH
             Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
 
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-            Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+            Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim InsertFields(16) As Object
             InsertFields(00) = GN_Company_ID
@@ -200,7 +200,7 @@ Public Class TR_RecPayH
             Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
 
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+            Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "

@@ -79,7 +79,7 @@ Namespace Treasury
                 Dim LocalGN_Company_ID_ As Integer = CurrentCompanyInfo_.RowID
                 Dim UserID_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
-                Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
+                Dim FTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
 
                 Dim FieldsName_() As Object = {GN_Company_ID, TR_SafteH_ID, TR_SafteD_ID, FDate, TR_Fix_SafteAction_ID, _
                                                TR_RecPayH_ID, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
@@ -119,7 +119,7 @@ Namespace Treasury
             Try
                 Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
@@ -159,7 +159,7 @@ Namespace Treasury
             Try
                 Dim UpdatedBy_ As Integer = CurrentUserInfo_.RowID
                 Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
-                Dim FTimeUpdate_ As String = Common.Common.MyFormatTime()
+                Dim FTimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime()
                 Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
                 Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 

@@ -370,7 +370,7 @@ Public Class WH_InputDocH
             End If
 
             Dim AC_DocD_ As New AC_DocD(Me.Transaction_, Me.Connection_)
-            If AC_DocD_.Delete_2(AC_Fix_AutoDoc.WH_InputDocH, RowID_, False) = False Then
+            If AC_DocD_.Delete_2(Enums.AC_Fix_AutoDoc.WH_InputDocH, RowID_, False) = False Then
                 Exit Try
             End If
 
@@ -1376,7 +1376,7 @@ Public Class WH_InputDocH
                 Dim AC_DocD_ As New AC_DocD
                 Dim AC_DocH_ As New AC_DocH
 
-                Dim AC_DocH_ID_ As Int64 = AC_DocD_.Get_AC_DocH_ID(AC_Fix_AutoDoc.WH_InputDocH, RowID_)
+                Dim AC_DocH_ID_ As Int64 = AC_DocD_.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.WH_InputDocH, RowID_)
 
                 If AC_DocH_ID_ <> -1 Then
 
@@ -1436,7 +1436,7 @@ Public Class WH_InputDocH
                 Dim AC_DocD_ As New AC_DocD
                 Dim AC_DocH_ As New AC_DocH
 
-                Dim AC_DocH_ID_ As Int64 = AC_DocD_.Get_AC_DocH_ID(AC_Fix_AutoDoc.WH_InputDocH, RowID_)
+                Dim AC_DocH_ID_ As Int64 = AC_DocD_.Get_AC_DocH_ID(Enums.AC_Fix_AutoDoc.WH_InputDocH, RowID_)
 
                 If AC_DocH_ID_ <> -1 Then
 

@@ -60,7 +60,7 @@ Public Class WH_OutputDocHTypeAccounting
             Dim CurrentUserID_ As Integer = CurrentUserInfo_.RowID
 
             Dim DateInsert_ As String = FarsiDate.strFarsiDate
-            Dim TimeInsert_ As String = Common.Common.MyFormatTime
+            Dim TimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim FieldName_() As Object = {GN_Company_ID, RowName, RowDesc, UniqueIdentifierValue, InsertedBy, FDateInsert, FTimeInsert}
             Dim FieldValue_() As Object = {CurrentCompanyID_, RowName_, RowDesc_, UniqueIdentifierValue_, CurrentUserID_, DateInsert_, TimeInsert_}
             Cmd_ = WelmeviaSQL.SQL_Builder.Build_Insert_Command(TableName_, FieldName_, FieldValue_)
@@ -93,7 +93,7 @@ Public Class WH_OutputDocHTypeAccounting
             Dim CurrentUserID_ As Integer = CurrentUserInfo_.RowID
 
             Dim DateUpdate_ As String = FarsiDate.strFarsiDate
-            Dim TimeUpdate_ As String = Common.Common.MyFormatTime
+            Dim TimeUpdate_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
             Dim UpdServerDT_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim CurrentUpdateVersion_ As String = "<<Sql_Keyword>> (" & RowUpdateVersion & " + 1) "
 

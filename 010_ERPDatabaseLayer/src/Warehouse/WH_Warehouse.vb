@@ -2,12 +2,12 @@ Imports ERP_Common
 Imports ERP_Common.PublicVariables
 Imports System.Data.SqlClient
 Imports ERP_Common.Enums
-Imports AmirLibrary
-Imports AmirLibrary.FarsiDate
-Imports AmirLibrary.Common.Common
-Imports AmirLibrary.AmirSQL
-Imports AmirLibrary.AmirValidation
-Imports AmirLibrary.AmirErrorManager.AmirErrorManagerClass
+Imports WelmeviaLibrary
+Imports WelmeviaLibrary.FarsiDate
+Imports WelmeviaLibrary.Common.Common
+Imports WelmeviaLibrary.WelmeviaSQL
+Imports WelmeviaLibrary.WelmeviaValidation
+Imports WelmeviaLibrary.AmirErrorManager.AmirErrorManagerClass
 
 Namespace Warehouse
 
@@ -336,10 +336,10 @@ Public Class WH_Warehouse
                 .CommandText = SqlTxt_
                 .Parameters.AddWithValue("@GN_Company_ID", CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@RowName", RowName_)
-                .Parameters.AddWithValue("@RowName_Farsi", AmirLibrary.AmirValidation.Validating.GetFarsi(RowName_))
-                .Parameters.AddWithValue("@RowName_Arabic", AmirLibrary.AmirValidation.Validating.GetArabic(RowName_))
+                .Parameters.AddWithValue("@RowName_Farsi", WelmeviaLibrary.WelmeviaValidation.Validating.GetFarsi(RowName_))
+                .Parameters.AddWithValue("@RowName_Arabic", WelmeviaLibrary.WelmeviaValidation.Validating.GetArabic(RowName_))
                 .Parameters.AddWithValue("@RowID", RowID_)
-                If Convert.ToInt64(AmirLibrary.AmirValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, 0)) = 0 Then
+                If Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, 0)) = 0 Then
                     Result_ = True
                 Else
                     Result_ = False
@@ -381,7 +381,7 @@ Public Class WH_Warehouse
                 .CommandType = CommandType.Text
                 .CommandText = SqlTxt_
                 .Parameters.AddWithValue("@RowID", RowID_)
-                Result_ = Convert.ToInt32(AmirLibrary.AmirValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, -1))
+                Result_ = Convert.ToInt32(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, -1))
             End With
         Catch SqlExcept As SqlException
             Err_.ErrDesc = SqlExcept.Message
@@ -419,7 +419,7 @@ Public Class WH_Warehouse
                 .CommandType = CommandType.Text
                 .CommandText = SqlTxt_
                 .Parameters.AddWithValue("@RowID", RowID_)
-                Result_ = AmirLibrary.AmirValidation.Validating.GetStringValue(Cmd_.ExecuteScalar, "")
+                Result_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Cmd_.ExecuteScalar, "")
             End With
         Catch SqlExcept As SqlException
             Err_.ErrDesc = SqlExcept.Message

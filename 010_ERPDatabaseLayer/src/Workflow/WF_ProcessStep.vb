@@ -325,9 +325,9 @@ Public Class WF_ProcessStep
                 Case ERP_Common.Enums.IsActive.All
                     _IsActive = ""
                 Case ERP_Common.Enums.IsActive.Deactive
-                    _IsActive = "and (A.IsActive=1)"
-                Case ERP_Common.Enums.IsActive.Active
                     _IsActive = "and (A.IsActive=0)"
+                Case ERP_Common.Enums.IsActive.Active
+                    _IsActive = "and (A.IsActive=1)"
             End Select
 
             Fields = ""

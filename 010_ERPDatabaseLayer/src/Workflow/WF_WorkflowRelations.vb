@@ -366,7 +366,7 @@ Public Class WF_WorkflowRelations
             With _Command
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@SC_UserInfo_ID", PublicVariables.CurrentUserInfo_.RowID)
-                .Parameters.AddWithValue("@WF_Fix_FunctionType_ID", WF_Fix_FunctionType.System)
+                .Parameters.AddWithValue("@WF_Fix_FunctionType_ID", Enums.WF_Fix_FunctionType.System)
             End With
 
             _adapter.SelectCommand = _Command
@@ -429,7 +429,7 @@ Public Class WF_WorkflowRelations
             If dtWF_Fix_Function.Rows.Count > 0 Then WF_Fix_FunctionType_ID_Left_ = Validating.GetNumericValue(dtWF_Fix_Function.Rows(0)("WF_Fix_FunctionType_ID"), -1)
 
             IsPointer_Left = False
-            If WF_Fix_FunctionType_ID_Left_ = WF_Fix_FunctionType.Pointer Then IsPointer_Left = True
+            If WF_Fix_FunctionType_ID_Left_ = Enums.WF_Fix_FunctionType.Pointer Then IsPointer_Left = True
 
             Dim strSelect, strSQL As String
 
@@ -558,7 +558,7 @@ Public Class WF_WorkflowRelations
             With _Command
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@WF_Workflow_ID", WF_Workflow_ID_)
-                .Parameters.AddWithValue("@WF_Fix_Function_ID", WF_Fix_FunctionType.System)
+                .Parameters.AddWithValue("@WF_Fix_Function_ID", Enums.WF_Fix_FunctionType.System)
             End With
 
             Result = Validating.GetNumericValue(_Command.ExecuteScalar, -1)
