@@ -27,22 +27,22 @@ Public Class SmsTests
         End Sub
     End Class
 
-    Private Shared Sub Prepare(ByVal sms As Object, ByVal text As String, ByVal dcs As SMS.Encoder.SMS.ENUM_TP_DCS)
-        sms.ServiceCenterNumber = "9891100500"
-        sms.TP_Status_Report_Request = SMS.Encoder.SMS.ENUM_TP_SRI.Request_SMS_Report
-        sms.TP_Destination_Address = "989121234567"
-        sms.TP_Data_Coding_Scheme = dcs
-        sms.TP_Message_Reference = 0
-        sms.TP_Validity_Period = SMS.Encoder.SMS.ENUM_TP_VALID_PERIOD.Maximum
-        sms.TP_User_Data = text
+    Private Shared Sub Prepare(ByVal msg As Object, ByVal text As String, ByVal dcs As SMS.Encoder.SMS.ENUM_TP_DCS)
+        msg.ServiceCenterNumber = "9891100500"
+        msg.TP_Status_Report_Request = SMS.Encoder.SMS.ENUM_TP_SRI.Request_SMS_Report
+        msg.TP_Destination_Address = "989121234567"
+        msg.TP_Data_Coding_Scheme = dcs
+        msg.TP_Message_Reference = 0
+        msg.TP_Validity_Period = SMS.Encoder.SMS.ENUM_TP_VALID_PERIOD.Maximum
+        msg.TP_User_Data = text
     End Sub
 
     <Fact>
     Public Sub EncodesShortPersianTextAsOneUcs2Pdu()
         Dim text As String = "سلام، پیامک آزمایشی"
-        Dim sms As New SMS.Encoder.SMS
-        Prepare(sms, text, SMS.Encoder.SMS.ENUM_TP_DCS.UCS2)
-        Dim hex As String = sms.GetSMSPDUCode()
+        Dim msg As New SMS.Encoder.SMS
+        Prepare(msg, text, SMS.Encoder.SMS.ENUM_TP_DCS.UCS2)
+        Dim hex As String = msg.GetSMSPDUCode()
         Dim pdu As New Pdu(hex)
 
         Assert.Equal("06918919015000", pdu.SmscHex)      ' 6 octets, international, 98 91 10 05 00 swapped
@@ -59,9 +59,9 @@ Public Class SmsTests
     <Fact>
     Public Sub SplitsLongPersianTextIntoConcatenatedParts()
         Dim text As String = String.Concat(Enumerable.Repeat("این یک پیامک بلند فارسی است. ", 6))   ' 174 characters
-        Dim sms As New SMS.Encoder.ConcatenatedShortMessage
-        Prepare(sms, text, SMS.Encoder.SMS.ENUM_TP_DCS.UCS2)
-        Dim parts As Pdu() = sms.GetEMSPDUCode().Select(Function(h) New Pdu(h)).ToArray()
+        Dim msg As New SMS.Encoder.ConcatenatedShortMessage
+        Prepare(msg, text, SMS.Encoder.SMS.ENUM_TP_DCS.UCS2)
+        Dim parts As Pdu() = msg.GetEMSPDUCode().Select(Function(h) New Pdu(h)).ToArray()
 
         Assert.Equal(3, parts.Length)                           ' 67 + 67 + 40 characters
         Dim joined As New StringBuilder
@@ -78,9 +78,9 @@ Public Class SmsTests
 
     <Fact>
     Public Sub PacksDefaultAlphabetIntoSeptets()
-        Dim sms As New SMS.Encoder.SMS
-        Prepare(sms, "hellohello", SMS.Encoder.SMS.ENUM_TP_DCS.DefaultAlphabet)
-        Dim pdu As New Pdu(sms.GetSMSPDUCode())
+        Dim msg As New SMS.Encoder.SMS
+        Prepare(msg, "hellohello", SMS.Encoder.SMS.ENUM_TP_DCS.DefaultAlphabet)
+        Dim pdu As New Pdu(msg.GetSMSPDUCode())
 
         Assert.Equal(0, pdu.Dcs)
         Assert.Equal(10, pdu.Udl)                               ' septets
@@ -89,9 +89,9 @@ Public Class SmsTests
 
     <Fact>
     Public Sub LongDefaultAlphabetPartsLeaveRoomForTheHeader()
-        Dim sms As New SMS.Encoder.ConcatenatedShortMessage
-        Prepare(sms, New String("a"c, 200), SMS.Encoder.SMS.ENUM_TP_DCS.DefaultAlphabet)
-        Dim parts As Pdu() = sms.GetEMSPDUCode().Select(Function(h) New Pdu(h)).ToArray()
+        Dim msg As New SMS.Encoder.ConcatenatedShortMessage
+        Prepare(msg, New String("a"c, 200), SMS.Encoder.SMS.ENUM_TP_DCS.DefaultAlphabet)
+        Dim parts As Pdu() = msg.GetEMSPDUCode().Select(Function(h) New Pdu(h)).ToArray()
 
         Assert.Equal(2, parts.Length)
         Assert.Equal(7 + 153, parts(0).Udl)                     ' 6 header octets take 7 septets, then 153 of text

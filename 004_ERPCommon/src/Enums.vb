@@ -80,7 +80,7 @@ Public Class Enums
         Financial_Documents = خزانه_داری
         SanadeAnzebati = خزانه_داری
         نرم_افزار = خزانه_داری
-        پیامک = بانکداری
+        پیامک = GN_Fix_SpecialAccounts.BN_سرفصل_درآمد_آبونمان_پیامک_در_بانکداری
     End Enum
 
     ''' <summary>
@@ -334,6 +334,16 @@ Public Class Enums
         جستجوی_تاریخ = تاریخ
         جستجوی_سریال_سند = شماره_سند
         جستجوی_همه = بدون_فیلتر
+        ByBoth = بدون_فیلتر
+        DocSearchByDocDate = تاریخ
+        DocSearchByDocNO = شماره_سند
+        DocSearchByDocNew = بدون_فیلتر
+        DateInterval = تاریخ
+        ManyDoc = بدون_فیلتر
+        IsTransfered = بدون_فیلتر
+        DatePeriod = تاریخ
+        NumberPeriod = شماره_سند
+        SearchByFDateANDDocNo = بدون_فیلتر
     End Enum
 
     ''' <summary>
@@ -1481,6 +1491,9 @@ Public Class Enums
         مجموعه_کالا = 2
 
         Complex = مجموعه_کالا
+        KalayeDastejat = مجموعه_کالا
+        FinalGo = مجموعه_کالا
+        [Set] = مجموعه_کالا
     End Enum
 
     ''' <summary>
@@ -1501,6 +1514,7 @@ Public Class Enums
 
         PR_InvoiceH = خرید
         SL_InvoiceReturnH = برگشت_از_فروش
+        PurchaseInvoice = خرید
     End Enum
 
     Public Enum WH_Fix_InputDocHType_2
@@ -2029,6 +2043,15 @@ Public Class Enums
         سرفصل_موجودی_کالا__برای_نوع_حواله_از_نظر_حسابداری = 55
         سرفصل_بهای_تمام_شده_کالای_فروش_رفته__برای__نوع_حواله_از_نظر_حسابداری = 56
         سرفصل_حساب_درآمد_مربوط_به_کارمزد_عملیات_بانکی = 57
+        سپرده_بانکی__بلند_مدت = سرفصل_نوع_حساب_در_بانکداری
+        وام_بانکی_بلند_مدت = سرفصل_نوع_وام_در_بانکداری
+        صندوق = موجودی_صندوق
+        درآمد_اشتراک_آبونمان = سرفصل_حسابداری
+        TR_TreasuryIDData = اسناد_دریافتنی_نزد_صندوق
+        TR_CofferIDData = موجودی_صندوق
+        GN_PersonIDData = حسابهای_دریافتنی_اشخاص_حقیقی_و_حقوقی
+        TR_GuarantyTypeIDData = اسناد_انتظامی
+        TR_GuarantyTypeObverseIDData = طرف_حساب_انتظامی
     End Enum
 
     ''' <summary>

@@ -74,7 +74,7 @@ Public Class FrmQuery
                 Exit Function
             End If
 
-            cn.ConnectionString = Common.CnString
+            cn.ConnectionString = PublicVariables.CnString
             cn.Open()
             sqlCmd.CommandType = CommandType.Text
             sqlCmd.CommandText = strQuery
@@ -123,7 +123,7 @@ Public Class FrmQuery
                 ExecteNonQuery = False
                 Exit Function
             End If
-            cn.ConnectionString = Common.CnString
+            cn.ConnectionString = PublicVariables.CnString
             cn.Open()
             sqlCmd.CommandType = CommandType.Text
             sqlCmd.CommandText = strQuery

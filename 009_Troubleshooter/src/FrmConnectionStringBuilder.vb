@@ -38,17 +38,17 @@ Public Class FrmConnectionStringBuilder
             MasterCN = Replace(MasterCN, "**SqlUserName**", Me.txtUserName.Text)
             MasterCN = Replace(MasterCN, "**SqlUserPassword**", Me.txtPassword.Text)
             '----------------------------------------------------
-            If File.Exists("CnString.txt") Then
-                File.Delete("CnString.txt")
+            If File.Exists(Application.StartupPath & "\CnString.txt") Then
+                File.Delete(Application.StartupPath & "\CnString.txt")
             End If
             ' The main file is written before the master file. A failure after this line leaves
             ' the main file updated while the master file is old or deleted.
-            File.WriteAllText("CnString.txt", MainCN)
+            File.WriteAllText(Application.StartupPath & "\CnString.txt", MainCN)
             '---------------------------------------------------
-            If File.Exists("CnStringMasterDB.txt") Then
-                File.Delete("CnStringMasterDB.txt")
+            If File.Exists(Application.StartupPath & "\CnStringMasterDB.txt") Then
+                File.Delete(Application.StartupPath & "\CnStringMasterDB.txt")
             End If
-            File.WriteAllText("CnStringMasterDB.txt", MasterCN)
+            File.WriteAllText(Application.StartupPath & "\CnStringMasterDB.txt", MasterCN)
             '---------------------------------------------------
             MsgBox("عملیات ذخیره سازی با موفقیت انجام شد", MsgBoxStyle.Question + MsgBoxStyle.MsgBoxRight + MsgBoxStyle.Critical, "اتمام عملیات")
         Catch ex As Exception

@@ -31,15 +31,15 @@ Namespace FarsiDate
         ' "" when FDate_ is a valid Persian date "yyyy/mm/dd", else the reason in Persian.
         Public Function Test_Date(ByVal FDate_ As String) As String
             Dim Parts_() As Integer = SplitDate(FDate_)
-            If Parts_ Is Nothing Then Return "تاریخ باید به صورت سال/ماه/روز وارد شود"
+            If Parts_ Is Nothing Then Return "تاریخ باید به صورت سال/ماه/روز (سال چهار رقمی) وارد شود"
             Dim Year_ As Integer = Parts_(0), Month_ As Integer = Parts_(1), Day_ As Integer = Parts_(2)
-            If Year_ < 1 OrElse Year_ > 9377 Then Return "سال وارد شده صحیح نمی باشد"
+            If Year_ < 1000 OrElse Year_ > 9377 Then Return "سال وارد شده صحیح نمی باشد"
             If Month_ < 1 OrElse Month_ > 12 Then Return "ماه وارد شده صحیح نمی باشد"
             If Day_ < 1 OrElse Day_ > PC.GetDaysInMonth(Year_, Month_) Then Return "روز وارد شده صحیح نمی باشد"
             Return ""
         End Function
 
-        ' Year, month and day of "yyyy/mm/dd" (Persian or Latin digits); Nothing when it is not in that form.
+        ' Year, month and day of "yyyy/m/d" (a four-digit year; Persian or Latin digits); Nothing when it is not in that form.
         Private Function SplitDate(ByVal FDate_ As String) As Integer()
             If FDate_ Is Nothing Then Return Nothing
             Dim Text_ As New StringBuilder
@@ -57,7 +57,7 @@ Namespace FarsiDate
             Dim Result_(2) As Integer
             For i As Integer = 0 To 2
                 Dim Item_ As String = Items_(i)
-                If Item_ = "" OrElse Item_.Length > If(i = 0, 4, 2) Then Return Nothing
+                If Item_ = "" OrElse If(i = 0, Item_.Length <> 4, Item_.Length > 2) Then Return Nothing
                 For Each c As Char In Item_
                     If Not Char.IsDigit(c) OrElse c > "9"c Then Return Nothing
                 Next

@@ -374,10 +374,10 @@ Line1:
                     End If
 
                     Select Case TR_Fix_RecPayType_ID
-                        Case Enums.TR_Fix_RecPayHType.PayHType
+                        Case Enums.TR_Fix_RecPayType.پرداخت
                             Dim Description_RecPayH As String = "اعلامیه پرداخت شماره " & RecPay_DocNo.ToString & " "
                             Fix_AutoDoc = Enums.AC_Fix_AutoDoc.EALAMIEPardakht
-                        Case Enums.TR_Fix_RecPayHType.RecHType
+                        Case Enums.TR_Fix_RecPayType.دریافت
                             Dim Description_RecPayH As String = "رسید دریافت شماره " & RecPay_DocNo.ToString & " "
                             Fix_AutoDoc = Enums.AC_Fix_AutoDoc.ResidDaryaft
                     End Select

@@ -65,7 +65,7 @@ Namespace Accounting
                             ' Unlike the automatic-mode header, this one records the source kind
                             ' and RowID_, which is what the fallback lookup above matches on.
                             If Not AC_DocH_.Insert_(TableName_:="AC_DocH", DocNo_:=DocNo_, FDate_:=FDate_, AC_Fix_DocHType_ID_:=ERP_Common.Enums.AC_Fix_DocHType.Auto, _
-                                     GN_Fix_Systems_ID_:=GN_Fix_Systems_ID_, AC_Fix_AutoDoc_ID_:=AC_Fix_AutoDoc_, AC_Fix_AutoDocRecRowID_:=RowID_, RowDesc_:=RowDesc_, UniqueIdentifier_:=__UniqueIdentifier) Then Exit Function
+                                     GN_Fix_Systems_ID_:=GN_Fix_Systems_ID_, AC_Fix_AutoDoc_ID_:=AC_Fix_AutoDoc_, AutoDocID_:=RowID_, RowDesc_:=RowDesc_, UniqueIdentifierValue_:=__UniqueIdentifier) Then Exit Function
                             Ac_DocH_ID = ERP_DatabaseLayer.General.Functions.Get_RowID_By_UniqueIdentifier("AC_DocH", __UniqueIdentifier)
                         Else
                             ' Posting the same row again with another date moves the existing
@@ -338,7 +338,7 @@ Exit_Label:
                     Dim __UniqueIdentifier As String = ERP_DatabaseLayer.General.Functions.Get_UniqueIdentifier.ToString
                     ' Kind and row are -1 because this header belongs to no single transaction.
                     If Not AC_DocH_.Insert_(TableName_:="AC_DocH", DocNo_:=DocNo_, FDate_:=FDate_, AC_Fix_DocHType_ID_:=ERP_Common.Enums.AC_Fix_DocHType.Auto, _
-                             GN_Fix_Systems_ID_:=GN_Fix_Systems_ID_, AC_Fix_AutoDoc_ID_:=-1, AC_Fix_AutoDocRecRowID_:=-1, RowDesc_:=RowDesc_, UniqueIdentifier_:=__UniqueIdentifier) Then GoTo Exit_Label
+                             GN_Fix_Systems_ID_:=GN_Fix_Systems_ID_, AC_Fix_AutoDoc_ID_:=-1, AutoDocID_:=-1, RowDesc_:=RowDesc_, UniqueIdentifierValue_:=__UniqueIdentifier) Then GoTo Exit_Label
                     ' Reads back the RowID through the identifier stored with the insert, since
                     ' Insert_ only reports success.
                     Result = ERP_DatabaseLayer.General.Functions.Get_RowID_By_UniqueIdentifier("AC_DocH", __UniqueIdentifier)

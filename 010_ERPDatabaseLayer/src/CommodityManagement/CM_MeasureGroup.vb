@@ -146,7 +146,7 @@ Public Class CM_MeasureGroup
         Try
 
             Dim Fields() = {RowID}
-            Dim Values() = {RowID_}
+            Dim Values() As Object = {RowID_}
 
             Comm_ = SQL_Builder.Build_Delete_Command(TableName_, Fields, Values)
             Comm_.Connection = Me.Connection_

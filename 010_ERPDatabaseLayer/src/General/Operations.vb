@@ -72,7 +72,7 @@ Namespace General
                 Connection.Open()
                 Transaction = Connection.BeginTransaction()
 
-                Dim Obj As New ERP_DatabaseLayer.GN_LockedRecords(Transaction, Connection)
+                Dim Obj As New ERP_DatabaseLayer.General.GN_LockedRecords(Transaction, Connection)
                 ' Commits only when Insert_ reports True. Otherwise the transaction is left
                 ' pending, and closing the connection rolls it back.
                 If Obj.Insert_(GN_Fix_LockedRecordsType_ID_, Record_RowID_) = True Then
@@ -108,7 +108,7 @@ Namespace General
             Try
                 Connection.Open()
                 Transaction = Connection.BeginTransaction
-                Dim Obj As New ERP_DatabaseLayer.GN_LockedRecords(Transaction, Connection)
+                Dim Obj As New ERP_DatabaseLayer.General.GN_LockedRecords(Transaction, Connection)
                 If Obj.Delete_(GN_Fix_LockedRecordsType_ID_, Record_RowID_) = True Then
                     Transaction.Commit()
                 End If

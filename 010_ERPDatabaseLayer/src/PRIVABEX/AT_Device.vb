@@ -141,7 +141,7 @@ Public Class AT_Device
         Try
 
             Dim Col() = {ERP_DatabaseLayer.PRIVABEX.AT_Device.RowID}
-            Dim Value() = {RowID_}
+            Dim Value() As Object = {RowID_}
 
             SqlCmd = WelmeviaSQL.SQL_Builder.Build_Delete_Command(ERP_DatabaseLayer.PRIVABEX.AT_Device.TableName_, Col, Value)
             SqlCmd.Connection = Connection_

@@ -90,7 +90,7 @@ Namespace Purchase
                 Dim PR_BeforeInvoiceD_ID As Int64 = General.Functions.Get_RowID_By_UniqueIdentifier(TableName_, UniqueIdentifierValue_)
 
                 Dim FGood As New ERP_DatabaseLayer.CommodityManagement.CM_Good
-                If FGood.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = CommodityManagement.CM_Fix_GoodType1.KalayeDastejat Then
+                If FGood.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = ERP_Common.Enums.CM_Fix_GoodType1.KalayeDastejat Then
                     Dim FGoodComponent As New ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents
                     Dim oDataTable As DataTable = FGoodComponent.Select_All(CM_Good_ID_, "")
 
@@ -252,7 +252,7 @@ Err1:
 
 
                 Dim FGood As New ERP_DatabaseLayer.CommodityManagement.CM_Good
-                If FGood.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = CommodityManagement.CM_Fix_GoodType1.KalayeDastejat Then
+                If FGood.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = ERP_Common.Enums.CM_Fix_GoodType1.KalayeDastejat Then
                     Dim PR_BeforeInvoiceD_ID As Int64 = RowID_
 
                     Dim PR_BeforeInvoiceH_ID As Int64 = -1

@@ -145,7 +145,7 @@ ExitProc:
 
             ' Build The Sql Statement
             Dim ColName_() = {RowID}
-            Dim ColValue_() = {RowID_}
+            Dim ColValue_() As Object = {RowID_}
             Cmd = SQL_Builder.Build_Delete_Command(TableName_, ColName_, ColValue_)
             Cmd.Connection = Me.Connection_
             Cmd.Transaction = Me.Transaction_

@@ -303,16 +303,16 @@ Public Class SK_CertificateTablesColumns
             SQLDA.SelectCommand = SQLC
             SQLDA.Fill(DS)
         Catch ex As SqlException
-            With PublicVariables
-                .Err_.ErrDesc = ex.Message
-                .Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
-                .Err_.ErrRutine = MethodName
+            With PublicVariables.Err_
+                .ErrDesc = ex.Message
+                .ErrNumber = Err().Number & "/" & ex.ErrorCode
+                .ErrRutine = MethodName
             End With
         Catch ex As Exception
-            With PublicVariables
-                .Err_.ErrDesc = Err().Description
-                .Err_.ErrNumber = Err().Number
-                .Err_.ErrRutine = MethodName
+            With PublicVariables.Err_
+                .ErrDesc = Err().Description
+                .ErrNumber = Err().Number
+                .ErrRutine = MethodName
             End With
         Finally
             SQLC.Dispose()

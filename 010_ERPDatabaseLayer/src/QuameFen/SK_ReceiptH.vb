@@ -256,7 +256,7 @@ Public Class SK_ReceiptH
         Try
 
             Dim ColumnHeaders_() = {RowID}
-            Dim ColumnValues_() = {RowID_}
+            Dim ColumnValues_() As Object = {RowID_}
             cmd_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(TableName_, ColumnHeaders_, ColumnValues_)
 
             cmd_.Connection = Connection_

@@ -284,7 +284,7 @@ Namespace Treasury
                 If Cmd_Insert_.ExecuteNonQuery > 0 Then Result_ = True
 
             Catch exp_Sql As SqlException
-                ErrSql(GetFarsiException(exp_Sql))
+                Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
             Finally
                 Cmd_Insert_.Dispose()
             End Try
@@ -334,7 +334,7 @@ Namespace Treasury
                 If Cmd_Update_.ExecuteNonQuery > 0 Then Result_ = True
 
             Catch exp_Sql As SqlException
-                ErrSql(GetFarsiException(exp_Sql))
+                Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
             Finally
                 Cmd_Update_.Dispose()
             End Try
@@ -387,7 +387,7 @@ Namespace Treasury
                 If Cmd_Update_.ExecuteNonQuery > 0 Then Result_ = True
 
             Catch exp_Sql As SqlException
-                ErrSql(GetFarsiException(exp_Sql))
+                Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
             Finally
                 Cmd_Update_.Dispose()
             End Try
@@ -417,7 +417,7 @@ Namespace Treasury
                 If Cmd_Delete_.ExecuteNonQuery > 0 Then Result_ = True
 
             Catch exp_Sql As SqlException
-                ErrSql(GetFarsiException(exp_Sql))
+                Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
             Finally
                 Cmd_Delete_.Dispose()
             End Try
@@ -447,7 +447,7 @@ Namespace Treasury
                 Da_.Fill(Ds_)
 
             Catch exp_Sql As SqlException
-                ErrSql(GetFarsiException(exp_Sql))
+                Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
             Finally
                 Cmd_Select_.Dispose()
                 Da_.Dispose()
@@ -629,7 +629,7 @@ Namespace Treasury
                 Da_.Fill(Ds_)
 
             Catch exp_Sql As SqlException
-                ErrSql(GetFarsiException(exp_Sql))
+                Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
             Finally
                 Cmd_Select_.Dispose()
                 Da_.Dispose()

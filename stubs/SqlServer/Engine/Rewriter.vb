@@ -194,7 +194,7 @@ Namespace Engine
         End Sub
 
         ' The select list of the SELECT at s: [listStart, listEnd); the TOP clause [topA, topB) if any.
-        Private Sub FindSelectList(ByVal s As Integer, ByVal b As Integer, ByRef listStart As Integer, ByRef listEnd As Integer, ByRef topA As Integer, ByRef topB As Integer)
+        Public Sub FindSelectList(ByVal s As Integer, ByVal b As Integer, ByRef listStart As Integer, ByRef listEnd As Integer, ByRef topA As Integer, ByRef topB As Integer)
             Dim j As Integer = s + 1
             While j < b AndAlso _t(j).IsWord("DISTINCT", "ALL")
                 j += 1
