@@ -102,13 +102,13 @@ Public Class FrmRestoreDB
         Catch ex As Exception
             Flag_IsSuccessful = False
             If CnToMasterDB.State = ConnectionState.Open Then CnToMasterDB.Close()
-            MsgBox("عملیات برگرداندن اطلاعات با مشکل مواجه شد،برای حل این مشکل از برنامه خارج شوید و پس از ورود مجدد به برنامه مجددآ عملیات باز گرداندن اطلاعات را تکرار کنید" & vbNewLine & vbNewLine & "شماره خطا  " & Err.Number & vbNewLine & Err.Description, MsgBoxStyle.Critical, "عملیات با شکست مواجه شد")
+            Me.Invoke(New Action(Of String)(Sub(m) MsgBox(m, MsgBoxStyle.Critical, "عملیات با شکست مواجه شد")), "عملیات برگرداندن اطلاعات با مشکل مواجه شد،برای حل این مشکل از برنامه خارج شوید و پس از ورود مجدد به برنامه مجددآ عملیات باز گرداندن اطلاعات را تکرار کنید" & vbNewLine & vbNewLine & "شماره خطا  " & Err.Number & vbNewLine & Err.Description)
         Finally
             ' Set on both success and failure, so the form is always re-enabled. Set before the
             ' success message, so the tick may restore the buttons while that box is still open.
             IsRestoreComplete_ = True
             If Flag_IsSuccessful = True Then
-                MsgBox("عملیات بازگرداندن اطلاعات با موفقیت انجام شد", MsgBoxStyle.Information, "اتمام عملیات")
+                Me.Invoke(New MethodInvoker(Sub() MsgBox("عملیات بازگرداندن اطلاعات با موفقیت انجام شد", MsgBoxStyle.Information, "اتمام عملیات")))
             End If
         End Try
 

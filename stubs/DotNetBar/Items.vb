@@ -295,11 +295,11 @@ Namespace DevComponents.DotNetBar
 #End Region
 
 #Region " ProgressBarItem "
-    ''' <summary>A progress bar on a Bar (from 0 to Maximum); Value is kept within that range.</summary>
+    ''' <summary>A progress bar on a Bar (from Minimum to Maximum); Value is kept within that range.</summary>
     Public Class ProgressBarItem
         Inherits BaseItem
 
-        Private Const m_Minimum As Integer = 0
+        Private m_Minimum As Integer = 0
         Private m_Maximum As Integer = 100
         Private m_Value As Integer = 0
         Private m_Width As Integer = 100
@@ -312,6 +312,17 @@ Namespace DevComponents.DotNetBar
         End Sub
 
 #Region " Properties "
+        Public Property Minimum() As Integer
+            Get
+                Return m_Minimum
+            End Get
+            Set(ByVal value As Integer)
+                m_Minimum = Math.Min(value, m_Maximum)
+                m_Value = Math.Max(m_Value, m_Minimum)
+                UpdateView()
+            End Set
+        End Property
+
         Public Property Maximum() As Integer
             Get
                 Return m_Maximum

@@ -78,13 +78,13 @@ Public Class SK_CertificateHReference
         Try
             Dim iGN_Company_ID As Integer = CInt(CurrentCompanyInfo_.RowID)
             Dim iInsertedBy As Integer = CInt(CurrentUserInfo_.RowID)
-            Dim fDateInsert As String = FarsiDate.strFarsiDate
-            Dim fTimeInsert As String = Common.MyFormatTime
+            Dim FDateInsert_ As String = FarsiDate.strFarsiDate
+            Dim FTimeInsert_ As String = Common.MyFormatTime
 
 
             MyCms = Build_Insert_Command(TableName_, _
                         New Object() {GN_Company_ID, SK_CertificateH_ID, Reference, RowDesc, InsertedBy, FDateInsert, FTimeInsert, UniqueIdentifierValue}, _
-                        New Object() {iGN_Company_ID, SK_CertificateH_ID_, Reference_, RowDesc_, iInsertedBy, fDateInsert, fTimeInsert, UniqueIdentifierValue_})
+                        New Object() {iGN_Company_ID, SK_CertificateH_ID_, Reference_, RowDesc_, iInsertedBy, FDateInsert_, FTimeInsert_, UniqueIdentifierValue_})
 
             MyCms.Connection = Connection_
             MyCms.Transaction = Transaction_
@@ -121,14 +121,14 @@ Public Class SK_CertificateHReference
         Try
 
             Dim iUpdatedBy As Integer = CInt(CurrentUserInfo_.RowID)
-            Dim fDateUpdate As String = FarsiDate.strFarsiDate
-            Dim fTimeUpdate As String = Common.MyFormatTime
+            Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
+            Dim FTimeUpdate_ As String = Common.MyFormatTime
             Dim UpdateServerDateTime_ As String = "<<Sql_Keyword>> GETDATE() "
             Dim RowUpdateVersion_ As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
             MyCms = Build_Update_Command(TableName_, _
                         New Object() {Reference, RowDesc, UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}, _
-                        New Object() {Reference_, RowDesc_, iUpdatedBy, fDateUpdate, fTimeUpdate, UpdateServerDateTime_, RowUpdateVersion_}, "(" & RowID & " = @" & RowID & ")")
+                        New Object() {Reference_, RowDesc_, iUpdatedBy, FDateUpdate_, FTimeUpdate_, UpdateServerDateTime_, RowUpdateVersion_}, "(" & RowID & " = @" & RowID & ")")
 
             MyCms.Connection = Connection_
             MyCms.Transaction = Transaction_

@@ -89,7 +89,7 @@ Namespace Engine
         End Function
 
         ' CAST / CONVERT: the value in the named type; with a style, dates written as text use it.
-        Friend Function Convert(ByVal v As Object, ByVal typeText As String, ByVal style As Object) As Object
+        Friend Function ConvertValue(ByVal v As Object, ByVal typeText As String, ByVal style As Object) As Object
             If IsNull(v) Then Return DBNull.Value
             Dim t As TypeSpec = TypeSpec.Parse(typeText)
             If t Is Nothing Then Throw New ArgumentException("Type " & typeText & " is not a defined system type.")
@@ -294,7 +294,7 @@ Namespace Engine
     Public Class FnCast
         Inherits TsqlFn
         Protected Overrides Function Run(ByVal args() As Object) As Object
-            Return TsqlFunctions.Convert(args(0), AsText(args(1)), DBNull.Value)
+            Return TsqlFunctions.ConvertValue(args(0), AsText(args(1)), DBNull.Value)
         End Function
     End Class
 
@@ -302,7 +302,7 @@ Namespace Engine
     Public Class FnConvert
         Inherits TsqlFn
         Protected Overrides Function Run(ByVal args() As Object) As Object
-            Return TsqlFunctions.Convert(args(1), AsText(args(0)), If(args.Length > 2, args(2), DBNull.Value))
+            Return TsqlFunctions.ConvertValue(args(1), AsText(args(0)), If(args.Length > 2, args(2), DBNull.Value))
         End Function
     End Class
 
@@ -311,7 +311,7 @@ Namespace Engine
         Inherits TsqlFn
         Protected Overrides Function Run(ByVal args() As Object) As Object
             Try
-                Return TsqlFunctions.Convert(args(0), AsText(args(1)), DBNull.Value)
+                Return TsqlFunctions.ConvertValue(args(0), AsText(args(1)), DBNull.Value)
             Catch ex As Exception
                 Return DBNull.Value
             End Try

@@ -27,7 +27,7 @@ Namespace Engine
 
     ' A result column hint: the alias and the inferred type of one select-list item.
     Public Class SelectItem
-        Public Alias As String = ""
+        Public [Alias] As String = ""
         Public Type As TypeSpec
         Public IsStar As Boolean
         Public A As Integer, B As Integer          ' expression range
@@ -149,7 +149,10 @@ Namespace Engine
                     If y - x >= 3 AndAlso (_t(x).IsName OrElse _t(x).Kind = TokKind.Str) AndAlso _t(x + 1).IsOp("=") Then
                         _t(x).Text = "" : _t(x + 1).Text = ""
                         _t(y - 1).Suffix &= " AS " & Lexer.QuoteName(_t(x).Value)
-                    ElseIf y - x >= 2 AndAlso _t(y - 1).Kind = TokKind.Str AndAlso _t(y - 2).IsWord("AS") Then
+                    ElseIf y - x >= 2 AndAlso (_t(y - 1).Kind = TokKind.Str OrElse _t(y - 1).IsName) AndAlso _t(y - 2).IsWord("AS") Then
+                        _t(y - 1).Text = Lexer.QuoteName(_t(y - 1).Value)
+                    ElseIf y - x >= 2 AndAlso (_t(y - 1).Kind = TokKind.Quoted OrElse (_t(y - 1).Kind = TokKind.Word AndAlso Not NotAliasWords.Contains(_t(y - 1).Value))) AndAlso
+                           Not _t(y - 2).IsOp(".") AndAlso IsOperandEnd(y - 2) Then
                         _t(y - 1).Text = Lexer.QuoteName(_t(y - 1).Value)
                     End If
                 Next
@@ -352,20 +355,20 @@ Namespace Engine
                         Next
                         If asAt < 0 Then Throw New SqlError(102, "Incorrect syntax near 'CAST'.", 15)
                         _t(asAt).Text = ","
-                        Dim typeText As String = TypeText(asAt + 1, close)
+                        Dim typeStr As String = TypeText(asAt + 1, close)
                         For k As Integer = asAt + 1 To close - 1
                             _t(k).Text = ""
                         Next
-                        _t(asAt + 1).Text = Lexer.QuoteString(typeText)
+                        _t(asAt + 1).Text = Lexer.QuoteString(typeStr)
                     Case "CONVERT", "TRY_CONVERT"
                         t.Text = "tsql_convert"
                         Dim parts As List(Of Integer()) = Lexer.SplitTop(_t, i + 2, close)
                         If parts.Count < 2 Then Throw New SqlError(102, "Incorrect syntax near 'CONVERT'.", 15)
-                        Dim typeText As String = TypeText(parts(0)(0), parts(0)(1))
+                        Dim typeStr As String = TypeText(parts(0)(0), parts(0)(1))
                         For k As Integer = parts(0)(0) To parts(0)(1) - 1
                             _t(k).Text = ""
                         Next
-                        _t(parts(0)(0)).Text = Lexer.QuoteString(typeText)
+                        _t(parts(0)(0)).Text = Lexer.QuoteString(typeStr)
                     Case "SCOPE_IDENTITY", "IDENT_CURRENT", "OBJECT_ID", "DB_NAME", "DB_ID", "SUSER_SNAME", "SUSER_NAME",
                          "USER_NAME", "HOST_NAME", "APP_NAME", "ERROR_MESSAGE", "ERROR_NUMBER"
                         Dim value As String = CallValue(t.Up, i + 2, close)
@@ -399,7 +402,7 @@ Namespace Engine
             If TypeOf v Is String Then Return Lexer.QuoteString(CStr(v))
             If TypeOf v Is Double Then Return CDbl(v).ToString("R", Inv)
             If TypeOf v Is Byte() Then Return "X'" & BitConverter.ToString(DirectCast(v, Byte())).Replace("-", "") & "'"
-            Return Convert.ToString(v, Inv)
+            Return System.Convert.ToString(v, Inv)
         End Function
 
         ' The value of a function that the server knows without SQLite (SCOPE_IDENTITY, OBJECT_ID ...).

@@ -127,7 +127,7 @@ Namespace Engine
             Dim msg As String = ex.Message.Replace(vbCrLf, " ").Replace(vbLf, " ")
             Dim m As Match
             Dim dbName As String = db.Name
-            m = Regex.Match(msg, "UNIQUE constraint failed: ([^ ]+)")
+            m = Regex.Match(msg, "UNIQUE constraint failed: ([^ ,]+(?:, [^ ,]+)*)")
             If m.Success Then
                 Dim cols() As String = m.Groups(1).Value.Split(","c)
                 Dim table As String = cols(0).Trim.Split("."c)(0)

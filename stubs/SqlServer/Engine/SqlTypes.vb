@@ -164,9 +164,9 @@ Namespace Engine
             Select Case Type.GetTypeCode(v.GetType)
                 Case TypeCode.Boolean : Return If(CBool(v), 1L, 0L)
                 Case TypeCode.Byte, TypeCode.SByte, TypeCode.Int16, TypeCode.UInt16, TypeCode.Int32, TypeCode.UInt32, TypeCode.Int64
-                    Return Convert.ToInt64(v)
+                    Return System.Convert.ToInt64(v)
                 Case TypeCode.UInt64 : Return CDbl(v)
-                Case TypeCode.Single, TypeCode.Double : Return Convert.ToDouble(v)
+                Case TypeCode.Single, TypeCode.Double : Return System.Convert.ToDouble(v)
                 Case TypeCode.Decimal
                     Dim d As Decimal = CDec(v)
                     If d = Decimal.Truncate(d) AndAlso Math.Abs(d) < 900000000000000000D Then Return CLng(d)
@@ -201,7 +201,7 @@ Namespace Engine
         End Function
 
         Public Function TryNumber(ByVal v As Object, ByRef d As Double) As Boolean
-            If TypeOf v Is Long OrElse TypeOf v Is Integer OrElse TypeOf v Is Double OrElse TypeOf v Is Decimal Then d = Convert.ToDouble(v) : Return True
+            If TypeOf v Is Long OrElse TypeOf v Is Integer OrElse TypeOf v Is Double OrElse TypeOf v Is Decimal Then d = System.Convert.ToDouble(v) : Return True
             If TypeOf v Is String Then Return Double.TryParse(CStr(v).Trim, NumberStyles.Float, Inv, d)
             Return False
         End Function

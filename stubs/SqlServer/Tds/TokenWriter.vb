@@ -53,11 +53,11 @@ Namespace Tds
         End Sub
 
 #Region " Primitives "
-        Public Sub [Byte](ByVal b As Byte)
+        Public Sub B(ByVal b As Byte)
             _w.Write(b)
         End Sub
 
-        Public Sub UShort(ByVal v As Integer)
+        Public Sub U16(ByVal v As Integer)
             _w.Write(CUShort(v And &HFFFF))
         End Sub
 
@@ -101,7 +101,7 @@ Namespace Tds
 #Region " Tokens "
         Public Sub EnvChange(ByVal type As Byte, ByVal newValue As String, ByVal oldValue As String)
             WithLength(TokEnvChange, Sub(t)
-                                         t.Byte(type)
+                                         t.B(type)
                                          t.BVarChar(newValue)
                                          t.BVarChar(oldValue)
                                      End Sub)
@@ -109,17 +109,17 @@ Namespace Tds
 
         Public Sub EnvChangeBin(ByVal type As Byte, ByVal newValue() As Byte, ByVal oldValue() As Byte)
             WithLength(TokEnvChange, Sub(t)
-                                         t.Byte(type)
-                                         t.Byte(CByte(newValue.Length))
+                                         t.B(type)
+                                         t.B(CByte(newValue.Length))
                                          t.Bytes(newValue)
-                                         t.Byte(CByte(oldValue.Length))
+                                         t.B(CByte(oldValue.Length))
                                          t.Bytes(oldValue)
                                      End Sub)
         End Sub
 
         Public Sub LoginAck()
             WithLength(TokLoginAck, Sub(t)
-                                        t.Byte(1)
+                                        t.B(1)
                                         t.Bytes(New Byte() {&H74, &H0, &H0, &H4})   ' TDS 7.4
                                         t.BVarChar("Microsoft SQL Server")
                                         t.Bytes(New Byte() {15, 0, &H7, &HD0})      ' 15.0.2000
@@ -128,16 +128,16 @@ Namespace Tds
 
         Public Sub Done(ByVal token As Byte, ByVal status As Integer, ByVal curCmd As Integer, ByVal count As Long)
             _w.Write(token)
-            UShort(status)
-            UShort(curCmd)
+            U16(status)
+            U16(curCmd)
             _w.Write(count)
         End Sub
 
         Public Sub Message(ByVal token As Byte, ByVal number As Integer, ByVal state As Byte, ByVal cls As Byte, ByVal text As String)
             WithLength(token, Sub(t)
                                   t.Int(number)
-                                  t.Byte(state)
-                                  t.Byte(cls)
+                                  t.B(state)
+                                  t.B(cls)
                                   t.UsVarChar(text)
                                   t.BVarChar(ServerName)
                                   t.BVarChar("")
@@ -154,24 +154,24 @@ Namespace Tds
 #Region " Result sets "
         Public Sub ColMetadata(ByVal rs As ResultSet)
             _w.Write(TokColMetadata)
-            UShort(rs.Columns.Count)
+            U16(rs.Columns.Count)
             For Each c As ResultColumn In rs.Columns
                 Int(0)                  ' user type
-                UShort(&H1)             ' nullable
+                U16(&H1)             ' nullable
                 Select Case c.Kind
-                    Case ColKind.Int1 : [Byte](&H26) : [Byte](1)
-                    Case ColKind.Int2 : [Byte](&H26) : [Byte](2)
-                    Case ColKind.Int4 : [Byte](&H26) : [Byte](4)
-                    Case ColKind.Int8 : [Byte](&H26) : [Byte](8)
-                    Case ColKind.Bit : [Byte](&H68) : [Byte](1)
-                    Case ColKind.Float : [Byte](&H6D) : [Byte](8)
-                    Case ColKind.Dec : [Byte](&H6A) : [Byte](17) : [Byte](c.Prec) : [Byte](c.Scale)
-                    Case ColKind.DateTime : [Byte](&H6F) : [Byte](8)
-                    Case ColKind.Guid : [Byte](&H24) : [Byte](16)
-                    Case ColKind.VarBinary : [Byte](&HA5) : UShort(&HFFFF)
+                    Case ColKind.Int1 : B(&H26) : B(1)
+                    Case ColKind.Int2 : B(&H26) : B(2)
+                    Case ColKind.Int4 : B(&H26) : B(4)
+                    Case ColKind.Int8 : B(&H26) : B(8)
+                    Case ColKind.Bit : B(&H68) : B(1)
+                    Case ColKind.Float : B(&H6D) : B(8)
+                    Case ColKind.Dec : B(&H6A) : B(17) : B(c.Prec) : B(c.Scale)
+                    Case ColKind.DateTime : B(&H6F) : B(8)
+                    Case ColKind.Guid : B(&H24) : B(16)
+                    Case ColKind.VarBinary : B(&HA5) : U16(&HFFFF)
                     Case Else
-                        [Byte](&HE7)
-                        UShort(If(c.IsMax, &HFFFF, 8000))
+                        B(&HE7)
+                        U16(If(c.IsMax, &HFFFF, 8000))
                         Bytes(Collation)
                 End Select
                 BVarChar(c.Name)
@@ -186,24 +186,24 @@ Namespace Tds
                 Dim isNull As Boolean = v Is Nothing OrElse TypeOf v Is DBNull
                 Select Case c.Kind
                     Case ColKind.Int1
-                        If isNull Then [Byte](0) Else [Byte](1) : [Byte](CByte(v))
+                        If isNull Then B(0) Else B(1) : B(CByte(v))
                     Case ColKind.Int2
-                        If isNull Then [Byte](0) Else [Byte](2) : _w.Write(CShort(v))
+                        If isNull Then B(0) Else B(2) : _w.Write(CShort(v))
                     Case ColKind.Int4
-                        If isNull Then [Byte](0) Else [Byte](4) : _w.Write(CInt(v))
+                        If isNull Then B(0) Else B(4) : _w.Write(CInt(v))
                     Case ColKind.Int8
-                        If isNull Then [Byte](0) Else [Byte](8) : _w.Write(CLng(v))
+                        If isNull Then B(0) Else B(8) : _w.Write(CLng(v))
                     Case ColKind.Bit
-                        If isNull Then [Byte](0) Else [Byte](1) : [Byte](If(CBool(v), CByte(1), CByte(0)))
+                        If isNull Then B(0) Else B(1) : B(If(CBool(v), CByte(1), CByte(0)))
                     Case ColKind.Float
-                        If isNull Then [Byte](0) Else [Byte](8) : _w.Write(CDbl(v))
+                        If isNull Then B(0) Else B(8) : _w.Write(CDbl(v))
                     Case ColKind.Dec
                         If isNull Then
-                            [Byte](0)
+                            B(0)
                         Else
                             Dim d As Decimal = CDec(v)
-                            [Byte](17)
-                            [Byte](If(d < 0, CByte(0), CByte(1)))
+                            B(17)
+                            B(If(d < 0, CByte(0), CByte(1)))
                             Dim digits As String = Math.Abs(d).ToString("F" & c.Scale, Globalization.CultureInfo.InvariantCulture).Replace(".", "")
                             Dim mag() As Byte = BigInteger.Parse(digits, Globalization.CultureInfo.InvariantCulture).ToByteArray
                             Dim buf(15) As Byte
@@ -212,29 +212,29 @@ Namespace Tds
                         End If
                     Case ColKind.DateTime
                         If isNull Then
-                            [Byte](0)
+                            B(0)
                         Else
                             Dim d As DateTime = CDate(v)
                             Dim days As Integer = CInt((d.Date - New DateTime(1900, 1, 1)).TotalDays)
                             Dim ticks As Long = CLng(Math.Round(d.TimeOfDay.Ticks * 300.0R / TimeSpan.TicksPerSecond))
                             If ticks >= 25920000L Then days += 1 : ticks = 0
-                            [Byte](8)
+                            B(8)
                             _w.Write(days)
                             _w.Write(CUInt(ticks))
                         End If
                     Case ColKind.Guid
-                        If isNull Then [Byte](0) Else [Byte](16) : Bytes(DirectCast(v, Guid).ToByteArray)
+                        If isNull Then B(0) Else B(16) : Bytes(DirectCast(v, Guid).ToByteArray)
                     Case ColKind.VarBinary
                         If isNull Then Plp(Nothing) Else Plp(DirectCast(v, Byte()))
                     Case Else
                         If isNull Then
-                            If c.IsMax Then Plp(Nothing) Else UShort(&HFFFF)
+                            If c.IsMax Then Plp(Nothing) Else U16(&HFFFF)
                         Else
                             Dim b() As Byte = Encoding.Unicode.GetBytes(CStr(v))
                             If c.IsMax Then
                                 Plp(b)
                             Else
-                                UShort(b.Length)
+                                U16(b.Length)
                                 Bytes(b)
                             End If
                         End If
