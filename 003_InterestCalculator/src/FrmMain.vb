@@ -141,7 +141,7 @@ Public Class FrmMain
         End If
 
         Dim o As New ERP_DatabaseLayer.Banking.BN_Account
-        dt_ = o.Select_DepositAccountsToPay(ERP_Common.Enums.IsActive.No, WhereCondition_)
+        dt_ = o.Select_DepositAccountsToPay(ERP_Common.Enums.IsActive.Active, WhereCondition_)
 
         Dim cnt_ As Integer = 0
         Dim total_ As Decimal = 0
@@ -253,7 +253,7 @@ Public Class FrmMain
         Try
             Dim dDate As String = ERP_DatabaseLayer.General.Functions.Get_ServerDate_MMDDYYYY
             ' Any failure yields an empty string, which is then placed in the date field.
-            FDate_Server = FarsiDate.Fa_Date(CDate(dDate))
+            FDate_Server = FarsiDate.Fa_Date(Date.ParseExact(dDate, "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture))
         Catch ex As Exception
         End Try
         Return FDate_Server
@@ -401,7 +401,7 @@ Public Class FrmMain
                                         InterestPrice_, _
                                         DepositPrice_, _
                                         RemainedPrice_, _
-                                        TotalTransactionDays_, "", "", "", "", FontName_, -1, "", "", "", BankT_Daily_ID_, "", "", "", "", "", -1, "", "", "", "", -1, -1, -1, NewGuid) Then Exit Try
+                                        TotalTransactionDays_, "", "", "", "", FontName_, -1, "", "", "", BankT_Daily_ID_, "", "", "", "", "", "", -1, "", "", "", "", -1, -1, -1, -1, -1, -1, NewGuid) Then Exit Try
                     End With
 
                     Dim BN_AccountTransaction_ID_ As Int64 = Functions.Get_RowID_By_UniqueIdentifier("BN_AccountTransaction", NewGuid)
@@ -435,7 +435,7 @@ Public Class FrmMain
                         Dim SMSQueueUniqueID_ As String = Functions.Get_UniqueIdentifier.ToString
                         ' A bad mobile number or an empty template only skips the message. It does
                         ' not fail the posting.
-                        If Common.Common.IsMobileNumberValid(MobileNumber_) And SMSText_.Trim.Length > 0 Then
+                        If ERP_Common.Common.Common.IsMobileNumberValid(MobileNumber_) And SMSText_.Trim.Length > 0 Then
                             If Not s.Insert_(1, BN_Account_ID_, MobileNumber_, "", "", SMSText_, ucFDateToday.Value, CurrentTime_, "", SMSQueueUniqueID_) Then Exit Try
                         End If
                     End If
@@ -536,6 +536,7 @@ Public Class FrmMain
         End Try
 
         btnCalcAndPay.Enabled = True
+        ucFDateToday.ButtonEnabled = True
         btnFillGrid.Enabled = True
         cboGN_Company.Enabled = True
         cboAC_FinancialYear.Enabled = True

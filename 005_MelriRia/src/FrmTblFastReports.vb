@@ -222,7 +222,7 @@ Public Class FrmTblFastReports
             Dim myWebClient As WebClient = New WebClient
             myWebClient.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
             Dim reply_data As String = String.Format("key={0}&action={1}&UniqName={2}&RowName={3}&Des={4}&IsSys={5}&SysID={6}&CreatorName={7}&fileToUpload={8}", HttpUtility.UrlEncode(Pass), HttpUtility.UrlEncode(action), HttpUtility.UrlEncode(UniqName), HttpUtility.UrlEncode(RowName), HttpUtility.UrlEncode(Des), HttpUtility.UrlEncode(IsSys), HttpUtility.UrlEncode(SysID), HttpUtility.UrlEncode(CreatorName), HttpUtility.UrlEncode(""))
-            Dim reply_bytes As Byte() = myWebClient.UploadData("https://reports.example/ERP/post.php", "POST", Encoding.ASCII.GetBytes(reply_data))
+            Dim reply_bytes As Byte() = myWebClient.UploadData(My.Settings.ReportsServerUrl & "/post.php", "POST", Encoding.ASCII.GetBytes(reply_data))
             Dim RowID As Long = Convert.ToInt64(WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Encoding.ASCII.GetString(reply_bytes).Trim, -1))
             If (RowID = -1) Then
                 WelmeviaLibrary.Msg.Err("شما دسترسی ارسال گزارش به سرور را ندارید", "خطا")
@@ -245,7 +245,7 @@ Public Class FrmTblFastReports
             Dim NewFileName As String = CType(RowID, String) & ".frx"
             System.IO.File.WriteAllBytes(SpecificDirectory & "/" & NewFileName, fsInput.ToArray)
             Dim FullPath As String = SpecificDirectory & "/" & NewFileName
-            My.Computer.Network.UploadFile(FullPath, "https://reports.example/ERP/upload_01.php")
+            My.Computer.Network.UploadFile(FullPath, My.Settings.ReportsServerUrl & "/upload_01.php")
             WelmeviaLibrary.Msg.Info("گزارش با موفقیت به سرور ارسال شد", "توجه")
         Catch ex As Exception
             WelmeviaLibrary.Msg.Err(ex.Message, "خطا")
@@ -254,7 +254,7 @@ Public Class FrmTblFastReports
     Private Sub tolDownloadReport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tolDownloadReport.Click
         Try
             Me.ToolBar.Enabled = False
-            Dim DT As DataTable = WelmeviaLibrary.Common.Common.Json_AS_DataTable("https://reports.example/ERP/index.php?key=YOUR_API_KEY&action=json__WelmeviaUcSelectOtherReports_001_1399&UniqName=" + Me.UniqNameValue)
+            Dim DT As DataTable = WelmeviaLibrary.Common.Common.Json_AS_DataTable(My.Settings.ReportsServerUrl & "/index.php?key=YOUR_API_KEY&action=json__WelmeviaUcSelectOtherReports_001_1399&UniqName=" + Me.UniqNameValue)
             Me.GridEX1.DataSource = DT
             With Me.Panel_FendebexServer
                 .Location = Me.GridEX_FastReports.Location
@@ -293,7 +293,7 @@ Public Class FrmTblFastReports
                 If (System.IO.File.Exists(FullPath) = True) Then
                     System.IO.File.Delete(FullPath)
                 End If
-                My.Computer.Network.DownloadFile("https://reports.example/ERP/Files/FastReport_OtherReports/" + dblRowID.ToString + ".frx", FullPath)
+                My.Computer.Network.DownloadFile(My.Settings.ReportsServerUrl & "/Files/FastReport_OtherReports/" + dblRowID.ToString + ".frx", FullPath)
                 Dim binaryArray As Byte()
                 Dim fs As New System.IO.FileStream(FullPath, System.IO.FileMode.Open)
                 ReDim binaryArray(CInt(fs.Length) - 1)

@@ -31,7 +31,8 @@ Partial Class FrmHelpFindServerNameManually
         Me.txtHelp.ReadOnly = True
         Me.txtHelp.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtHelp.Size = New System.Drawing.Size(456, 210)
-        Me.txtHelp.TabIndex = 0
+        Me.txtHelp.TabIndex = 1
+        Me.txtHelp.TabStop = False
         Me.txtHelp.Text = "برای یافتن نام سرور پایگاه داده به صورت دستی:" & vbCrLf & vbCrLf & _
             "1- پنجره Command Prompt (cmd) را باز کنید." & vbCrLf & _
             "2- دستور hostname را اجرا کنید تا نام این رایانه نمایش داده شود." & vbCrLf & _
@@ -46,7 +47,7 @@ Partial Class FrmHelpFindServerNameManually
         Me.btnClose.Location = New System.Drawing.Point(351, 228)
         Me.btnClose.Name = "btnClose"
         Me.btnClose.Size = New System.Drawing.Size(117, 21)
-        Me.btnClose.TabIndex = 1
+        Me.btnClose.TabIndex = 0
         Me.btnClose.Text = "بستن"
         '
         'FrmHelpFindServerNameManually

@@ -397,7 +397,7 @@ Public Class FrmMain
         End Try
     End Sub
 
-    Private Sub SendSMS_FromQueue()
+    Friend Sub SendSMS_FromQueue()
         Dim SendCount As Integer = 0
         Dim Stop_ServiceRequested As Boolean = False
 
@@ -408,6 +408,8 @@ Public Class FrmMain
             Dim ComPort As String = L_AppSetting.Get_GSMModem_Port()
             Dim MarkazPayamNumber As String = L_AppSetting.Get_GSMModem_MarkazPayamNumber()
             Dim SleepBetweenMultipartSMS As Integer = L_AppSetting.Get_GSMModem_LongSMSWaitMiliSeconds
+            ' -1 means not set; Thread.Sleep(-1) would wait forever, so the settings form's default is used.
+            If SleepBetweenMultipartSMS < 0 Then SleepBetweenMultipartSMS = 2000
             Dim USERNAME_SMS As String = L_AppSetting.Get_SMSWebServiceUserName()
             Dim USERPASSWORD_SMS As String = L_AppSetting.Get_SMSWebServicePassword()
             Dim MOBILENUMBER_SMS As String = L_AppSetting.Get_SMSWebServiceDedicatedNumber()

@@ -117,6 +117,9 @@ A01:
         Dim Result_ As Boolean = False
         ERP_Common.PublicVariables.Err_.ClearErr()
 
+        ' The settings shown are those of the company the caller names, as UPDATE_ saves them.
+        ERP_Common.PublicVariables.CurrentCompanyInfo_.RowID = Me.GN_Company_ID_
+
         Try
             Dim GN_AppSetting As New ERP_DatabaseLayer.General.GN_AppSetting()
             cboComPort.Text = GN_AppSetting.Get_GSMModem_Port()

@@ -298,11 +298,11 @@ Namespace Accounting
                 Return True
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_HasAccountFloat"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_HasAccountFloat"
             Finally
                 Command_.Dispose()
@@ -361,11 +361,11 @@ Namespace Accounting
                 Return True
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_HasProject"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_HasProject"
             Finally
                 Command_.Dispose()
@@ -424,11 +424,11 @@ Namespace Accounting
                 Return True
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_HasExpenseCenter"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_HasExpenseCenter"
             Finally
                 Command_.Dispose()
@@ -510,11 +510,11 @@ Namespace Accounting
                 End If
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_Transfer_RowID"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Update_Transfer_RowID"
             Finally
                 Command_.Dispose()
@@ -551,11 +551,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_RowID_By_Transfer_RowID"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_RowID_By_Transfer_RowID"
             Finally
                 SqlCommand_ = Nothing
@@ -2353,11 +2353,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_Count_SubNodes"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_Count_SubNodes"
             Finally
                 SqlCommand_ = Nothing
@@ -2396,11 +2396,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_Count_SubNodes_By_AC_AccountGroup_ID"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_Count_SubNodes_By_AC_AccountGroup_ID"
             Finally
                 SqlCommand_ = Nothing
@@ -2435,11 +2435,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_FullRowCode"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_FullRowCode"
             Finally
                 SqlCommand_ = Nothing
@@ -2474,11 +2474,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_FullRowName"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_FullRowName"
             Finally
                 SqlCommand_ = Nothing
@@ -2512,11 +2512,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_HasAccountFloat"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_HasAccountFloat"
             Finally
                 SqlCommand_ = Nothing
@@ -2552,11 +2552,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_HasProject"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_HasProject"
             Finally
                 SqlCommand_ = Nothing
@@ -2591,11 +2591,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_HasExpenseCenter"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_HasExpenseCenter"
             Finally
                 SqlCommand_ = Nothing
@@ -2639,11 +2639,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.IsExist_FullRowCode"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.IsExist_FullRowCode"
             Finally
                 SqlCommand_ = Nothing
@@ -2681,11 +2681,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_RowID_By_FullRowCode"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_RowID_By_FullRowCode"
             Finally
                 SqlCommand_ = Nothing
@@ -2719,11 +2719,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_RowLevel"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_RowLevel"
             Finally
                 SqlCommand_ = Nothing
@@ -2757,11 +2757,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_AC_FinancialYear_ID"
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AccountTree.Get_AC_FinancialYear_ID"
             Finally
                 SqlCommand_ = Nothing
@@ -2815,11 +2815,11 @@ Namespace Accounting
                 End With
             Catch SqlExp As SqlException
                 Err_.ErrDesc = SqlExp.Message
-                Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
+                Err_.ErrNumber = Information.Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = ClassFullName_
             Catch Exp As Exception
-                Err_.ErrDesc = Err.Description
-                Err_.ErrNumber = Err.Number
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = Information.Err.Number
                 Err_.ErrRutine = ClassFullName_
             Finally
                 SqlCommand_ = Nothing

@@ -190,13 +190,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "INSERT_INTO_SELECT_FROM"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "INSERT_INTO_SELECT_FROM"
             End With
         Finally
@@ -502,13 +502,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Delete_2"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Delete_2"
             End With
         Finally
@@ -542,13 +542,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Delete_3"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Delete_3"
             End With
         Finally
@@ -750,13 +750,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_
             End With
         Finally
@@ -823,13 +823,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_
             End With
         Finally
@@ -878,13 +878,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
         Finally
@@ -935,13 +935,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
         Finally
@@ -995,13 +995,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
         Finally
@@ -1074,13 +1074,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_FDate_DISTINCT"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_FDate_DISTINCT"
             End With
         Finally
@@ -1126,13 +1126,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID"
             End With
         Finally
@@ -1162,13 +1162,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_SUM_BedTot"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Get_SUM_BedTot"
             End With
         Finally
@@ -1198,13 +1198,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_SUM_BesTot"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Get_SUM_BesTot"
             End With
         Finally
@@ -1234,13 +1234,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_Count"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Get_Count"
             End With
         Finally
@@ -1276,13 +1276,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_LastTransactionFDate"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Get_LastTransactionFDate"
             End With
         Finally
@@ -1324,13 +1324,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_With_Any_AccountFloat"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_With_Any_AccountFloat"
             End With
         Finally
@@ -1372,13 +1372,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_With_Any_Project"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_With_Any_Project"
             End With
         Finally
@@ -1420,13 +1420,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_With_Any_ExpenseCenter"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_With_Any_ExpenseCenter"
             End With
         Finally
@@ -1468,13 +1468,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_Without_Any_AccountFloat"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_Without_Any_AccountFloat"
             End With
         Finally
@@ -1516,13 +1516,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_Without_Any_Project"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_Without_Any_Project"
             End With
         Finally
@@ -1564,13 +1564,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_Without_Any_ExpenseCenter"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "IsExist_AC_AccountTree_ID_Without_Any_ExpenseCenter"
             End With
         Finally
@@ -1660,13 +1660,13 @@ Public Class AC_DocD
         Catch Ex As SqlClient.SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
-                .ErrNumber = Err.Number & "/" & Ex.ErrorCode
+                .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
         Catch Ex As Exception
             With PublicVariables.Err_
-                .ErrDesc = Err.Description
-                .ErrNumber = Err.Number
+                .ErrDesc = Information.Err.Description
+                .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
         Finally

@@ -358,13 +358,13 @@ Partial Public Class AC_Reports
         Catch ex As SqlClient.SqlException
 
             Err_.ErrDesc = ex.Message
-            Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
+            Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(ex.ErrorCode)
             Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_Reports.ViewDocD_AccountLastLevel_Grouped"
 
         Catch ex As Exception
 
-            Err_.ErrDesc = Err.Description
-            Err_.ErrNumber = CStr(Err.Number)
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
             Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_Reports.ViewDocD_AccountLastLevel_Grouped"
 
         Finally

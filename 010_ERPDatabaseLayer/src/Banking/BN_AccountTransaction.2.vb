@@ -99,7 +99,7 @@ Namespace Banking
                                                      , TR_ChequeRecD_ID, PayToBank, PayToBranch, PayToAccountNo, PayToPersonName _
                                                      , TR_ChequePayD_ID, BN_AccountBookPage_ID, BN_Loan_ID, BN_Account_ID_Destination, BN_AccountTransaction_ID_Source _
                                                      , SortIndex, BN_Fix_AccountTransactionType3_ID, RowDesc _
-                                                     , InsertedBy, FDateInsert, FTimeInsert, ComputerNameInsert, UniqueIdentifierValue}
+                                                     , InsertedBy, BN_AccountTransaction.FDateInsert, BN_AccountTransaction.FTimeInsert, BN_AccountTransaction.ComputerNameInsert, UniqueIdentifierValue}
 
                 Dim NewFieldValueArray() As Object = {NewRowID, BN_Account_ID_, BN_Fix_AccountTransactionType_ID_, BN_Fix_AccountTransactionType2_ID_, TR_Coffer_ID_ _
                                                      , FDate_, FTime_, InPrice_, OutPrice_, RemainedPrice_ _

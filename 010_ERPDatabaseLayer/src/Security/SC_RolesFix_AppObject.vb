@@ -79,11 +79,11 @@ Public Class SC_RolesFix_AppObject
 
         Catch ex As SqlException
             Err_.ErrDesc = ex.Message
-            Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
+            Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(ex.ErrorCode)
             Err_.ErrRutine = ClassFullName_ & "Insert_"
         Catch ex As Exception
-            Err_.ErrDesc = Err.Description
-            Err_.ErrNumber = CStr(Err.Number)
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
             Err_.ErrRutine = ClassFullName_ & "Insert_"
         Finally
             Cmd.Dispose()
@@ -429,11 +429,11 @@ Public Class SC_RolesFix_AppObject
 
         Catch ex As SqlException
             Err_.ErrDesc = ex.Message
-            Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
+            Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(ex.ErrorCode)
             Err_.ErrRutine = ClassFullName_ & "IsAccessMenue"
         Catch ex As Exception
-            Err_.ErrDesc = Err.Description
-            Err_.ErrNumber = CStr(Err.Number)
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
             Err_.ErrRutine = ClassFullName_ & "IsAccessMenue"
         Finally
             Cmd.Dispose()

@@ -138,20 +138,26 @@ Namespace Engine
 #Region " Schema "
         Public Sub InvalidateSchema()
             _schema = Nothing
+            _allLoaded = False
         End Sub
+
+        Private _allLoaded As Boolean
 
         ' Declared SQL Server type of table.column (tables of main and temp), or Nothing.
         Public Function ColumnType(ByVal table As String, ByVal column As String) As TypeSpec
-            Dim cols As Dictionary(Of String, TypeSpec) = Nothing
-            If Schema.TryGetValue(table, cols) Then
-                Dim t As TypeSpec = Nothing
-                If cols.TryGetValue(column, t) Then Return t
-            End If
+            Dim t As TypeSpec = Nothing
+            If TableColumns(table).TryGetValue(column, t) Then Return t
             Return Nothing
         End Function
 
         ' The type of a column of that name in any table.
         Public Function AnyColumnType(ByVal column As String) As TypeSpec
+            If Not _allLoaded Then
+                For Each r As Object() In Rows("SELECT name FROM main.sqlite_master WHERE type IN ('table','view') UNION ALL SELECT name FROM temp.sqlite_master WHERE type = 'table'")
+                    TableColumns(CStr(r(0)))
+                Next
+                _allLoaded = True
+            End If
             For Each cols As Dictionary(Of String, TypeSpec) In Schema.Values
                 Dim t As TypeSpec = Nothing
                 If cols.TryGetValue(column, t) AndAlso t IsNot Nothing Then Return t
@@ -159,24 +165,38 @@ Namespace Engine
             Return Nothing
         End Function
 
+        ' The columns of a table with their types (empty when there is no such table); read once until the schema changes.
+        Public Function TableColumns(ByVal table As String) As Dictionary(Of String, TypeSpec)
+            Dim cols As Dictionary(Of String, TypeSpec) = Nothing
+            If table Is Nothing Then Return New Dictionary(Of String, TypeSpec)(StringComparer.OrdinalIgnoreCase)
+            If Schema.TryGetValue(table, cols) Then Return cols
+            cols = New Dictionary(Of String, TypeSpec)(StringComparer.OrdinalIgnoreCase)
+            For Each schemaName As String In {"temp", "main"}
+                Dim sql As Object = Scalar("SELECT sql FROM " & schemaName & ".sqlite_master WHERE type IN ('table','view') AND name = @p0 COLLATE NOCASE", table)
+                If sql Is Nothing Then Continue For
+                Dim sqlText As String = If(TryCast(sql, String), "")
+                For Each c As Object() In Rows("SELECT name, type FROM pragma_table_info(@p0, @p1)", table, schemaName)
+                    Dim typ As String = If(TypeOf c(1) Is String, CStr(c(1)), "")
+                    If String.Equals(typ, "INTEGER", StringComparison.OrdinalIgnoreCase) Then
+                        ' identity: its SQL Server type from the comment in the table's text
+                        Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(sqlText, Text.RegularExpressions.Regex.Escape(Lexer.QuoteName(CStr(c(0)))) & "\s+INTEGER\s*/\*tsql:([^*]+)\*/", Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        If m.Success Then typ = m.Groups(1).Value
+                    End If
+                    cols(CStr(c(0))) = TypeSpec.Parse(typ)
+                Next
+                Exit For
+            Next
+            Schema(table) = cols
+            Return cols
+        End Function
+
         Public Function HasTable(ByVal table As String) As Boolean
-            Return Schema.ContainsKey(table)
+            Return TableColumns(table).Count > 0
         End Function
 
         Private ReadOnly Property Schema As Dictionary(Of String, Dictionary(Of String, TypeSpec))
             Get
-                If _schema Is Nothing Then
-                    Dim s As New Dictionary(Of String, Dictionary(Of String, TypeSpec))(StringComparer.OrdinalIgnoreCase)
-                    For Each r As Object() In Rows("SELECT name, 'main' FROM main.sqlite_master WHERE type IN ('table','view') UNION ALL SELECT name, 'temp' FROM temp.sqlite_master WHERE type = 'table'")
-                        Dim tname As String = CStr(r(0))
-                        Dim cols As New Dictionary(Of String, TypeSpec)(StringComparer.OrdinalIgnoreCase)
-                        For Each c As Object() In Rows("SELECT name, type FROM pragma_table_info(@p0, @p1)", tname, CStr(r(1)))
-                            cols(CStr(c(0))) = TypeSpec.Parse(If(TypeOf c(1) Is String, CStr(c(1)), ""))
-                        Next
-                        If Not s.ContainsKey(tname) Then s(tname) = cols
-                    Next
-                    _schema = s
-                End If
+                If _schema Is Nothing Then _schema = New Dictionary(Of String, Dictionary(Of String, TypeSpec))(StringComparer.OrdinalIgnoreCase)
                 Return _schema
             End Get
         End Property

@@ -1,6 +1,6 @@
 ' Stands in for Microsoft SQL Server: CREATE TABLE / ALTER TABLE / CREATE INDEX ... rewritten for SQLite.
 ' Columns keep their SQL Server type as "t_<type>" (identity columns: INTEGER PRIMARY KEY AUTOINCREMENT,
-' spelt in the case that tells their SQL Server type); text columns compare case-insensitively as SQL Server's
+' their type in a comment); text columns compare case-insensitively as SQL Server's
 ' default collation does. ALTER TABLE changes that SQLite lacks edit the stored CREATE TABLE text.
 Imports System.Text
 
@@ -58,14 +58,9 @@ Namespace Engine
             Return s
         End Function
 
+        ' An identity column is SQLite's INTEGER PRIMARY KEY; its SQL Server type stays in a comment.
         Private Function IdentityType(ByVal t As TypeSpec) As String
-            Select Case t.Name
-                Case "int" : Return "integer"
-                Case "smallint" : Return "Integer"
-                Case "tinyint" : Return "iNTEGER"
-                Case "decimal", "numeric" : Return "INTEGEr"
-            End Select
-            Return "INTEGER"
+            Return "INTEGER /*tsql:" & StoredType(t).Substring(2) & "*/"
         End Function
 
         Private Function NeedsNoCase(ByVal t As TypeSpec) As Boolean

@@ -407,7 +407,13 @@ Namespace Engine
             For k As Integer = 0 To n - 1
                 If toks(k).IsWord("SELECT") Then
                     For Each it As SelectItem In rw.SelectItems(k, n)
-                        If it.Alias <> "" AndAlso it.Type IsNot Nothing AndAlso Not byName.ContainsKey(it.Alias) Then byName(it.Alias) = it.Type
+                        If it.IsStar Then
+                            For Each kv As KeyValuePair(Of String, TypeSpec) In rw.StarTypes(it)
+                                If Not byName.ContainsKey(kv.Key) Then byName(kv.Key) = kv.Value
+                            Next
+                        ElseIf it.Alias <> "" AndAlso it.Type IsNot Nothing AndAlso Not byName.ContainsKey(it.Alias) Then
+                            byName(it.Alias) = it.Type
+                        End If
                     Next
                 End If
             Next
@@ -506,7 +512,7 @@ Namespace Engine
         End Sub
 
         Private Function StoredTypeOf(ByVal col As ResultColumn, ByVal decl As TypeSpec) As String
-            If decl IsNot Nothing Then
+            If decl IsNot Nothing AndAlso Not (col.Kind <> ColKind.Int8 AndAlso decl.Name = "bigint") Then
                 Return Ddl.StoredType(decl) & If(decl.IsChar OrElse decl.Name = "uniqueidentifier", " COLLATE NOCASE", "")
             End If
             Select Case col.Kind
@@ -623,7 +629,7 @@ Namespace Engine
             Dim count As Long
             If returning IsNot Nothing Then
                 Dim q As QueryResult = Query(sql & " RETURNING " & returning)
-                Dim rs As ResultSet = ResultBuilder.Build(q.Names, q.Decl, q.Rows, Nothing, Nothing)
+                Dim rs As ResultSet = ResultBuilder.Build(q.Names, q.Decl, q.Rows, Nothing, _s.Db.TableColumns(target))
                 _sink.Result(rs)
                 count = q.Rows.Count
             Else

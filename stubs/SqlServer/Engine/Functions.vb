@@ -290,6 +290,28 @@ Namespace Engine
         End Function
     End Class
 
+    <SqliteFunction(Name:="tsql_datename", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Public Class FnDateName
+        Inherits TsqlFn
+        Protected Overrides Function Run(ByVal args() As Object) As Object
+            If IsNull(args(1)) Then Return DBNull.Value
+            Dim d As DateTime = ToDate(args(1))
+            Select Case NormPart(args(0))
+                Case "weekday" : Return d.DayOfWeek.ToString
+                Case "month" : Return Inv.DateTimeFormat.GetMonthName(d.Month)
+                Case "year" : Return d.Year.ToString(Inv)
+                Case "quarter" : Return ((d.Month - 1) \ 3 + 1).ToString(Inv)
+                Case "dayofyear" : Return d.DayOfYear.ToString(Inv)
+                Case "day" : Return d.Day.ToString(Inv)
+                Case "week" : Return Inv.Calendar.GetWeekOfYear(d, CalendarWeekRule.FirstDay, DayOfWeek.Sunday).ToString(Inv)
+                Case "hour" : Return d.Hour.ToString(Inv)
+                Case "minute" : Return d.Minute.ToString(Inv)
+                Case "second" : Return d.Second.ToString(Inv)
+                Case Else : Return d.Millisecond.ToString(Inv)
+            End Select
+        End Function
+    End Class
+
     <SqliteFunction(Name:="tsql_cast", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class FnCast
         Inherits TsqlFn

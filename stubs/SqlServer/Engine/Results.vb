@@ -58,8 +58,14 @@ Namespace Engine
             Dim converted(n - 1)() As Object
             For c As Integer = 0 To n - 1
                 Dim t As TypeSpec = TypeSpec.Parse(decl(c))
-                If t Is Nothing AndAlso usePos Then t = positional(c).Type
-                If t Is Nothing AndAlso byName IsNot Nothing AndAlso names(c) <> "" Then byName.TryGetValue(names(c), t)
+                ' INTEGER is an identity column: its SQL Server type comes from the query's hints
+                Dim identity As Boolean = String.Equals(decl(c), "INTEGER", StringComparison.OrdinalIgnoreCase)
+                If t Is Nothing OrElse identity Then
+                    Dim h As TypeSpec = Nothing
+                    If usePos Then h = positional(c).Type
+                    If h Is Nothing AndAlso byName IsNot Nothing AndAlso names(c) <> "" Then byName.TryGetValue(names(c), h)
+                    If h IsNot Nothing AndAlso (Not identity OrElse h.IsInteger OrElse h.IsExact) Then t = h
+                End If
                 Dim col As New ResultColumn With {.Name = ColumnName(names(c), If(usePos, positional(c).Alias, ""))}
                 Dim vals(rows.Count - 1) As Object
                 Dim ok As Boolean = False

@@ -87,6 +87,7 @@ Namespace Engine
         Public Function Run(ByVal a As Integer, ByVal b As Integer) As String
             Names(a, b)
             SelectLists(a, b)
+            BitLiterals(a, b)
             Concats(a, b)
             Functions(a, b)
             Return Lexer.Render(_t, a, b)
@@ -265,6 +266,49 @@ Namespace Engine
             Return items
         End Function
 
+        ' The column types of the tables that a * or alias.* item stands for.
+        Public Function StarTypes(ByVal it As SelectItem) As Dictionary(Of String, TypeSpec)
+            Dim result As New Dictionary(Of String, TypeSpec)(StringComparer.OrdinalIgnoreCase)
+            Dim tables As New List(Of String)
+            If it.B - it.A >= 3 Then
+                Dim table As String = Nothing
+                If Aliases.TryGetValue(_t(it.B - 3).Value, table) Then tables.Add(table)
+            Else
+                tables.AddRange(Aliases.Values.Distinct(StringComparer.OrdinalIgnoreCase))
+            End If
+            For Each tb As String In tables
+                For Each kv As KeyValuePair(Of String, TypeSpec) In _ctx.Db.TableColumns(tb)
+                    If kv.Value IsNot Nothing AndAlso Not result.ContainsKey(kv.Key) Then result(kv.Key) = kv.Value
+                Next
+            Next
+            Return result
+        End Function
+
+        ' Pass 2b: 'True' / 'False' compared with (or set into) a bit column become 1 / 0, as SQL Server converts them.
+        Private Sub BitLiterals(ByVal a As Integer, ByVal b As Integer)
+            For i As Integer = a To b - 1
+                Dim t As Token = _t(i)
+                If t.Kind <> TokKind.Str OrElse Not (String.Equals(t.Value, "true", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(t.Value, "false", StringComparison.OrdinalIgnoreCase)) Then Continue For
+                Dim other As TypeSpec = Nothing
+                Try
+                    If i - 2 >= a AndAlso IsCompare(_t(i - 1)) Then
+                        Dim s As Integer = TermStart(i - 2, a)
+                        If s >= 0 Then other = InferType(s, i - 1)
+                    End If
+                    If other Is Nothing AndAlso i + 2 < b AndAlso IsCompare(_t(i + 1)) Then
+                        Dim e As Integer = TermEnd(i + 2, b)
+                        If e > i + 2 Then other = InferType(i + 2, e)
+                    End If
+                Catch ex As Exception
+                End Try
+                If other IsNot Nothing AndAlso other.Name = "bit" Then t.Text = If(String.Equals(t.Value, "true", StringComparison.OrdinalIgnoreCase), "1", "0")
+            Next
+        End Sub
+
+        Private Shared Function IsCompare(ByVal t As Token) As Boolean
+            Return t.IsOp("=") OrElse t.IsOp("<>") OrElse t.IsOp("!=")
+        End Function
+
         ' Pass 3: "+" joining strings becomes "||".
         Private Sub Concats(ByVal a As Integer, ByVal b As Integer)
             For i As Integer = a + 1 To b - 2
@@ -279,7 +323,9 @@ Namespace Engine
                     rt = InferType(i + 1, re)
                 Catch ex As Exception
                 End Try
-                If (lt IsNot Nothing AndAlso lt.IsChar) OrElse (rt IsNot Nothing AndAlso rt.IsChar) Then
+                ' SQL Server joins strings only when neither side is a number or a date (those win the type precedence)
+                Dim lChar As Boolean = lt IsNot Nothing AndAlso lt.IsChar, rChar As Boolean = rt IsNot Nothing AndAlso rt.IsChar
+                If (lChar AndAlso (rt Is Nothing OrElse rChar)) OrElse (rChar AndAlso lt Is Nothing) Then
                     If t.IsOp("+=") Then
                         t.Text = "= " & _t(i - 1).Text & " ||"
                         _t(i + 1).Prefix = "(" & _t(i + 1).Prefix
@@ -339,7 +385,7 @@ Namespace Engine
                     Case "GETDATE", "SYSDATETIME" : t.Text = "tsql_getdate"
                     Case "GETUTCDATE", "SYSUTCDATETIME" : t.Text = "tsql_getutcdate"
                     Case "NEWID" : t.Text = "tsql_newid"
-                    Case "DATEDIFF", "DATEADD", "DATEPART"
+                    Case "DATEDIFF", "DATEADD", "DATEPART", "DATENAME"
                         t.Text = "tsql_" & t.Value.ToLowerInvariant
                         If _t(i + 2).IsName Then _t(i + 2).Text = Lexer.QuoteString(_t(i + 2).Value)
                     Case "YEAR", "MONTH", "DAY"
@@ -702,15 +748,19 @@ Namespace Engine
             If ops.Count > 0 Then
                 Dim result As TypeSpec = Nothing
                 Dim s As Integer = a
-                Dim hasPlus As Boolean = False
+                Dim hasPlus As Boolean = False, hasChar As Boolean = False
                 ops.Add(b)
                 For Each o As Integer In ops
                     If o < b AndAlso (_t(o).IsOp("+") OrElse _t(o).IsOp("||")) Then hasPlus = True
                     Dim ot As TypeSpec = InferType(s, o)
-                    If ot IsNot Nothing AndAlso ot.IsChar AndAlso hasPlus Then Return New TypeSpec("nvarchar", 4000)
-                    result = Wider(result, ot)
+                    If ot IsNot Nothing AndAlso ot.IsChar Then
+                        hasChar = True
+                    Else
+                        result = Wider(result, ot)
+                    End If
                     s = o + 1
                 Next
+                If hasChar AndAlso hasPlus AndAlso result Is Nothing Then Return New TypeSpec("nvarchar", 4000)
                 Return result
             End If
             Dim f As Token = _t(a)

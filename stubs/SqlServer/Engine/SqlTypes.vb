@@ -80,21 +80,12 @@ Namespace Engine
             Return Name
         End Function
 
-        ' "nvarchar(50)", "t_decimal(18,2)", "INTEGER" (identity, case-coded), "bigint" ...
+        ' "nvarchar(50)", "t_decimal(18,2)", "INTEGER" (identity), "bigint" ...
         Public Shared Function Parse(ByVal text As String) As TypeSpec
             If String.IsNullOrEmpty(text) Then Return Nothing
             Dim s As String = text.Trim
-            ' identity columns are stored as INTEGER spelt in the case of their SQL Server type
-            If String.Equals(s, "INTEGER", StringComparison.OrdinalIgnoreCase) Then
-                Select Case s
-                    Case "INTEGER" : Return New TypeSpec("bigint")
-                    Case "integer" : Return New TypeSpec("int")
-                    Case "Integer" : Return New TypeSpec("smallint")
-                    Case "iNTEGER" : Return New TypeSpec("tinyint")
-                    Case "INTEGEr" : Return New TypeSpec("numeric", 18, 0)
-                End Select
-                Return New TypeSpec("bigint")
-            End If
+            ' identity columns are INTEGER PRIMARY KEY (their SQL Server type is in a comment of the table's text)
+            If String.Equals(s, "INTEGER", StringComparison.OrdinalIgnoreCase) Then Return New TypeSpec("bigint")
             If s.StartsWith("t_", StringComparison.OrdinalIgnoreCase) Then s = s.Substring(2)
             Dim m As Match = Regex.Match(s, "^\s*([A-Za-z_][A-Za-z0-9_ ]*?)\s*(?:\(\s*(-?\d+|max)\s*(?:,\s*(\d+)\s*)?\))?\s*$", RegexOptions.IgnoreCase)
             If Not m.Success Then Return Nothing

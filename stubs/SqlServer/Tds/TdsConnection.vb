@@ -269,7 +269,7 @@ Namespace Tds
                     [Error](New SqlError(2812, "Could not find stored procedure '" & procName & "'. (The SQL Server stand-in runs sp_executesql only.)"))
                 Else
                     Dim sql As String = AsText(params(0).Value)
-                    If Verbose Then Console.WriteLine("[session " & _session.Id & "] rpc: " & Shorten(sql))
+                    If Verbose Then Console.WriteLine("[session " & _session.Id & "] rpc: " & Shorten(sql) & String.Concat(params.Skip(2).Select(Function(p) " " & p.Name & "=" & AsText(If(p.Value, "")))))
                     Try
                         Dim ex As New Executor(_session, Me)
                         For k As Integer = 2 To params.Count - 1

@@ -1,0 +1,159 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports Xunit
+Imports ERP_Common
+Imports ERP_DatabaseLayer.General
+
+' ERP_DatabaseLayer (010) against the SQL Server stand-in: a table class's insert, select and update
+' (GN_Country), the company and IsActive filters every Select_All applies, the Persian/Arabic
+' letter forms of the unique-name check, the error path into Err_, and the insert of
+' SK_CertificateHReference, whose date values go under their own column names. The tables come
+' from the Updater's structure script, as a new database gets them.
+Public Class ERPDatabaseLayerTests
+
+    Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
+    ' Each run gets its own database.
+    Private Shared ReadOnly Db As String = "ERPLayer" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    Private Shared Ready As Boolean = False
+
+    Private Shared Function Cn(ByVal Db_ As String) As String
+        Return "Data Source=" & Server & ";Initial Catalog=" & Db_ & ";User ID=sa;Password=123"
+    End Function
+
+    ' The CREATE TABLE block of each table, as 011_Updater/src/Scripts/Structure_001.txt holds it.
+    Private Shared Sub CreateTables(ByVal ParamArray Tables_() As String)
+        Dim Dir_ As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until File.Exists(Path.Combine(Dir_.FullName, "011_Updater/src/Scripts/Structure_001.txt"))
+            Dir_ = Dir_.Parent
+        Loop
+        Dim Script_ As String = File.ReadAllText(Path.Combine(Dir_.FullName, "011_Updater/src/Scripts/Structure_001.txt"))
+        Dim Blocks_ = System.Text.RegularExpressions.Regex.Split(Script_, "^\d{10}\r?$", System.Text.RegularExpressions.RegexOptions.Multiline)
+        Using c As New SqlConnection(Cn(Db))
+            c.Open()
+            For Each T_ In Tables_
+                Dim Block_ = Blocks_.Single(Function(b) b.Contains("CREATE TABLE " & T_ & " ("))
+                Using cmd As New SqlCommand(Block_, c)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+    End Sub
+
+    Public Sub New()
+        PublicVariables.CnString = Cn(Db)
+        PublicVariables.CurrentCompanyInfo_.RowID = 1
+        PublicVariables.CurrentUserInfo_.RowID = 7
+        PublicVariables.Err_.ClearErr()
+        If Not Ready Then
+            CreateTables("GN_Country", "GN_Language", "SC_UserInfo", "SK_CertificateHReference")
+            Ready = True
+        End If
+    End Sub
+
+    ' Writes run on the caller's connection and transaction, as the forms do.
+    Private Shared Function InsertCountry(ByVal Name_ As String, ByVal Sort_ As Decimal) As Long
+        Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Assert.True(New GN_Country(Tr_, c).Insert_(-1, Name_, "", Sort_, "98", "", Guid_), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Return CLng(Functions.Get_RowID_By_UniqueIdentifier(GN_Country.TableName_, Guid_))
+    End Function
+
+    Private Shared Function UpdateCountry(ByVal RowID_ As Long, ByVal Name_ As String, ByVal Sort_ As Decimal, ByVal IsActive_ As Boolean) As Boolean
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Dim Result_ = New GN_Country(Tr_, c).Update_(RowID_, -1, Name_, "", Sort_, "98", "", IsActive_)
+            Tr_.Commit()
+            Return Result_
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub GN_Country_InsertSelectUpdate()
+        Dim RowID_ = InsertCountry("ایران", 1)
+        Assert.True(RowID_ > 0)
+
+        Dim Row_ = New GN_Country().Select_By_RowID(RowID_).Rows(0)
+        Assert.Equal("ایران", Row_("RowName"))
+        Assert.Equal(1L, CLng(Row_("GN_Company_ID")))          ' the current company
+        Assert.Equal(7L, CLng(Row_("InsertedBy")))              ' the current user
+        Assert.Equal(DBNull.Value, Row_("GN_Language_ID"))      ' -1 is stored as NULL
+        Assert.Equal(WelmeviaLibrary.FarsiDate.strFarsiDate, Row_("FDateInsert"))
+        Assert.True(CBool(Row_("IsActive")))
+        Assert.Equal(0, CInt(Row_("RowUpdateVersion")))
+
+        Assert.True(UpdateCountry(RowID_, "Iran", 1, False))
+        Row_ = New GN_Country().Select_By_RowID(RowID_).Rows(0)
+        Assert.Equal("Iran", Row_("RowName"))
+        Assert.False(CBool(Row_("IsActive")))
+        Assert.Equal(7L, CLng(Row_("UpdatedBy")))
+        Assert.Equal(1, CInt(Row_("RowUpdateVersion")))         ' each update counts
+        Assert.False(IsDBNull(Row_("UpdateServerDateTime")))
+    End Sub
+
+    <Fact>
+    Public Sub Select_All_FiltersByCompanyAndIsActive()
+        Dim Tag_ = "T" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        InsertCountry(Tag_ & "A", 2)
+        Dim Off_ = InsertCountry(Tag_ & "B", 3)
+        Assert.True(UpdateCountry(Off_, Tag_ & "B", 3, False))
+        PublicVariables.CurrentCompanyInfo_.RowID = 2
+        InsertCountry(Tag_ & "C", 4)                            ' another company's row
+        PublicVariables.CurrentCompanyInfo_.RowID = 1
+
+        Dim Where_ = "AND (RowName LIKE N'" & Tag_ & "%')"
+        Dim Names_ = Function(f As Enums.IsActive) New GN_Country().Select_All(f, Where_, "").AsEnumerable().Select(Function(r) CStr(r("RowName"))).ToArray()
+        Assert.Equal({Tag_ & "A", Tag_ & "B"}, Names_(Enums.IsActive.All))   ' ordered by SortIndex
+        Assert.Equal({Tag_ & "A"}, Names_(Enums.IsActive.IsActive))
+        Assert.Equal({Tag_ & "B"}, Names_(Enums.IsActive.IsDeActive))
+    End Sub
+
+    <Fact>
+    Public Sub IsUnique_RowName_MatchesPersianAndArabicLetterForms()
+        Dim RowID_ = InsertCountry("کویت", 5)
+        Dim Country_ As New GN_Country()
+        Assert.False(Country_.IsUnique_RowName("کویت", -1))
+        Assert.False(Country_.IsUnique_RowName("كويت", -1))     ' Arabic kaf and yeh
+        Assert.True(Country_.IsUnique_RowName("کویت", RowID_))  ' the row itself does not count
+        Assert.True(Country_.IsUnique_RowName("عمان", -1))
+    End Sub
+
+    <Fact>
+    Public Sub FailedInsertLeavesTheErrorInErr_()
+        PublicVariables.CnString = Cn(Db & "Empty")             ' a database without the table
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Assert.False(New GN_Country(Tr_, c).Insert_(-1, "x", "", 1, "", "", "g"))
+            Tr_.Rollback()
+        End Using
+        Assert.NotEqual("", PublicVariables.Err_.ErrDesc)
+        Assert.Equal("ERP_DatabaseLayer.General.GN_Country.Insert_", PublicVariables.Err_.ErrRutine)
+    End Sub
+
+    <Fact>
+    Public Sub SK_CertificateHReference_InsertWritesDatesUnderTheirColumns()
+        Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Assert.True(New ERP_DatabaseLayer.QuameFen.SK_CertificateHReference(Tr_, c).Insert_(3, "R-1", "", Guid_), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand("SELECT FDateInsert, FTimeInsert, Reference FROM SK_CertificateHReference WHERE UniqueIdentifierValue = @U", c)
+            cmd.Parameters.AddWithValue("@U", Guid_)
+            c.Open()
+            Using r = cmd.ExecuteReader()
+                Assert.True(r.Read())
+                Assert.Equal(WelmeviaLibrary.FarsiDate.strFarsiDate, r("FDateInsert"))
+                Assert.Matches("^\d{2}:\d{2}", CStr(r("FTimeInsert")))
+                Assert.Equal("R-1", r("Reference"))
+            End Using
+        End Using
+    End Sub
+
+End Class
