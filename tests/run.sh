@@ -10,9 +10,12 @@ server=stubs/SqlServer/bin/Debug/SqlServer.exe
 if [ -f "$server" ]; then
   mono "$server" "$SQLSTANDIN_PORT" "$data" > "$data/server.log" 2>&1 &
   spid=$!
-  trap 'kill $spid 2>/dev/null' EXIT
-  sleep 2
 fi
+mono stubs/SmsWebService/bin/SmsWebService.exe http://127.0.0.1:8731/ "$data/smswebservice.log" > "$data/smswebservice.out" 2>&1 &
+wpid=$!
+export SMSWEBSERVICE_LOG="$data/smswebservice.log"
+trap 'kill ${spid:-} $wpid 2>/dev/null' EXIT
+sleep 2
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 xvfb-run -a mono "$runner" tests/bin/Debug/Tests.dll -noshadow -parallel none | tee "$data/tests.log"
 summary=$(grep -E "Total: [0-9]+" "$data/tests.log" | tail -1)
