@@ -52,4 +52,29 @@ Public Class MelriRiaTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TemplatesAreAddedListedAndDeleted()
+        Dim Cn_ As String = TestDatabase.Create("MelriRia")
+        Assert.Equal(0, WelmeviaLibrary.Cls_WelmeviaUcSelectOtherReports.Get_UniqName_Return_OtherReportsList(Cn_, "FrmBI_7").Tables(0).Rows.Count)
+        ' New, as FrmTblFastReports opens FrmTblFastReportsNewEdit: the user types a name and saves.
+        Using frm As New MelriRia.FrmTblFastReportsNewEdit With {.ConnectionString = Cn_, .EditMode_ = False, .UniqName = "FrmBI_7"}
+            frm.Show()
+            frm.Controls.Find("txtRowName", True)(0).Text = "فروش ماهانه"
+            frm.Controls.Find("txtDes", True)(0).Text = "گزارش فروش"
+            DirectCast(frm.Controls.Find("btnSave", True)(0), Button).PerformClick()
+        End Using
+        ' The list FrmTblFastReports shows for that UniqName.
+        Dim RowID_ As Long
+        Using frm As New MelriRia.FrmTblFastReports With {.ConnectionString = Cn_, .UniqName = "FrmBI_7", .isShowMaximized = False}
+            frm.Show()
+            Dim grid As Janus.Windows.GridEX.GridEX = DirectCast(frm.Controls.Find("GridEX_FastReports", True)(0), Janus.Windows.GridEX.GridEX)
+            Assert.Equal(1, grid.RowCount)
+            Assert.Equal("فروش ماهانه", grid.GetRow(0).Cells("RowName").Text)
+            RowID_ = CLng(grid.GetRow(0).Cells("RowID").Value)
+        End Using
+        ' Delete, as FrmTblFastReports does once the user has confirmed.
+        Assert.True(WelmeviaLibrary.Cls_WelmeviaUcSelectOtherReports.DELETE(Cn_, RowID_))
+        Assert.Equal(0, WelmeviaLibrary.Cls_WelmeviaUcSelectOtherReports.Get_UniqName_Return_OtherReportsList(Cn_, "FrmBI_7").Tables(0).Rows.Count)
+    End Sub
+
 End Class

@@ -39,7 +39,7 @@ Public Class ToolsTests
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If f IsNot owner AndAlso f.Visible Then titles.Add(f.Text) : f.Close()
+                                   If f IsNot owner AndAlso f.Modal Then titles.Add(f.Text) : f.Close()
                                Next
                            End Sub
         t.Start()

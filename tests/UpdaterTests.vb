@@ -1,8 +1,13 @@
+Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ' 011: the Updater's script parsing, and one real update through the stand-in SQL Server.
 Public Class UpdaterTests
+
+    ' The stand-in SQL Server that .ci/run starts (stubs/SqlServer, 127.0.0.1:1433, SQL login).
+    Private Const CnString As String = "Data Source=127.0.0.1;Initial Catalog=UpdaterTest;User ID=sa;Password=StandIn_1;"
 
     ' FrmUpdater reads Scripts\ beside the program, i.e. beside the test runner here.
     Private Shared Function ScriptsDir() As String
@@ -26,6 +31,55 @@ Public Class UpdaterTests
         Finally
             System.IO.File.Delete(file)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateCreatesEveryTableAndRunsAgainWithoutHarm()
+        ' The shipped scripts go beside the program, where FrmUpdater reads them.
+        Dim copied As New List(Of String)
+        For Each f As String In {"Structure_001.txt", "Structure_002.txt"}
+            Dim source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Scripts", f)
+            Dim target As String = Path.Combine(ScriptsDir(), f)
+            If Path.GetFullPath(source) <> Path.GetFullPath(target) Then System.IO.File.Copy(source, target, True) : copied.Add(target)
+        Next
+        Try
+            For run As Integer = 1 To 2
+                Using frm As New Updater.FrmUpdater()
+                    frm.Show()
+                    frm.CnString = CnString
+                    frm.chkAccept.Checked = True
+                    frm.btnUpdate.PerformClick()
+                    Assert.Equal("همه وظایف با موفقیت انجام شدند", frm.txtErrorResults.Text)
+                End Using
+            Next
+            Using cn As New SqlConnection(CnString)
+                cn.Open()
+                For Each m As Match In Regex.Matches(System.IO.File.ReadAllText(Path.Combine(ScriptsDir(), "Structure_001.txt")), "OBJECT_ID\('(\w+)'")
+                    Using cmd As New SqlCommand("SELECT COUNT(*) FROM " & m.Groups(1).Value, cn)
+                        cmd.ExecuteScalar()
+                    End Using
+                Next
+                Using cmd As New SqlCommand("SELECT COUNT(*) FROM GN_Company", cn)
+                    Assert.Equal(1, CInt(cmd.ExecuteScalar()))
+                End Using
+            End Using
+        Finally
+            For Each f As String In copied
+                System.IO.File.Delete(f)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateReportsAnUnreachableServer()
+        Using frm As New Updater.FrmUpdater()
+            frm.Show()
+            frm.CnString = "Data Source=127.0.0.1,1;Initial Catalog=UpdaterTest;User ID=sa;Password=StandIn_1;Connect Timeout=2;"
+            frm.chkAccept.Checked = True
+            frm.btnUpdate.PerformClick()
+            Assert.NotEqual("همه وظایف با موفقیت انجام شدند", frm.txtErrorResults.Text)
+            Assert.NotEqual("", frm.txtErrorResults.Text.Trim())
+        End Using
     End Sub
 
 End Class

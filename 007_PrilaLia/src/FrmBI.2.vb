@@ -168,6 +168,10 @@ Partial Public Class FrmBI
     Private Sub btnDelete_dtColumns_Rows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete_dtColumns_Rows.Click
         ' The combo index is used directly as the row position. This requires an item to be
         ' selected and the combo order to match the table's row order.
+        ' The field's filters go with it, so they are not saved again.
+        Dim FieldName As String = GetStringValue(dtColumns_Rows.Rows(cbo_dtColumns_Rows.SelectedIndex).Item("FieldName"), "")
+        Delete_FiledFilters_From_dtColumns_Rows_BasicFilter(FieldName)
+        Delete_FiledFilters_From_dtColumns_Rows_AdvancedFilter(FieldName)
         dtColumns_Rows.Rows(cbo_dtColumns_Rows.SelectedIndex).Delete()
         ' Delete only marks an unchanged row as deleted. AcceptChanges removes it for good, so row
         ' positions line up with the combo again once it is refilled.
@@ -181,6 +185,10 @@ Partial Public Class FrmBI
     Private Sub btnDelete_dtColumns_Data_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete_dtColumns_Data.Click
         ' The same rule as the row delete: a combo item must be selected, and the combo index is
         ' the row position.
+        ' The field's filters go with it, so they are not saved again.
+        Dim FieldName As String = GetStringValue(dtColumns_Data.Rows(cbo_dtColumns_Data.SelectedIndex).Item("FieldName"), "")
+        Delete_FiledFilters_From_dtColumns_Data_BasicFilter(FieldName)
+        Delete_FiledFilters_From_dtColumns_Data_AdvancedFilter(FieldName)
         dtColumns_Data.Rows(cbo_dtColumns_Data.SelectedIndex).Delete()
         dtColumns_Data.AcceptChanges()
         Fill_Combo_cbodtColumns_Data()
@@ -190,6 +198,10 @@ Partial Public Class FrmBI
     Private Sub btnDelete_dtColumns_Columns_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete_dtColumns_Columns.Click
         ' The same rule as the row delete: a combo item must be selected, and the combo index is
         ' the row position.
+        ' The field's filters go with it, so they are not saved again.
+        Dim FieldName As String = GetStringValue(dtColumns_Columns.Rows(cbo_dtColumns_Columns.SelectedIndex).Item("FieldName"), "")
+        Delete_FiledFilters_From_dtColumns_Columns_BasicFilter(FieldName)
+        Delete_FiledFilters_From_dtColumns_Columns_AdvancedFilter(FieldName)
         dtColumns_Columns.Rows(cbo_dtColumns_Columns.SelectedIndex).Delete()
         dtColumns_Columns.AcceptChanges()
         Fill_Combo_cbodtColumns_Columns()
@@ -199,6 +211,10 @@ Partial Public Class FrmBI
     Private Sub btnDelete_dtColumns_Filter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete_dtColumns_Filter.Click
         ' The same rule as the row delete: a combo item must be selected, and the combo index is
         ' the row position.
+        ' The field's filters go with it, so they are not saved again.
+        Dim FieldName As String = GetStringValue(dtColumns_Filter.Rows(cbo_dtColumns_Filter.SelectedIndex).Item("FieldName"), "")
+        Delete_FiledFilters_From_dtColumns_Filter_BasicFilter(FieldName)
+        Delete_FiledFilters_From_dtColumns_Filter_AdvancedFilter(FieldName)
         dtColumns_Filter.Rows(cbo_dtColumns_Filter.SelectedIndex).Delete()
         dtColumns_Filter.AcceptChanges()
         Fill_Combo_cbodtColumns_Filter()
@@ -259,10 +275,10 @@ Partial Public Class FrmBI
                     ' checked, the field is left with no basic-filter rows.
                     Delete_FiledFilters_From_dtColumns_Rows_BasicFilter(FieldName)
                     For i = 0 To UcBI_BasicFiltering1.GridEX1.RowCount - 1
-                        ' A null checkbox cell counts as unchecked, and a null value cell is
-                        ' stored as an empty string. For example, checking 2 of 5 listed values
-                        ' adds exactly 2 rows for this FieldName.
-                        Dim chkSelector__ As Boolean = GetBooleanValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("chkSelector").Value, False)
+                        ' The tick is the row's CheckState (the selector column), and a null
+                        ' value cell is stored as an empty string. For example, checking 2 of 5
+                        ' listed values adds exactly 2 rows for this FieldName.
+                        Dim chkSelector__ As Boolean = (UcBI_BasicFiltering1.GridEX1.GetRow(i).CheckState = RowCheckState.Checked)
                         If chkSelector__ Then
                             Dim drNew As DataRow = dtColumns_Rows_BasicFilter.NewRow
                             Dim FilterValue__ As String = GetStringValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("FilterValue").Value, "")
@@ -281,7 +297,7 @@ Partial Public Class FrmBI
                     Dim FieldName As String = GetStringValue(dtColumns_Data.Rows(cbo_dtColumns_Data.SelectedIndex).Item("FieldName"), "")
                     Delete_FiledFilters_From_dtColumns_Data_BasicFilter(FieldName)
                     For i = 0 To UcBI_BasicFiltering1.GridEX1.RowCount - 1
-                        Dim chkSelector__ As Boolean = GetBooleanValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("chkSelector").Value, False)
+                        Dim chkSelector__ As Boolean = (UcBI_BasicFiltering1.GridEX1.GetRow(i).CheckState = RowCheckState.Checked)
                         If chkSelector__ Then
                             Dim drNew As DataRow = dtColumns_Data_BasicFilter.NewRow
                             Dim FilterValue__ As String = GetStringValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("FilterValue").Value, "")
@@ -300,7 +316,7 @@ Partial Public Class FrmBI
                     Dim FieldName As String = GetStringValue(dtColumns_Columns.Rows(cbo_dtColumns_Columns.SelectedIndex).Item("FieldName"), "")
                     Delete_FiledFilters_From_dtColumns_Columns_BasicFilter(FieldName)
                     For i = 0 To UcBI_BasicFiltering1.GridEX1.RowCount - 1
-                        Dim chkSelector__ As Boolean = GetBooleanValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("chkSelector").Value, False)
+                        Dim chkSelector__ As Boolean = (UcBI_BasicFiltering1.GridEX1.GetRow(i).CheckState = RowCheckState.Checked)
                         If chkSelector__ Then
                             Dim drNew As DataRow = dtColumns_Columns_BasicFilter.NewRow
                             Dim FilterValue__ As String = GetStringValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("FilterValue").Value, "")
@@ -319,7 +335,7 @@ Partial Public Class FrmBI
                     Dim FieldName As String = GetStringValue(dtColumns_Filter.Rows(cbo_dtColumns_Filter.SelectedIndex).Item("FieldName"), "")
                     Delete_FiledFilters_From_dtColumns_Filter_BasicFilter(FieldName)
                     For i = 0 To UcBI_BasicFiltering1.GridEX1.RowCount - 1
-                        Dim chkSelector__ As Boolean = GetBooleanValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("chkSelector").Value, False)
+                        Dim chkSelector__ As Boolean = (UcBI_BasicFiltering1.GridEX1.GetRow(i).CheckState = RowCheckState.Checked)
                         If chkSelector__ Then
                             Dim drNew As DataRow = dtColumns_Filter_BasicFilter.NewRow
                             Dim FilterValue__ As String = GetStringValue(UcBI_BasicFiltering1.GridEX1.GetRow(i).Cells("FilterValue").Value, "")

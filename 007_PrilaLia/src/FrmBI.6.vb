@@ -508,8 +508,10 @@ Partial Public Class FrmBI
 
                 Dim dv_Rows As New DataView(dtBI_01)
                 ' Each distinct combination of row values becomes one dtBI row, in order of first
-                ' appearance in dtBI_01.
-                Dim dtTable_01_DISTINCT_Rows As DataTable = dv_Rows.ToTable(True, strArr_RowFieldNames)
+                ' appearance in dtBI_01. With no row fields there is one row of totals (ToTable
+                ' would take an empty list of names as every column).
+                Dim dtTable_01_DISTINCT_Rows As DataTable = New DataTable
+                If strArr_RowFieldNames.Length > 0 Then dtTable_01_DISTINCT_Rows = dv_Rows.ToTable(True, strArr_RowFieldNames) Else dtTable_01_DISTINCT_Rows.Rows.Add()
                 For ir As Integer = 0 To dtTable_01_DISTINCT_Rows.Rows.Count - 1
                     Dim drNew As DataRow = dtBI.NewRow
 

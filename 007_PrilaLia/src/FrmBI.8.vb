@@ -50,10 +50,10 @@ Partial Public Class FrmBI
                     End With
                 End If
 
-                ' A null value means the panel stays expanded. The button state and the panel
-                ' state are set from the same value so the toggle matches the layout.
+                ' A null value means the panel stays expanded. The button is checked while the
+                ' panel is shown, as in the designer, so the toggle matches the layout.
                 Dim SplitContainer1_Panel1Collapsed As Boolean = WelmeviaLibrary.WelmeviaValidation.Validating.GetBooleanValue(dt.Rows(0).Item("SplitContainer1_Panel1Collapsed"), False)
-                Me.btnShowHideSplitContainer.Checked = SplitContainer1_Panel1Collapsed
+                Me.btnShowHideSplitContainer.Checked = Not SplitContainer1_Panel1Collapsed
                 Me.SplitContainer1.Panel1Collapsed = SplitContainer1_Panel1Collapsed
             End If
 

@@ -148,8 +148,8 @@ Public Class FrmMain
         Update_DB_Structure()
         '-----------------------------------------------
         Try
-            ' If the assembly cannot be loaded, the button keeps its designer text.
-            Dim myassembly As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom("PrilaLia.dll")
+            ' The version is the running program's; on any failure the button keeps its designer text.
+            Dim myassembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
             Dim myassemblyName As System.Reflection.AssemblyName = myassembly.GetName()
             Dim myversion As System.Version = myassemblyName.Version
             btnSoftwareVersion.Text = "  نسخه نرم افزار : " & myversion.ToString

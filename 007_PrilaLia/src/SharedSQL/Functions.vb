@@ -54,7 +54,7 @@ Public Class Functions
     Public Shared Function Get_RowID_By_UniqueIdentifierValue(ByVal TableName_ As String, ByVal UniqueIdentifierValue_ As String) As Long
         Const FunctionName_ As String = "Functions->Get_RowID_By_UniqueIdentifierValue"
 
-        Dim Result_ As Long = 1
+        Dim Result_ As Long = -1
         Dim Connection_ As New System.Data.SqlClient.SqlConnection(PublicVariables.CnString)
         Dim Command_ As New System.Data.SqlClient.SqlCommand
         Try
