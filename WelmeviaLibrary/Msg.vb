@@ -4,12 +4,6 @@ Public Class Msg
     Private Const RTL As MsgBoxStyle = MsgBoxStyle.MsgBoxRight Or MsgBoxStyle.MsgBoxRtlReading
 
 #Region " Message boxes "
-    ' Files that import this class (Imports WelmeviaLibrary.Msg) still write Err.Number / Err.Description
-    ' for the VB error object; the name Err reaches this class first, so Err() hands back that object.
-    Public Shared Function Err() As ErrObject
-        Return Information.Err()
-    End Function
-
     Public Shared Sub Err(ByVal Text_ As String, ByVal Caption_ As String)
         MsgBox(Text_, MsgBoxStyle.Critical Or RTL, Caption_)
     End Sub
