@@ -435,10 +435,10 @@ Namespace Engine
             Return -1
         End Function
 
-        ' SELECT @a = x, @b = y FROM ...: the variables take the last row's values.
+        ' SELECT [TOP (n)] @a = x, @b = y FROM ...: the variables take the last row's values.
         Private Sub AssignSelect(ByVal toks As List(Of Token), ByVal sel As Integer, ByVal items As List(Of Integer()), ByVal listEnd As Integer)
             Dim list As New List(Of Token)
-            list.AddRange(toks.GetRange(0, sel + 1))
+            list.AddRange(toks.GetRange(0, items(0)(0)))
             Dim targets As New List(Of String)
             Dim adds As New List(Of Boolean)
             For Each it As Integer() In items
@@ -447,7 +447,7 @@ Namespace Engine
                 If Not _ctx.Vars.ContainsKey(v.Value) Then Throw New SqlError(137, "Must declare the scalar variable """ & v.Value & """.", 15)
                 targets.Add(v.Value)
                 adds.Add(toks(it(0) + 1).IsOp("+="))
-                If list.Count > sel + 1 Then list.Add(New Token With {.Kind = TokKind.Op, .Value = ",", .Text = ","})
+                If list.Count > items(0)(0) Then list.Add(New Token With {.Kind = TokKind.Op, .Value = ",", .Text = ","})
                 If adds(adds.Count - 1) Then
                     list.Add(v)
                     list.Add(New Token With {.Kind = TokKind.Op, .Value = "+", .Text = "+"})
