@@ -6,9 +6,6 @@ Imports Xunit
 ' 011: the Updater's script parsing, and one real update through the stand-in SQL Server.
 Public Class UpdaterTests
 
-    ' The stand-in SQL Server that .ci/run starts (stubs/SqlServer, 127.0.0.1:1433, SQL login).
-    Private Const CnString As String = "Data Source=127.0.0.1;Initial Catalog=UpdaterTest;User ID=sa;Password=StandIn_1;"
-
     ' FrmUpdater reads Scripts\ beside the program, i.e. beside the test runner here.
     Private Shared Function ScriptsDir() As String
         Dim dir As String = Path.Combine(Application.StartupPath, "Scripts")
@@ -42,6 +39,8 @@ Public Class UpdaterTests
             Dim target As String = Path.Combine(ScriptsDir(), f)
             If Path.GetFullPath(source) <> Path.GetFullPath(target) Then System.IO.File.Copy(source, target, True) : copied.Add(target)
         Next
+        ' A fresh database on the stand-in SQL Server that tests/run.sh starts.
+        Dim CnString As String = TestDatabase.ConnectionString("Updater" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Try
             For run As Integer = 1 To 2
                 Using frm As New Updater.FrmUpdater()
@@ -74,7 +73,7 @@ Public Class UpdaterTests
     Public Sub UpdateReportsAnUnreachableServer()
         Using frm As New Updater.FrmUpdater()
             frm.Show()
-            frm.CnString = "Data Source=127.0.0.1,1;Initial Catalog=UpdaterTest;User ID=sa;Password=StandIn_1;Connect Timeout=2;"
+            frm.CnString = "Data Source=127.0.0.1,1;Initial Catalog=Updater;User ID=sa;Password=123;Connect Timeout=2;"
             frm.chkAccept.Checked = True
             frm.btnUpdate.PerformClick()
             Assert.NotEqual("همه وظایف با موفقیت انجام شدند", frm.txtErrorResults.Text)
