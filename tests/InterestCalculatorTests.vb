@@ -42,6 +42,7 @@ Public Class InterestCalculatorTests
         Dim Frm_ As New InterestCalculator.FrmMain
         Frm_.Show()
         Application.DoEvents()
+        Frm_.cboAC_FinancialYear.SelectedIndex = 0      ' the seed's financial year 1404, that of the test's dates
         Frm_.ucFDateToday.Value = FDate_
         Return Frm_
     End Function
@@ -88,11 +89,7 @@ Public Class InterestCalculatorTests
     <Fact>
     Public Sub CalcAndPay_PostsTheInterestUpdatesTheAccountAndQueuesTheSMS()
         Dim Account_ = AddAccounts()
-        ' The accounting headings Create_AutoDoc posts to: the deposit account type (32, type 4) and the interest expense (33, 3).
-        For Each Part_ In {"32, 4", "33, 3"}
-            Dim Tree_ = Insert("INSERT INTO AC_AccountTree (GN_Company_ID, AC_FinancialYear_ID, RowName) VALUES (1, 1, N'" & Part_ & "')")
-            Insert("INSERT INTO AC_AccountTree_ForOtherParts (GN_Company_ID, AC_FinancialYear_ID, AC_AccountTree_ID, AC_Fix_AutoDocAccountType_ID, OtherParts_RowID) VALUES (1, 1, " & Tree_ & ", " & Part_ & ")")
-        Next
+        ' The accounting headings Create_AutoDoc posts to (the deposit account type and the interest expense) come with the seed rows.
         Dim Frm_ = Open("1404/02/01")
         Dim Titles_ As New List(Of String)
         Dim t = AnswerMessageBoxes(Frm_, Titles_)
