@@ -1,9 +1,7 @@
 Imports System.Data.SqlClient
-Imports System.IO
-Imports System.Text.RegularExpressions
 
-' A fresh ERP database on the SQL Server stand-in, made as the Updater (011) makes one: each numbered
-' script of Scripts/Structure_001.txt (the tables) and Structure_002.txt (the first rows), in order.
+' A fresh ERP database on the SQL Server stand-in, made by the Updater (011) as a user makes one: its
+' Update runs Scripts/Structure_001.txt (the tables) and Structure_002.txt (the first rows) beside the program.
 Public Module TestDatabase
 
     Public ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -15,22 +13,12 @@ Public Module TestDatabase
     ' Creates the database under a fresh name starting with Prefix_ and returns its connection string.
     Public Function Create(ByVal Prefix_ As String) As String
         Dim Cn_ As String = ConnectionString(Prefix_ & Guid.NewGuid().ToString("N").Substring(0, 8))
-        Dim Dir_ As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(Dir_.FullName, "011_Updater/src/Scripts"))
-            Dir_ = Dir_.Parent
-        Loop
-        Using c As New SqlConnection(Cn_)
-            c.Open()
-            For Each File_ In {"Structure_001.txt", "Structure_002.txt"}
-                ' "####N####", then each script after its ten-digit number; the last number closes the last script.
-                Dim Parts_ = Regex.Split(File.ReadAllText(Path.Combine(Dir_.FullName, "011_Updater/src/Scripts", File_)), "^\d{10}\r?$", RegexOptions.Multiline)
-                For Each Script_ In Parts_.Skip(1)
-                    If Script_.Trim.Length = 0 Then Continue For
-                    Using cmd As New SqlCommand(Script_, c)
-                        cmd.ExecuteNonQuery()
-                    End Using
-                Next
-            Next
+        Using Frm_ As New Updater.FrmUpdater()
+            Frm_.Show()
+            Frm_.CnString = Cn_
+            Frm_.chkAccept.Checked = True
+            Frm_.btnUpdate.PerformClick()
+            If Frm_.txtErrorResults.Text <> "همه وظایف با موفقیت انجام شدند" Then Throw New Exception(Frm_.txtErrorResults.Text)
         End Using
         Return Cn_
     End Function

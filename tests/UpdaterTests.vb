@@ -32,41 +32,26 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub UpdateCreatesEveryTableAndRunsAgainWithoutHarm()
-        ' The shipped scripts go beside the program, where FrmUpdater reads them.
-        Dim copied As New List(Of String)
-        For Each f As String In {"Structure_001.txt", "Structure_002.txt"}
-            Dim source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Scripts", f)
-            Dim target As String = Path.Combine(ScriptsDir(), f)
-            If Path.GetFullPath(source) <> Path.GetFullPath(target) Then System.IO.File.Copy(source, target, True) : copied.Add(target)
-        Next
-        ' A fresh database on the stand-in SQL Server that tests/run.sh starts.
-        Dim CnString As String = TestDatabase.ConnectionString("Updater" & Guid.NewGuid().ToString("N").Substring(0, 8))
-        Try
-            For run As Integer = 1 To 2
-                Using frm As New Updater.FrmUpdater()
-                    frm.Show()
-                    frm.CnString = CnString
-                    frm.chkAccept.Checked = True
-                    frm.btnUpdate.PerformClick()
-                    Assert.Equal("همه وظایف با موفقیت انجام شدند", frm.txtErrorResults.Text)
+        ' A fresh database made by the Updater (TestDatabase.Create), then the Update once more.
+        Dim CnString As String = TestDatabase.Create("Updater")
+        Using frm As New Updater.FrmUpdater()
+            frm.Show()
+            frm.CnString = CnString
+            frm.chkAccept.Checked = True
+            frm.btnUpdate.PerformClick()
+            Assert.Equal("همه وظایف با موفقیت انجام شدند", frm.txtErrorResults.Text)
+        End Using
+        Using cn As New SqlConnection(CnString)
+            cn.Open()
+            For Each m As Match In Regex.Matches(System.IO.File.ReadAllText(Path.Combine(ScriptsDir(), "Structure_001.txt")), "OBJECT_ID\('(\w+)'")
+                Using cmd As New SqlCommand("SELECT COUNT(*) FROM " & m.Groups(1).Value, cn)
+                    cmd.ExecuteScalar()
                 End Using
             Next
-            Using cn As New SqlConnection(CnString)
-                cn.Open()
-                For Each m As Match In Regex.Matches(System.IO.File.ReadAllText(Path.Combine(ScriptsDir(), "Structure_001.txt")), "OBJECT_ID\('(\w+)'")
-                    Using cmd As New SqlCommand("SELECT COUNT(*) FROM " & m.Groups(1).Value, cn)
-                        cmd.ExecuteScalar()
-                    End Using
-                Next
-                Using cmd As New SqlCommand("SELECT COUNT(*) FROM GN_Company", cn)
-                    Assert.Equal(1, CInt(cmd.ExecuteScalar()))
-                End Using
+            Using cmd As New SqlCommand("SELECT COUNT(*) FROM GN_Company", cn)
+                Assert.Equal(1, CInt(cmd.ExecuteScalar()))
             End Using
-        Finally
-            For Each f As String In copied
-                System.IO.File.Delete(f)
-            Next
-        End Try
+        End Using
     End Sub
 
     <Fact>

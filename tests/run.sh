@@ -16,8 +16,9 @@ wpid=$!
 export SMSWEBSERVICE_LOG="$data/smswebservice.log"
 trap 'kill ${spid:-} $wpid 2>/dev/null' EXIT
 sleep 2
-runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-xvfb-run -a mono "$runner" tests/bin/Debug/Tests.dll -noshadow -parallel none | tee "$data/tests.log"
+# The runner goes beside the tests, so that the programs under test find their files (Scripts\...) beside "the program".
+cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.* tests/bin/Debug/
+xvfb-run -a mono tests/bin/Debug/xunit.console.exe tests/bin/Debug/Tests.dll -noshadow -parallel none | tee "$data/tests.log"
 summary=$(grep -E "Total: [0-9]+" "$data/tests.log" | tail -1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary"); failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$summary")
 errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$summary"); skipped=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$summary")
