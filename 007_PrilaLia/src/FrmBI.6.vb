@@ -26,7 +26,7 @@ Partial Public Class FrmBI
     ''' column-value combination and data field. Returns True only if every step, including the grid
     ''' and chart, finishes without an exception.
     ''' </summary>
-    Private Function Create_Main_Select() As Boolean
+    Friend Function Create_Main_Select() As Boolean
 
         Dim blnResult As Boolean = False
 

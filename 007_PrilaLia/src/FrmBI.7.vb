@@ -245,7 +245,7 @@ Partial Public Class FrmBI
     ''' <summary>
     ''' In NewMode a save is an insert followed by an update. In EditMode it is an update alone.
     ''' </summary>
-    Private Sub SaveData()
+    Friend Sub SaveData()
         If Validating_SaveReport() = False Then
             Exit Sub
         End If
