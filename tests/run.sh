@@ -6,15 +6,12 @@ export MONO_IOMAP=all
 dotnet build Suite.slnx -v q -nologo || exit 1
 export SQLSTANDIN_PORT=${SQLSTANDIN_PORT:-14330}
 data=$(mktemp -d)
-server=stubs/SqlServer/bin/Debug/SqlServer.exe
-if [ -f "$server" ]; then
-  mono "$server" "$SQLSTANDIN_PORT" "$data" > "$data/server.log" 2>&1 &
-  spid=$!
-fi
+mono stubs/SqlServer/bin/Debug/SqlServer.exe "$SQLSTANDIN_PORT" "$data" > "$data/server.log" 2>&1 &
+spid=$!
 mono stubs/SmsWebService/bin/SmsWebService.exe http://127.0.0.1:8731/ "$data/smswebservice.log" > "$data/smswebservice.out" 2>&1 &
 wpid=$!
 export SMSWEBSERVICE_LOG="$data/smswebservice.log"
-trap 'kill ${spid:-} $wpid 2>/dev/null' EXIT
+trap 'kill $spid $wpid 2>/dev/null' EXIT
 sleep 2
 # The runner goes beside the tests, so that the programs under test find their files (Scripts\...) beside "the program".
 cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.* tests/bin/Debug/
