@@ -77,8 +77,12 @@ Public Class InterestCalculatorTests
             Assert.True(CBool(Rows_(0)("MustPaid")))
             Assert.EndsWith("جمع مبالغ سود واریزی امروز : 23,178", Frm_.lblMsg.Text)
 
+            ' Moved sideways to the due flag on the far side, the list fills again.
+            Frm_.GridEX1.CurrentCell = Frm_.GridEX1.Rows(0).Cells(Frm_.GridEX1.Columns.Cast(Of DataGridViewColumn).Last(Function(c) c.Visible).Index)
+            Application.DoEvents()
             Frm_.ucFDateToday.Value = "1404/01/31"                         ' a day before the month ends: not due
             Frm_.Fill_Grid()
+            Application.DoEvents()
             Assert.False(CBool(CType(Frm_.GridEX1.DataSource, DataTable).Rows(0)("MustPaid")))
             Assert.Contains("امروز برای آنها سود واریز می شود : 0", Frm_.lblMsg.Text)
         Finally

@@ -96,13 +96,25 @@ Public Class PrilaLiaTests
                                       Assert.Equal({"شرکت دوم", "", "750000", "300000"}, Texts(Dt_.Rows(0)))
                                       Assert.Equal({"شرکت نمونه", "1500000", "200000", ""}, Texts(Dt_.Rows(1)))
 
+                                      ' The grid toolbar's CSV export, the last month hidden: one header row of the two-line
+                                      ' captions, then the data rows, each of the visible columns.
+                                      f.GridEX1.RootTable.Columns("1402/03-جمع_واریز").Visible = False
+                                      Dim Csv_ = Path.GetTempFileName()
+                                      ERP_Common.Common.Common.ExportGridToCSV(f.GridEX1, Csv_)
+                                      Using Parser_ As New Microsoft.VisualBasic.FileIO.TextFieldParser(Csv_) With {.Delimiters = {","}, .HasFieldsEnclosedInQuotes = True}
+                                          Assert.Equal({"", "شرکت", "1402/01" & vbCrLf & "جمع واریز", "1402/02" & vbCrLf & "جمع واریز"}, Parser_.ReadFields())
+                                          Assert.Equal({"...", "شرکت دوم", "", "750000"}, Parser_.ReadFields())
+                                          Assert.Equal({"...", "شرکت نمونه", "1500000", "200000"}, Parser_.ReadFields())
+                                          Assert.True(Parser_.EndOfData)
+                                      End Using
+
                                       ' Without row fields: one row of each month's total.
                                       f.dtColumns_Rows.Clear()
                                       Assert.True(f.Create_Main_Select())
                                       Assert.Equal(1, Result(f).Rows.Count)
                                       Assert.Equal({1500000D, 950000D, 300000D}, Result(f).Rows(0).ItemArray.Select(Function(v) CDec(v)))
                                   End Sub)
-        Assert.Empty(Boxes)
+        Assert.Equal({"تهیه فایل CSV"}, Boxes)                          ' "file made" (Msg.Info); no error box
     End Sub
 
     <Fact>

@@ -230,7 +230,7 @@ Public Class FrmMain
         End Try
     End Function
     ''' <summary>
-    ''' The flag is set on mouse down and cleared after every move, so one press starts at most one
+    ''' The flag is set on mouse down and cleared before the drag starts, so one press starts at most one
     ''' drag.
     ''' </summary>
     Private ButtonItem_Filed_MouseIsDown As Boolean = False
@@ -239,13 +239,13 @@ Public Class FrmMain
     End Sub
     Private Sub ButtonItem_Filed_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If ButtonItem_Filed_MouseIsDown Then
+            ButtonItem_Filed_MouseIsDown = False
             Dim FieldName As String = sender.Text
             Dim mytag As String = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(sender.tag, "")
             ' The payload is the caption and type name joined by a comma, for example
             ' "Amount,System.Decimal".
             sender.DoDragDrop(FieldName & "," & mytag, DragDropEffects.All)
         End If
-        ButtonItem_Filed_MouseIsDown = False
     End Sub
     ''' <summary>
     ''' New reports get no unique name, so several can be open at once.

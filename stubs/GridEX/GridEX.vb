@@ -43,8 +43,8 @@ Namespace Janus.Windows.GridEX
                         rootTable_.Columns.AddWithoutBuild(New GridEXColumn With {.Key = dc.ColumnName, .Caption = dc.Caption, .DataMember = dc.ColumnName})
                     Next
                 End If
-                BuildGridColumns()
                 MyBase.DataSource = Nothing
+                BuildGridColumns()
                 MyBase.DataSource = value
                 ClearSelection()
                 If RowCount > 0 Then MoveToRowIndex(0)
@@ -88,6 +88,9 @@ Namespace Janus.Windows.GridEX
         ''' <summary>Makes the DataGridView's columns from the RootTable's columns.</summary>
         Friend Sub BuildGridColumns()
             MyBase.Columns.Clear()
+            ' The RootTable's HeaderLines: each caption gets that many lines.
+            ColumnHeadersDefaultCellStyle.WrapMode = If(rootTable_.HeaderLines > 1, DataGridViewTriState.True, DataGridViewTriState.False)
+            ColumnHeadersHeight = Math.Max(1, rootTable_.HeaderLines) * Font.Height + 10
             For Each col As GridEXColumn In rootTable_.Columns
                 Dim gc As DataGridViewColumn
                 If col.ActAsSelector Then

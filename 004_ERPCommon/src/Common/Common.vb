@@ -741,13 +741,19 @@ Label_1:
             ' Passing True makes the file start with a UTF-8 byte order mark.
             Dim encoding As New UTF8Encoding(True)
 
+            ' A text holding a comma, a quote or a line break is quoted, its quotes doubled.
+            Dim Quote_ = Function(Text_ As String) If(Text_.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0, """" & Text_.Replace("""", """""") & """", Text_)
+            Dim LastVisible_ As Integer = -1
+            For col As Integer = 0 To dgv.CurrentTable.Columns.Count - 1
+                If dgv.CurrentTable.Columns(col).Visible Then LastVisible_ = col
+            Next
             Using writer As New StreamWriter(filePath, False, encoding)
                 ' نوشتن عناوین ستون‌ها
                 For col As Integer = 0 To dgv.CurrentTable.Columns.Count - 1
                     ' Only visible columns are written, both in the header and in the rows.
                     If dgv.CurrentTable.Columns(col).Visible Then
-                        writer.Write(dgv.CurrentTable.Columns(col).Caption)
-                        If col < dgv.CurrentTable.Columns.Count - 1 Then writer.Write(",")
+                        writer.Write(Quote_(dgv.CurrentTable.Columns(col).Caption))
+                        If col < LastVisible_ Then writer.Write(",")
                     End If
                 Next
                 writer.WriteLine()
@@ -758,12 +764,8 @@ Label_1:
                         If dgv.CurrentTable.Columns(col).Visible Then
                             Dim cellValue As String = If(dgv.GetRow(row).Cells(col).Value IsNot Nothing, dgv.GetRow(row).Cells(col).Value.ToString, "")
                             ' جایگزینی ویرگول‌ها و نقل‌قول‌های داخلی برای جلوگیری از اشتباهات
-                            cellValue = cellValue.Replace("""", """""")
-                            If cellValue.Contains(",") OrElse cellValue.Contains("""") Then
-                                cellValue = """" & cellValue & """"
-                            End If
-                            writer.Write(cellValue)
-                            If col < dgv.CurrentTable.Columns.Count - 1 Then writer.Write(",")
+                            writer.Write(Quote_(cellValue))
+                            If col < LastVisible_ Then writer.Write(",")
                         End If
                     Next
                     writer.WriteLine()
