@@ -7,7 +7,8 @@ Imports ERP_DatabaseLayer.General
 ' ERP_DatabaseLayer (010) against the SQL Server stand-in: a table class's insert, select and update
 ' (GN_Country), the company and IsActive filters every Select_All applies, the Persian/Arabic
 ' letter forms of the unique-name check, the error path into Err_, and the insert of
-' SK_CertificateHReference, whose date values go under their own column names. The tables come
+' SK_CertificateHReference, whose date values go under their own column names, and the account
+' tree of another part (AC_AccountTree_ForOtherPartsDefaultValues.Select_All). The tables come
 ' from the Updater's structure script, as a new database gets them.
 Public Class ERPDatabaseLayerTests
 
@@ -45,7 +46,7 @@ Public Class ERPDatabaseLayerTests
         PublicVariables.CurrentUserInfo_.RowID = 7
         PublicVariables.Err_.ClearErr()
         If Not Ready Then
-            CreateTables("GN_Country", "GN_Language", "SC_UserInfo", "SK_CertificateHReference")
+            CreateTables("GN_Country", "GN_Language", "SC_UserInfo", "SK_CertificateHReference", "AC_Fix_AutoDocAccountType", "AC_AccountTree", "AC_AccountTree_ForOtherParts")
             Ready = True
         End If
     End Sub
@@ -154,6 +155,21 @@ Public Class ERPDatabaseLayerTests
                 Assert.Equal("R-1", r("Reference"))
             End Using
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AC_AccountTree_ForOtherPartsDefaultValues_Select_All_TakesTheOtherPart()
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO AC_Fix_AutoDocAccountType (RowID, AC_Fix_AutoDocAccountTypeCategory_ID, RowName) VALUES (3, 2, N'x');" &
+            "INSERT INTO AC_AccountTree_ForOtherParts (GN_Company_ID, AC_FinancialYear_ID, AC_Fix_AutoDocAccountType_ID, OtherParts_RowID, AC_AccountTree_ID) VALUES (1, @Y, 3, 9, 44)", c)
+            cmd.Parameters.AddWithValue("@Y", PublicVariables.CurrentFinancialYearInfo_.RowID)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Tree_ = Function(OtherPart_ As Long) New ERP_DatabaseLayer.Accounting.AC_AccountTree_ForOtherPartsDefaultValues().Select_All(2, OtherPart_, "").Rows(0)("AC_AccountTree_ID")
+        Assert.Equal(44L, CLng(Tree_(9)))
+        Assert.Equal(DBNull.Value, Tree_(8))                    ' another part has no account yet
+        Assert.Equal("", PublicVariables.Err_.ErrDesc)
     End Sub
 
 End Class

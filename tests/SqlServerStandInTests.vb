@@ -38,7 +38,7 @@ Public Class SqlServerStandInTests
             Dim t As String = NewTable(cn)
             Assert.Equal(1, Insert(cn, Nothing, t, "تهران", 1250.5D))
             Dim dt As New DataTable
-            Using cmd As New SqlCommand(" SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; SELECT A.*, N'[' + A.RowName + ']' AS Shown FROM dbo." & t & " A WHERE (A.RowName = @RowName)", cn)
+            Using cmd As New SqlCommand(" SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; SELECT A.*, N'[' + A.RowName + ']' AS Shown, Tagged = N'<' + A.RowName + N'>' FROM dbo." & t & " A WHERE (A.RowName = @RowName)", cn)
                 cmd.Parameters.AddWithValue("@RowName", "تهران")
                 Using da As New SqlDataAdapter(cmd)
                     da.Fill(dt)
@@ -50,6 +50,7 @@ Public Class SqlServerStandInTests
             Assert.True(CBool(dt.Rows(0)("IsActive")))
             Assert.IsType(Of DateTime)(dt.Rows(0)("InsertServerDateTime"))
             Assert.Equal("[تهران]", CStr(dt.Rows(0)("Shown")))
+            Assert.Equal("<تهران>", CStr(dt.Rows(0)("Tagged")))      ' alias = string concatenation
         End Using
     End Sub
 

@@ -185,6 +185,7 @@ Public Class AC_AccountTree_ForOtherPartsDefaultValues
 
     Public Function Select_All( _
                               ByVal AC_Fix_AutoDocAccountTypeCategory_ID_ As AC_Fix_AutoDocAccountTypeCategory _
+                              , ByVal OtherParts_RowID_ As Long _
                               , ByVal Where_ As String _
                               ) As DataTable
         Dim myDS As New DataSet
@@ -222,6 +223,7 @@ Public Class AC_AccountTree_ForOtherPartsDefaultValues
                 .Parameters.AddWithValue("@GN_Company_ID", CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@AC_FinancialYear_ID", CurrentFinancialYearInfo_.RowID)
                 .Parameters.AddWithValue("@AC_Fix_AutoDocAccountTypeCategory_ID", AC_Fix_AutoDocAccountTypeCategory_ID_)
+                .Parameters.AddWithValue("@OtherParts_RowID", OtherParts_RowID_)
             End With
 
             myDA.SelectCommand = myComm

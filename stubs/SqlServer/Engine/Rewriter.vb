@@ -309,7 +309,7 @@ Namespace Engine
             Return t.IsOp("=") OrElse t.IsOp("<>") OrElse t.IsOp("!=")
         End Function
 
-        ' Pass 3: "+" joining strings becomes "||".
+        ' Pass 3: "+" joining strings becomes "||" (closing parens go before an " AS alias" / LIMIT that pass 2 put on the last operand).
         Private Sub Concats(ByVal a As Integer, ByVal b As Integer)
             For i As Integer = a + 1 To b - 2
                 Dim t As Token = _t(i)
@@ -329,13 +329,13 @@ Namespace Engine
                     If t.IsOp("+=") Then
                         t.Text = "= " & _t(i - 1).Text & " ||"
                         _t(i + 1).Prefix = "(" & _t(i + 1).Prefix
-                        _t(re - 1).Suffix &= ")"
+                        _t(re - 1).Suffix = ")" & _t(re - 1).Suffix
                     Else
                         t.Text = "||"
                         _t(ls).Prefix = "(" & _t(ls).Prefix
                         _t(i - 1).Suffix &= ")"
                         _t(i + 1).Prefix = "(" & _t(i + 1).Prefix
-                        _t(re - 1).Suffix &= ")"
+                        _t(re - 1).Suffix = ")" & _t(re - 1).Suffix
                     End If
                 ElseIf t.IsOp("+=") Then
                     t.Text = "= " & _t(i - 1).Text & " +"
