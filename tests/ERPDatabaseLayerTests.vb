@@ -8,13 +8,15 @@ Imports ERP_DatabaseLayer.General
 ' (GN_Country), the company and IsActive filters every Select_All applies, the Persian/Arabic
 ' letter forms of the unique-name check, the error path into Err_, and the insert of
 ' SK_CertificateHReference, whose date values go under their own column names. The tables come
-' from the Updater's structure script, as a new database gets them.
+' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables and the
+' coffer balance report run on a whole database made by the Updater (with its first rows).
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
     ' Each run gets its own database.
     Private Shared ReadOnly Db As String = "ERPLayer" & Guid.NewGuid().ToString("N").Substring(0, 8)
     Private Shared Ready As Boolean = False
+    Private Shared ReadOnly UpdaterDb As New Lazy(Of String)(Function() TestDatabase.Create("ERPLayerUpd"))
 
     Private Shared Function Cn(ByVal Db_ As String) As String
         Return "Data Source=" & Server & ";Initial Catalog=" & Db_ & ";User ID=sa;Password=123"
@@ -154,6 +156,48 @@ Public Class ERPDatabaseLayerTests
                 Assert.Equal("R-1", r("Reference"))
             End Using
         End Using
+    End Sub
+
+    ' Every column that these classes' SQL names is in the Updater's tables.
+    <Fact>
+    Public Sub FixAndPayrollTables_RunOnTheUpdatersDatabase()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim RowIDs_ = Function(t As DataTable) t.AsEnumerable().Select(Function(r) CLng(r("RowID"))).ToArray()
+        Assert.Equal({1L, 2, 3, 4, 5, 6, 7}, RowIDs_(New ERP_DatabaseLayer.Banking.BN_Fix_AccountPaymentType().Select_All(Enums.IsActive.All, -1, "")))
+        Assert.Equal({1L, 2, 3}, RowIDs_(New ERP_DatabaseLayer.Banking.BN_Fix_AccountType2().Select_All(Enums.IsActive.All, -1, "")))
+        Assert.Equal({1L, 2}, RowIDs_(New ERP_DatabaseLayer.Banking.BN_Fix_LegalAccountType().Select_All(Enums.IsActive.All, -1, "")))
+
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Assert.True(New ERP_DatabaseLayer.Payroll.PY_BenefitsAndDeductionsType(Tr_, c).Insert_(1, "1", "حقوق پایه", True, True, False, 1, True, False, "", "g"), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Dim Row_ = New ERP_DatabaseLayer.Payroll.PY_BenefitsAndDeductionsType().Select_All(Enums.IsActive.All, 1, "").Rows(0)
+        Assert.Equal("حقوق پایه", Row_("RowName"))
+        Assert.Equal(7L, CLng(Row_("InsertedBy")))
+    End Sub
+
+    ' The coffer balance report over a receipt and a payment: each row with its kind and category, and the running balance.
+    <Fact>
+    Public Sub MojodiCoffer_ListsReceiptAndPaymentWithTheirCategory()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Dim Cash_ As New ERP_DatabaseLayer.Treasury.TR_Cash(Tr_, c)
+            Assert.True(Cash_.Insert_(Enums.TR_Fix_CashType.Daryaft, -1, 9, 1000, "", "1405/01/10", 1, "", -1, -1, "r"), PublicVariables.Err_.ErrDesc)
+            Assert.True(Cash_.Insert_(Enums.TR_Fix_CashType.Pardakht, -1, 9, 300, "", "1405/01/15", 2, "", -1, -1, "p"), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Dim Rows_ = New ERP_DatabaseLayer.Treasury.TR_Reports().MojodiCoffer_For_One_Coffer(9, "1405/01/01", "1405/12/29", False, False, "").Rows
+        Assert.Equal("", PublicVariables.Err_.ErrDesc)
+        Assert.Equal(3, Rows_.Count)                            ' the balance brought forward, the receipt, the payment
+        Dim Cells_ = Function(i As Integer) {CLng(Rows_(i)("TR_Fix_AffectedInCofferType_ID")), CLng(Rows_(i)("TR_Fix_AffectedInCofferCategory_ID")),
+                                              CLng(Rows_(i)("BedTot")), CLng(Rows_(i)("BesTot")), CLng(Rows_(i)("Mondeh"))}
+        Assert.Equal({101L, 1, 1000, 0, 1000}, Cells_(1))       ' cash receipt: increase of the coffer
+        Assert.Equal({200L, 2, 0, 300, 700}, Cells_(2))         ' cash payment: decrease
+        Assert.Equal("بدهکار", Rows_(2)("MondehType"))
     End Sub
 
 End Class
