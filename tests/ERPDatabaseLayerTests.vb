@@ -10,7 +10,8 @@ Imports ERP_DatabaseLayer.General
 ' SK_CertificateHReference, whose date values go under their own column names, and the account
 ' tree of another part (AC_AccountTree_ForOtherPartsDefaultValues.Select_All). The tables come
 ' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables and the
-' coffer balance report run on a whole database made by the Updater (with its first rows).
+' coffer balance report, a bank account's default account and a customer's sponsored loans run on a
+' whole database made by the Updater (with its first rows).
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -214,6 +215,38 @@ Public Class ERPDatabaseLayerTests
         Assert.Equal({101L, 1, 1000, 0, 1000}, Cells_(1))       ' cash receipt: increase of the coffer
         Assert.Equal({200L, 2, 0, 300, 700}, Cells_(2))         ' cash payment: decrease
         Assert.Equal("بدهکار", Rows_(2)("MondehType"))
+    End Sub
+
+    ' A bank account's default account for one kind of automatic document.
+    <Fact>
+    Public Sub AC_AccountTree_ForOtherPartsDefaultValues_Select_By_RowID_TakesTheBankAccount()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO AC_AccountTree_ForOtherPartsDefaultValues (GN_Company_ID, AC_FinancialYear_ID, AC_Fix_AutoDocAccountType_ID, TR_BankAccount_ID, AC_AccountTree_ID) VALUES (1, @Y, 1, 5, 61)", c)
+            cmd.Parameters.AddWithValue("@Y", PublicVariables.CurrentFinancialYearInfo_.RowID)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Rows_ = New ERP_DatabaseLayer.Accounting.AC_AccountTree_ForOtherPartsDefaultValues().Select_By_RowID(5, Enums.AC_Fix_AutoDocAccountType.موجودی_حساب_بانکی).Rows
+        Assert.Equal("", PublicVariables.Err_.ErrDesc)
+        Assert.Equal(61L, CLng(Rows_(0)("AC_AccountTree_ID")))
+    End Sub
+
+    ' A customer's sponsored loans, by the active/inactive filter.
+    <Fact>
+    Public Sub BN_Loan_Select_DaftarMoein_3_FiltersActiveLoans()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO BN_Loan (GN_Company_ID, BN_Fix_LoanStatus_ID, IsActive) VALUES (1, 3, 1);" &
+            "INSERT INTO BN_LoanSponsor (BN_Loan_ID, BN_Customer_ID) VALUES (SCOPE_IDENTITY(), 8);" &
+            "INSERT INTO BN_Loan (GN_Company_ID, BN_Fix_LoanStatus_ID, IsActive) VALUES (1, 3, 0);" &
+            "INSERT INTO BN_LoanSponsor (BN_Loan_ID, BN_Customer_ID) VALUES (SCOPE_IDENTITY(), 8)", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Count_ = Function(IsActive_ As Enums.IsActive) New ERP_DatabaseLayer.Banking.BN_Loan().Select_DaftarMoein_3(IsActive_, 8, ERP_DatabaseLayer.Banking.BN_Loan.IsSettlement_DropDown.همه_وامها, "").Rows.Count
+        Assert.Equal({2, 1, 1}, {Count_(Enums.IsActive.ShowAll), Count_(Enums.IsActive.ShowActive), Count_(Enums.IsActive.ShowInactive)})
+        Assert.Equal("", PublicVariables.Err_.ErrDesc)
     End Sub
 
 End Class

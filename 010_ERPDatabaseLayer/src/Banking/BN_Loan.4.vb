@@ -131,9 +131,9 @@ Namespace Banking
                     Case ERP_Common.Enums.IsActive.HameNokhodha
                         ActiveCondition = ""
                     Case ERP_Common.Enums.IsActive.FaghatFaālha
-                        ActiveCondition = "and (A.IsActive=1)"
+                        ActiveCondition = "and (L.IsActive=1)"
                     Case ERP_Common.Enums.IsActive.FaghatGheirFaāla
-                        ActiveCondition = "and (A.IsActive=0)"
+                        ActiveCondition = "and (L.IsActive=0)"
                 End Select
 
                 Dim SqlText As String = ""
