@@ -97,14 +97,14 @@ Public Class PrilaLiaTests
                                       Assert.Equal({"شرکت نمونه", "1500000", "200000", ""}, Texts(Dt_.Rows(1)))
 
                                       ' The grid toolbar's CSV export, the last month hidden: one header row of the two-line
-                                      ' captions, then the data rows, each of the visible columns.
+                                      ' captions, then the data rows, each of the visible columns; the detail button's field is empty.
                                       f.GridEX1.RootTable.Columns("1402/03-جمع_واریز").Visible = False
                                       Dim Csv_ = Path.GetTempFileName()
                                       ERP_Common.Common.Common.ExportGridToCSV(f.GridEX1, Csv_)
                                       Using Parser_ As New Microsoft.VisualBasic.FileIO.TextFieldParser(Csv_) With {.Delimiters = {","}, .HasFieldsEnclosedInQuotes = True}
                                           Assert.Equal({"", "شرکت", "1402/01" & vbCrLf & "جمع واریز", "1402/02" & vbCrLf & "جمع واریز"}, Parser_.ReadFields())
-                                          Assert.Equal({"...", "شرکت دوم", "", "750000"}, Parser_.ReadFields())
-                                          Assert.Equal({"...", "شرکت نمونه", "1500000", "200000"}, Parser_.ReadFields())
+                                          Assert.Equal({"", "شرکت دوم", "", "750000"}, Parser_.ReadFields())
+                                          Assert.Equal({"", "شرکت نمونه", "1500000", "200000"}, Parser_.ReadFields())
                                           Assert.True(Parser_.EndOfData)
                                       End Using
 

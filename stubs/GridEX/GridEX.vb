@@ -96,7 +96,7 @@ Namespace Janus.Windows.GridEX
                 If col.ActAsSelector Then
                     gc = New DataGridViewCheckBoxColumn With {.ReadOnly = False}
                 ElseIf col.ButtonStyle = ButtonStyle.EllipsisButton Then
-                    gc = New DataGridViewButtonColumn With {.Text = col.ButtonText, .UseColumnTextForButtonValue = True}
+                    gc = New DataGridViewButtonColumn With {.Text = col.ButtonText}
                 Else
                     gc = New DataGridViewTextBoxColumn With {.DataPropertyName = col.DataMember, .ReadOnly = (allowEdit_ = InheritableBoolean.False)}
                     gc.DefaultCellStyle.Format = col.FormatString
@@ -195,6 +195,13 @@ Namespace Janus.Windows.GridEX
                 MoveToRowIndex(e.RowIndex)
                 RaiseEvent ColumnButtonClick(Me, New ColumnActionEventArgs(col))
             End If
+        End Sub
+
+        ''' <summary>A button shows its column's text; the text is not the cell's value (the cell holds no data).</summary>
+        Protected Overrides Sub OnCellFormatting(ByVal e As DataGridViewCellFormattingEventArgs)
+            MyBase.OnCellFormatting(e)
+            Dim bc As DataGridViewButtonColumn = If(e.ColumnIndex >= 0, TryCast(MyBase.Columns(e.ColumnIndex), DataGridViewButtonColumn), Nothing)
+            If bc IsNot Nothing AndAlso e.RowIndex >= 0 AndAlso e.Value Is Nothing Then e.Value = bc.Text
         End Sub
 #End Region
 
