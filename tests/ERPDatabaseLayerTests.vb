@@ -9,8 +9,9 @@ Imports ERP_DatabaseLayer.General
 ' letter forms of the unique-name check, the error path into Err_, and the insert of
 ' SK_CertificateHReference, whose date values go under their own column names, and the account
 ' tree of another part (AC_AccountTree_ForOtherPartsDefaultValues.Select_All). The tables come
-' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables and the
-' coffer balance report run on a whole database made by the Updater (with its first rows).
+' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables, the
+' coffer balance report and the accounting views of a document's reports run on a whole database made by
+' the Updater (with its first rows).
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -172,6 +173,64 @@ Public Class ERPDatabaseLayerTests
         Assert.Equal(44L, CLng(Tree_(9)))
         Assert.Equal(DBNull.Value, Tree_(8))                    ' another part has no account yet
         Assert.Equal("", PublicVariables.Err_.ErrDesc)
+    End Sub
+
+    ' The accounting views (AC_AccountTree_View, AC_ExpenseCenter_View, AC_Project_View) on the Updater's database: a
+    ' document's lines summed under their level-1 accounts, each line with its account's, expense center's and project's
+    ' full code and name, and the levels present.
+    <Fact>
+    Public Sub AccountingViews_ShowADocumentByItsAccounts()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Id_ = Function(Table_ As String, Guid_ As String) CLng(Functions.Get_RowID_By_UniqueIdentifier(Table_, Guid_))
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Assert.True(New ERP_DatabaseLayer.Accounting.AC_AccountGroup(Tr_, c).Insert_(1, -1, "1", "دارایی", "", 1, "g"))
+            Dim Tree_ As New ERP_DatabaseLayer.Accounting.AC_AccountTree(Tr_, c)
+            Assert.True(Tree_.Insert_(Id_("AC_AccountGroup", "g"), -1, -1, "11", "صندوق", "", "k1") AndAlso Tree_.Insert_(Id_("AC_AccountGroup", "g"), -1, -1, "12", "بانک", "", "k2"), PublicVariables.Err_.ErrDesc)
+            Assert.True(Tree_.Insert_(-1, Id_("AC_AccountTree", "k1"), -1, "01", "ریالی", "", "m1") AndAlso Tree_.Insert_(-1, Id_("AC_AccountTree", "k1"), -1, "02", "ارزی", "", "m2") AndAlso
+                        Tree_.Insert_(-1, Id_("AC_AccountTree", "k2"), -1, "01", "ملت", "", "m3"), PublicVariables.Err_.ErrDesc)
+            Dim Center_ As New ERP_DatabaseLayer.Accounting.AC_ExpenseCenter(Tr_, c)
+            Assert.True(Center_.Insert_(-1, "1", "تولید", "", "e1") AndAlso Center_.Insert_(Id_("AC_ExpenseCenter", "e1"), "2", "خط یک", "", "e2"))
+            Assert.True(New ERP_DatabaseLayer.Accounting.AC_Project(Tr_, c).Insert_(-1, "7", "پل", "", "p1"))
+            Tr_.Commit()
+        End Using
+        Dim DocH_ As Long
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO AC_DocH (GN_Company_ID, AC_FinancialYear_ID, DocNo, FDate) VALUES (1, @Y, 1, N'1405/01/10');" &
+            "DECLARE @H bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO AC_DocD (GN_Company_ID, AC_FinancialYear_ID, AC_DocH_ID, AC_AccountTree_ID, AC_ExpenseCenter_ID, AC_Project_ID, BedTot, BesTot, SortInDocH) VALUES " &
+            "(1, @Y, @H, @M1, @E2, @P1, 100, 0, 1), (1, @Y, @H, @M2, NULL, NULL, 50, 0, 2), (1, @Y, @H, @M3, NULL, NULL, 0, 150, 3);" &
+            "SELECT @H", c)
+            cmd.Parameters.AddWithValue("@Y", PublicVariables.CurrentFinancialYearInfo_.RowID)
+            For Each P_ In {"m1", "m2", "m3"}
+                cmd.Parameters.AddWithValue("@" & P_, Id_("AC_AccountTree", P_))
+            Next
+            cmd.Parameters.AddWithValue("@E2", Id_("AC_ExpenseCenter", "e2"))
+            cmd.Parameters.AddWithValue("@P1", Id_("AC_Project", "p1"))
+            c.Open()
+            DocH_ = CLng(cmd.ExecuteScalar())
+        End Using
+        Dim Timer_ As New Timer With {.Interval = 200}          ' a database error's message box (Msg.ErrSql) is closed: the test fails, not waits
+        AddHandler Timer_.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(w) w.Visible).ToList()
+                                        f.Close()
+                                    Next
+                                End Sub
+        Timer_.Start()
+        Try
+            Dim Cells_ = Function(t As DataTable, Columns_ As String) t.AsEnumerable().Select(Function(r) String.Join("|", Columns_.Split(" "c).Select(Function(n) r(n)))).ToArray()
+            Dim Reports_ As New ERP_DatabaseLayer.Accounting.AC_Reports()
+            Assert.Equal({"11|صندوق|150.00|0.00", "12|بانک|0.00|150.00"}, Cells_(Reports_.___ViewDocD_AccountKol(DocH_, "ORDER BY AC_AccountTree_ID_C"), "AC_AccountTree_ID_C AC_AccountTree_ID_N SumBed SumBes"))
+            Assert.Equal({"11-01|صندوق-ریالی|1-2|تولید-خط یک|7|پل", "11-02|صندوق-ارزی||||", "12-01|بانک-ملت||||"},
+                         Cells_(Reports_.___ViewDocD_AccountLastLevel(DocH_, ""), "AC_AccountTree_ID_C AC_AccountTree_ID_N AC_ExpenseCenter_ID_C AC_ExpenseCenter_ID_N AC_Project_ID_C AC_Project_ID_N"))
+            Assert.Equal({"1", "2"}, Cells_(New ERP_DatabaseLayer.Accounting.AC_AccountTree().Get_AccountLevel(), "AccountLevel"))
+            Assert.Equal({"1", "2"}, Cells_(New ERP_DatabaseLayer.Accounting.AC_ExpenseCenter().Get_RowLevel(), "RowLevel"))
+            Assert.Equal({"1"}, Cells_(New ERP_DatabaseLayer.Accounting.AC_Project().Get_RowLevel(), "RowLevel"))
+            Assert.Equal("", PublicVariables.Err_.ErrDesc)
+        Finally
+            Timer_.Dispose()
+        End Try
     End Sub
 
     ' Every column that these classes' SQL names is in the Updater's tables.

@@ -208,6 +208,8 @@ Namespace Engine
                         cont = True : seenSet = True
                     ElseIf w = "SET" AndAlso kind = "ALTER" Then
                         cont = True
+                    ElseIf w = "ALTER" AndAlso kind = "CREATE" AndAlso prev.IsWord("OR") Then
+                        cont = True    ' CREATE OR ALTER
                     ElseIf (w = "ALTER" OrElse w = "DROP") AndAlso kind = "ALTER" AndAlso Not (nxt IsNot Nothing AndAlso nxt.Kind = TokKind.Word AndAlso ObjectWords.Contains(nxt.Value)) Then
                         cont = True
                     ElseIf w = "DROP" AndAlso kind = "RESTORE" Then

@@ -736,6 +736,7 @@ Namespace Engine
             Dim db As Database = _s.Db
             Dim k As Integer = 1
             If toks.Count < 2 Then Throw New SqlError(102, "Incorrect syntax near '" & head & "'.", 15)
+            If head = "CREATE" AndAlso toks(1).IsWord("OR") Then head = "ALTER" : k = 3 ' CREATE OR ALTER VIEW: as ALTER VIEW, which drops the view if it exists
             Try
                 Select Case head
                     Case "CREATE"
