@@ -47,6 +47,7 @@ Public Class ERPDatabaseLayerTests
         PublicVariables.CnString = Cn(Db)
         PublicVariables.CurrentCompanyInfo_.RowID = 1
         PublicVariables.CurrentUserInfo_.RowID = 7
+        PublicVariables.CurrentFinancialYearInfo_.RowID = -1
         PublicVariables.Err_.ClearErr()
         If Not Ready Then
             CreateTables("GN_Country", "GN_Language", "SC_UserInfo", "SK_CertificateHReference", "AC_Fix_AutoDocAccountType", "AC_AccountTree", "AC_AccountTree_ForOtherParts")
@@ -181,6 +182,7 @@ Public Class ERPDatabaseLayerTests
     <Fact>
     Public Sub AccountingViews_ShowADocumentByItsAccounts()
         PublicVariables.CnString = UpdaterDb.Value
+        PublicVariables.CurrentFinancialYearInfo_.RowID = 1     ' the Updater's year 1404, with its seeded level-1 accounts 2101 and 8101
         Dim Id_ = Function(Table_ As String, Guid_ As String) CLng(Functions.Get_RowID_By_UniqueIdentifier(Table_, Guid_))
         Using c As New SqlConnection(PublicVariables.CnString)
             c.Open()
