@@ -213,13 +213,7 @@ Public Class ERPDatabaseLayerTests
             c.Open()
             DocH_ = CLng(cmd.ExecuteScalar())
         End Using
-        Dim Timer_ As New Timer With {.Interval = 200}          ' a database error's message box (Msg.ErrSql) is closed: the test fails, not waits
-        AddHandler Timer_.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(w) w.Visible).ToList()
-                                        f.Close()
-                                    Next
-                                End Sub
-        Timer_.Start()
+        Dim Timer_ = AnswerMessageBoxes(Nothing, New List(Of String))  ' a database error's message box (Msg.ErrSql) is closed: the test fails, not waits
         Try
             Dim Cells_ = Function(t As DataTable, Columns_ As String) t.AsEnumerable().Select(Function(r) String.Join("|", Columns_.Split(" "c).Select(Function(n) r(n)))).ToArray()
             Dim Reports_ As New ERP_DatabaseLayer.Accounting.AC_Reports()

@@ -2,6 +2,7 @@ Imports System.Data.SqlClient
 
 ' A fresh ERP database on the SQL Server stand-in, made by the Updater (011) as a user makes one: its
 ' Update runs Scripts/Structure_001.txt (the tables) and Structure_002.txt (the first rows) beside the program.
+' Also closes the message boxes that a test's code shows.
 Public Module TestDatabase
 
     Public ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -21,6 +22,18 @@ Public Module TestDatabase
             If Frm_.txtErrorResults.Text <> "همه وظایف با موفقیت انجام شدند" Then Throw New Exception(Frm_.txtErrorResults.Text)
         End Using
         Return Cn_
+    End Function
+
+    ' Closes each message box that the code shows on this thread, other than owner, and keeps its title.
+    Public Function AnswerMessageBoxes(owner As Form, titles As List(Of String)) As Timer
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If f IsNot owner AndAlso f.Modal Then titles.Add(f.Text) : f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Return t
     End Function
 
     Public Function Scalar(ByVal Cn_ As String, ByVal Sql_ As String) As Object

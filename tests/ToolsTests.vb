@@ -34,18 +34,6 @@ Public Class ToolsTests
         End Using
     End Function
 
-    ' Closes each message box the code shows on this thread and keeps its title.
-    Private Shared Function AnswerMessageBoxes(owner As Form, titles As List(Of String)) As Timer
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If f IsNot owner AndAlso f.Modal Then titles.Add(f.Text) : f.Close()
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     Private Shared Sub SaveWith(windowsMode As Boolean)
         Dim frm As New Troubleshooter.FrmConnectionStringBuilder
         Dim titles As New List(Of String)
