@@ -11,7 +11,7 @@ Imports ERP_DatabaseLayer.General
 ' tree of another part (AC_AccountTree_ForOtherPartsDefaultValues.Select_All). The tables come
 ' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables, the
 ' coffer balance report, the accounting views of a document's reports, a bank account's default account
-' and a customer's sponsored loans run on a whole database made by the Updater (with its first rows).
+' and a customer's sponsored loans, active or settled, run on a whole database made by the Updater (with its first rows).
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -301,6 +301,34 @@ Public Class ERPDatabaseLayerTests
         Dim Count_ = Function(IsActive_ As Enums.IsActive) New ERP_DatabaseLayer.Banking.BN_Loan().Select_DaftarMoein_3(IsActive_, 8, ERP_DatabaseLayer.Banking.BN_Loan.IsSettlement_DropDown.همه_وامها, "").Rows.Count
         Assert.Equal({2, 1, 1}, {Count_(Enums.IsActive.ShowAll), Count_(Enums.IsActive.ShowActive), Count_(Enums.IsActive.ShowInactive)})
         Assert.Equal("", PublicVariables.Err_.ErrDesc)
+    End Sub
+
+    ' Loans that BN_Loan.Insert_ makes stay unsettled (IsSettlement NULL) until Update_IsSettlement.
+    <Fact>
+    Public Sub BN_Loan_Select_DaftarMoein_3_FiltersSettledLoans()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Ids_ As New List(Of Long)
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Dim Loan_ As New ERP_DatabaseLayer.Banking.BN_Loan(Tr_, c)
+            For k = 1 To 2
+                Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
+                Assert.True(Loan_.Insert_(-1, 1, 1, 1, -1, k, 1000000, 10, 0, "1404/01/10", "", Guid_), PublicVariables.Err_.ErrDesc)
+                Ids_.Add(CLng(TestDatabase.Scalar(PublicVariables.CnString, "SELECT RowID FROM BN_Loan WHERE UniqueIdentifierValue = '" & Guid_ & "'")))
+                Assert.True(Loan_.Update_BN_Fix_LoanStatus_ID(Ids_.Last, 3), PublicVariables.Err_.ErrDesc)
+                Using cmd As New SqlCommand("INSERT INTO BN_LoanSponsor (BN_Loan_ID, BN_Customer_ID) VALUES (" & Ids_.Last & ", 9)", c, Tr_)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+            Assert.True(Loan_.Update_IsSettlement(Ids_(1), True), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Dim Loans_ = Function(IsSettlement_ As ERP_DatabaseLayer.Banking.BN_Loan.IsSettlement_DropDown) New ERP_DatabaseLayer.Banking.BN_Loan().Select_DaftarMoein_3(Enums.IsActive.ShowAll, 9, IsSettlement_, "").AsEnumerable().Select(Function(r) CLng(r("RowID"))).ToArray()
+        Assert.Equal({Ids_(0)}, Loans_(ERP_DatabaseLayer.Banking.BN_Loan.IsSettlement_DropDown.تسویه_نشده))
+        Assert.Equal({Ids_(1)}, Loans_(ERP_DatabaseLayer.Banking.BN_Loan.IsSettlement_DropDown.تسویه_شده))
+        ' In a select list, the fallback takes the bit column's type.
+        Assert.Equal(False, TestDatabase.Scalar(PublicVariables.CnString, "SELECT ISNULL(IsSettlement,'False') FROM BN_Loan WHERE RowID = " & Ids_(0)))
     End Sub
 
 End Class

@@ -112,6 +112,11 @@ Public Class InterestCalculatorTests
         Assert.Equal(1, CInt(TestDatabase.Scalar(Cn, "SELECT COUNT(*) FROM BN_AccountTransaction WHERE BN_Fix_AccountTransactionType_ID = 15")))   ' the active account only
         ' The accounting document: interest expense debited, the deposit account credited.
         Assert.Equal(2, CInt(TestDatabase.Scalar(Cn, "SELECT COUNT(*) FROM AC_DocD WHERE AutoDocID = " & New_ & " AND (BedTot + BesTot) = 23178")))
+        ' The document's reports by level-1 account name the seed's accounts, each with its group.
+        Dim DocH_ = CLng(TestDatabase.Scalar(Cn, "SELECT MAX(AC_DocH_ID) FROM AC_DocD WHERE AutoDocID = " & New_))
+        Dim Reports_ As New ERP_DatabaseLayer.Accounting.AC_Reports
+        Assert.Equal({"2101|0|23178|بدهی", "8101|23178|0|هزینه"}, Reports_.___ViewDocD_AccountKol(DocH_, "").AsEnumerable().Select(Function(r) r("AC_AccountTree_ID_C").ToString & "|" & CLng(r("SumBed")) & "|" & CLng(r("SumBes")) & "|" & r("AC_Fix_AccountType_ID_N").ToString).OrderBy(Function(x) x).ToArray())
+        Assert.Equal({"سپرده های بانکی", "هزینه سود سپرده"}, Reports_.ViewDocD_AccountKol(DocH_, "").AsEnumerable().Select(Function(r) r("AC_AccountTree_ID_N").ToString).OrderBy(Function(x) x).ToArray())
         ' GN_AppSetting's text with its placeholders filled.
         Dim Sms_ = TestDatabase.Scalar(Cn, "SELECT MobileNumberTo + N'|' + SMS_Text FROM GN_SMSQueue").ToString
         Assert.StartsWith("09121234567|واریز سود سپرده به مبلغ 23,178 ریال در تاریخ 1404/02/01 ساعت ", Sms_)

@@ -284,7 +284,7 @@ Namespace Engine
             Return result
         End Function
 
-        ' Pass 2b: 'True' / 'False' compared with (or set into) a bit column become 1 / 0, as SQL Server converts them.
+        ' Pass 2b: 'True' / 'False' compared with (or set into) a bit column, or ISNULL's fallback for one, become 1 / 0, as SQL Server converts them.
         Private Sub BitLiterals(ByVal a As Integer, ByVal b As Integer)
             For i As Integer = a To b - 1
                 Dim t As Token = _t(i)
@@ -298,6 +298,10 @@ Namespace Engine
                     If other Is Nothing AndAlso i + 2 < b AndAlso IsCompare(_t(i + 1)) Then
                         Dim e As Integer = TermEnd(i + 2, b)
                         If e > i + 2 Then other = InferType(i + 2, e)
+                    End If
+                    If other Is Nothing AndAlso i - 1 >= a AndAlso i + 1 < b AndAlso _t(i - 1).IsOp(",") AndAlso _t(i + 1).IsOp(")") Then
+                        Dim open As Integer = Lexer.MatchParenBack(_t, i + 1)
+                        If open > a AndAlso _t(open - 1).IsWord("ISNULL", "COALESCE") Then other = InferType(open + 1, Lexer.SplitTop(_t, open + 1, i + 1)(0)(1))
                     End If
                 Catch ex As Exception
                 End Try
