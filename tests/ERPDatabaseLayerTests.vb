@@ -315,7 +315,7 @@ Public Class ERPDatabaseLayerTests
             For k = 1 To 2
                 Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
                 Assert.True(Loan_.Insert_(-1, 1, 1, 1, -1, k, 1000000, 10, 0, "1404/01/10", "", Guid_), PublicVariables.Err_.ErrDesc)
-                Ids_.Add(CLng(TestDatabase.Scalar(PublicVariables.CnString, "SELECT RowID FROM BN_Loan WHERE UniqueIdentifierValue = '" & Guid_ & "'")))
+                Ids_.Add(CLng(Functions.Get_RowID_By_UniqueIdentifier(ERP_DatabaseLayer.Banking.BN_Loan.TableName_, Guid_)))
                 Assert.True(Loan_.Update_BN_Fix_LoanStatus_ID(Ids_.Last, 3), PublicVariables.Err_.ErrDesc)
                 Using cmd As New SqlCommand("INSERT INTO BN_LoanSponsor (BN_Loan_ID, BN_Customer_ID) VALUES (" & Ids_.Last & ", 9)", c, Tr_)
                     cmd.ExecuteNonQuery()
