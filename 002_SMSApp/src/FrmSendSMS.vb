@@ -43,6 +43,7 @@ Public Class FrmSendSMS
             lblResult.Text = ""
 
             SetAndOpenComPort()
+            If Not SerialPort1.IsOpen Then Exit Sub
 
             Dim objSMS As New SMS_App.SMS.Encoder.SMS
             Dim strPdu As String = ""
@@ -77,7 +78,7 @@ Public Class FrmSendSMS
                     ' AT+CMGS ends with a carriage return only; the modem then waits for the PDU,
                     ' which ChrW(26) (Ctrl+Z) closes below.
                     SerialPort1.Write("AT+CMGS=" & strPduLen & vbCr)
-                    txtResult.AppendText(SerialPort1.ReadExisting())
+                    txtResult.AppendText(ReadUntilPrompt())
 
                     SerialPort1.Write(strPdu & ChrW(26))
                     txtResult.AppendText(SerialPort1.ReadExisting())
@@ -116,9 +117,9 @@ Public Class FrmSendSMS
 
     Private Sub txtResult_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtResult.TextChanged
         Try
-            ' Any reply containing "+CMGS" marks success; the label is cleared only when a new
+            ' Any reply containing "+CMGS:" marks success; the label is cleared only when a new
             ' send starts.
-            If txtResult.Text.Contains("+CMGS") Then
+            If txtResult.Text.Contains("+CMGS:") Then
                 lblResult.Text = "پیام با موفقیت ارسال شد"
             End If
         Catch ex As Exception
@@ -191,6 +192,17 @@ Public Class FrmSendSMS
             arPdu = SMSObject.GetEMSPDUCode()
             Return arPdu
         End If
+    End Function
+
+    Private Function ReadUntilPrompt() As String
+        Dim reply As String = ""
+        Dim deadline As Date = Now.AddMilliseconds(Convert.ToDouble(nudSleepBetweenMultipartSMS.Value))
+        Do
+            reply &= SerialPort1.ReadExisting()
+            If reply.Contains(">") Then Exit Do
+            Threading.Thread.Sleep(1)
+        Loop While Now < deadline
+        Return reply
     End Function
 
     Private Sub Fill_ComPort()
