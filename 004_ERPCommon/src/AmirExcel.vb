@@ -24,11 +24,12 @@ Public Class AmirExcel
     Public Sub OpenExcelFile()
 
         If DataSource_ IsNot Nothing Then
+            Dim OldCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Dim EXL As Microsoft.Office.Interop.Excel.Application = Nothing
             Try
-                ' Sets the culture of the calling thread, not only of this export, and it is not
+                ' Sets the culture of the calling thread for the duration of this export; it is
                 ' restored afterwards.
                 Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
-                Dim EXL As Microsoft.Office.Interop.Excel.Application
                 EXL = New Microsoft.Office.Interop.Excel.ApplicationClass
                 Dim Rg As Microsoft.Office.Interop.Excel.Range
                 Rg = EXL.Workbooks.Add.Worksheets(1).Range(StartCell_)
@@ -53,7 +54,16 @@ Public Class AmirExcel
                 EXL.UserControl = True
                 Rg = Nothing
             Catch ex As Exception
+                If EXL IsNot Nothing Then
+                    Try
+                        EXL.DisplayAlerts = False
+                        EXL.Quit()
+                    Catch
+                    End Try
+                End If
                 MsgBox(ex.Message)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = OldCulture
             End Try
 
         End If
