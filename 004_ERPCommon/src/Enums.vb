@@ -837,7 +837,7 @@ Public Class Enums
     Public Enum BN_Fix_LoanRequestTo
         None = 0
         کمیسیون_بررسی_کننده_وام = 1
-        مدیریت = 1
+        مدیریت = 2
     End Enum
 
 
