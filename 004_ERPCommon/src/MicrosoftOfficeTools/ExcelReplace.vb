@@ -7,13 +7,14 @@ Public Class ExcelReplace
     ''' array throws and ends in the message box.
     ''' </summary>
     Public Sub ReplaceExcelFile(ByVal FileName_ As String, ByVal Find_() As String, ByVal Replace_() As String)
+        Dim oExcel As Microsoft.Office.Interop.Excel.Application = Nothing
+        Dim oBooks As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Try
 
-            Dim oExcel As New Microsoft.Office.Interop.Excel.Application
+            oExcel = New Microsoft.Office.Interop.Excel.Application
             ' Keeps Excel prompts from blocking Save and Quit.
             oExcel.DisplayAlerts = False
 
-            Dim oBooks As Microsoft.Office.Interop.Excel.Workbook
             oBooks = oExcel.Workbooks.Open(FileName_)
 
             For seq As Integer = LBound(Find_) To UBound(Find_)
@@ -25,12 +26,14 @@ Public Class ExcelReplace
 
             oBooks.Save()
             oBooks.Close()
-            oExcel.Quit()
-
             oBooks = Nothing
+            oExcel.Quit()
             oExcel = Nothing
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            If oBooks IsNot Nothing Then oBooks.Close(False)
+            If oExcel IsNot Nothing Then oExcel.Quit()
         End Try
     End Sub
     Public Sub testReplace()
