@@ -8,8 +8,9 @@ Namespace MicrosoftOfficeTools
 ''' </summary>
 Public Class WordReplace
     Public Sub ReplaceWordFile(ByVal FileName_ As String, ByVal Find_() As String, ByVal Replace_() As String)
+        Dim oWordApplication As Microsoft.Office.Interop.Word.Application = Nothing
         Try
-            Dim oWordApplication As New Microsoft.Office.Interop.Word.Application()
+            oWordApplication = New Microsoft.Office.Interop.Word.Application()
             Dim oWordDocuments As Microsoft.Office.Interop.Word.Documents = oWordApplication.Documents
             Dim oWordDocument As Microsoft.Office.Interop.Word.Document = oWordDocuments.Open(FileName_)
 
@@ -45,11 +46,14 @@ Public Class WordReplace
             oWordApplication = Nothing
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            QuitWithoutSaving(oWordApplication)
         End Try
     End Sub
     Public Sub ReplaceWordFile_PageNumber(ByVal FileName_ As String, ByVal PageNumberStartFrom_ As Integer)
+        Dim oWordApplication As Microsoft.Office.Interop.Word.Application = Nothing
         Try
-            Dim oWordApplication As New Microsoft.Office.Interop.Word.Application
+            oWordApplication = New Microsoft.Office.Interop.Word.Application
             Dim oWordDocuments As Microsoft.Office.Interop.Word.Documents = oWordApplication.Documents
             Dim oWordDocument As Microsoft.Office.Interop.Word.Document = oWordDocuments.Open(FileName_)
 
@@ -82,11 +86,14 @@ Public Class WordReplace
             oWordApplication = Nothing
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            QuitWithoutSaving(oWordApplication)
         End Try
     End Sub
     Public Sub ReplaceWordFileFooter(ByVal FileName_ As String, ByVal Find_() As String, ByVal Replace_() As String)
+        Dim oWordApplication As Microsoft.Office.Interop.Word.Application = Nothing
         Try
-            Dim oWordApplication As New Microsoft.Office.Interop.Word.Application()
+            oWordApplication = New Microsoft.Office.Interop.Word.Application()
             Dim oWordDocuments As Microsoft.Office.Interop.Word.Documents = oWordApplication.Documents
             Dim oWordDocument As Microsoft.Office.Interop.Word.Document = oWordDocuments.Open(FileName_)
 
@@ -122,12 +129,15 @@ Public Class WordReplace
             oWordDocument = Nothing
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            QuitWithoutSaving(oWordApplication)
         End Try
 
     End Sub
     Public Sub ReplaceWordFileAnywhere(ByVal FileName_ As String, ByVal Find_() As String, ByVal Replace_() As String)
+        Dim oWordApplication As Microsoft.Office.Interop.Word.Application = Nothing
         Try
-            Dim oWordApplication As New Microsoft.Office.Interop.Word.Application()
+            oWordApplication = New Microsoft.Office.Interop.Word.Application()
             Dim oWordDocuments As Microsoft.Office.Interop.Word.Documents = oWordApplication.Documents
             Dim oWordDocument As Microsoft.Office.Interop.Word.Document = oWordDocuments.Open(FileName_)
 
@@ -167,8 +177,18 @@ Public Class WordReplace
             oWordDocument = Nothing
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            QuitWithoutSaving(oWordApplication)
         End Try
 
+    End Sub
+
+    Private Sub QuitWithoutSaving(ByVal WordApplication_ As Microsoft.Office.Interop.Word.Application)
+        If WordApplication_ Is Nothing Then Return
+        Try
+            WordApplication_.Quit(0)
+        Catch
+        End Try
     End Sub
 
     Private Sub FindReplaceAlmostAnywhere()
