@@ -130,6 +130,8 @@ Public Class PrilaLiaTests
                                         New_.txtRowName.Text = "واریز حساب های پس انداز"
                                         New_.SaveData()
                                         New_.Close()
+                                        ' A name that differs from the saved one by an underscore is still free.
+                                        Assert.True(New PrilaLia.BI_DbLayer.PrilaLia_Report().IsUnique_RowName("واریز_حساب های پس انداز", PrilaLia.PublicVariables.PrilaLia_UniqName, -1))
 
                                         ' The list shows it; "view report" opens it in its own window, loaded from the database.
                                         Assert.Equal(1, main.GridEX_PrilaLia_Report.RowCount)

@@ -396,7 +396,7 @@ Public Class PrilaLia_Report
             Sql &= "WHERE (1=1)" & ControlChars.NewLine
 
             Sql &= "AND (A." & UniqueName & " = @" & UniqueName & ")" & ControlChars.NewLine
-            If RowName.Trim.Length > 0 Then
+            If If(RowName_, "").Trim.Length > 0 Then
                 Sql &= "AND (A." & RowName & " LIKE N'%' + @" & RowName & " + '%' )" & ControlChars.NewLine
             End If
             Sql &= Str_IsActive_ & ControlChars.NewLine
@@ -424,7 +424,7 @@ Public Class PrilaLia_Report
                 .CommandText = Sql2
 
                 .Parameters.AddWithValue("@" & UniqueName, UniqueName_)
-                .Parameters.AddWithValue("@" & RowName, RowName_)
+                .Parameters.AddWithValue("@" & RowName, If(RowName_, ""))
 
             End With
             da.SelectCommand = Command
@@ -471,13 +471,13 @@ Public Class PrilaLia_Report
 
             Sql &= "AND (A." & UniqueName & " = @" & UniqueName & ")" & ControlChars.NewLine
 
-            Sql &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi2 + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi3 + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic2 + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic3 + ''))" & ControlChars.NewLine
+            Sql &= "AND ((A." & RowName & " = @" & RowName & ")" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Farsi)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Farsi2)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Farsi3)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Arabic)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Arabic2)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Arabic3))" & ControlChars.NewLine
 
             Sql &= "" & ControlChars.NewLine
 
@@ -533,7 +533,7 @@ Public Class PrilaLia_Report
 
     Public Function Get_RowID(ByVal RowName_ As String, ByVal UniqueName_ As String) As Long
 
-        Dim Result As Long = 1
+        Dim Result As Long = -1
 
         Dim Connection As SqlConnection = New SqlConnection(PublicVariables.CnString)
         Dim Command As New SqlCommand
@@ -550,13 +550,13 @@ Public Class PrilaLia_Report
 
             Sql &= "AND (A." & UniqueName & " = @" & UniqueName & ")" & ControlChars.NewLine
 
-            Sql &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi2 + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi3 + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic2 + '')" & ControlChars.NewLine
-            Sql &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic3 + ''))" & ControlChars.NewLine
+            Sql &= "AND ((A." & RowName & " = @" & RowName & ")" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Farsi)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Farsi2)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Farsi3)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Arabic)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Arabic2)" & ControlChars.NewLine
+            Sql &= "OR (A." & RowName & " = @" & RowName & "_Arabic3))" & ControlChars.NewLine
 
             Sql &= "" & ControlChars.NewLine
 
