@@ -169,6 +169,7 @@ Partial Public Class FrmBI
         ' The combo index is used directly as the row position. This requires an item to be
         ' selected and the combo order to match the table's row order.
         ' The field's filters go with it, so they are not saved again.
+        If cbo_dtColumns_Rows.SelectedIndex < 0 Then Return
         Dim FieldName As String = GetStringValue(dtColumns_Rows.Rows(cbo_dtColumns_Rows.SelectedIndex).Item("FieldName"), "")
         Delete_FiledFilters_From_dtColumns_Rows_BasicFilter(FieldName)
         Delete_FiledFilters_From_dtColumns_Rows_AdvancedFilter(FieldName)
@@ -186,6 +187,7 @@ Partial Public Class FrmBI
         ' The same rule as the row delete: a combo item must be selected, and the combo index is
         ' the row position.
         ' The field's filters go with it, so they are not saved again.
+        If cbo_dtColumns_Data.SelectedIndex < 0 Then Return
         Dim FieldName As String = GetStringValue(dtColumns_Data.Rows(cbo_dtColumns_Data.SelectedIndex).Item("FieldName"), "")
         Delete_FiledFilters_From_dtColumns_Data_BasicFilter(FieldName)
         Delete_FiledFilters_From_dtColumns_Data_AdvancedFilter(FieldName)
@@ -199,6 +201,7 @@ Partial Public Class FrmBI
         ' The same rule as the row delete: a combo item must be selected, and the combo index is
         ' the row position.
         ' The field's filters go with it, so they are not saved again.
+        If cbo_dtColumns_Columns.SelectedIndex < 0 Then Return
         Dim FieldName As String = GetStringValue(dtColumns_Columns.Rows(cbo_dtColumns_Columns.SelectedIndex).Item("FieldName"), "")
         Delete_FiledFilters_From_dtColumns_Columns_BasicFilter(FieldName)
         Delete_FiledFilters_From_dtColumns_Columns_AdvancedFilter(FieldName)
@@ -212,6 +215,7 @@ Partial Public Class FrmBI
         ' The same rule as the row delete: a combo item must be selected, and the combo index is
         ' the row position.
         ' The field's filters go with it, so they are not saved again.
+        If cbo_dtColumns_Filter.SelectedIndex < 0 Then Return
         Dim FieldName As String = GetStringValue(dtColumns_Filter.Rows(cbo_dtColumns_Filter.SelectedIndex).Item("FieldName"), "")
         Delete_FiledFilters_From_dtColumns_Filter_BasicFilter(FieldName)
         Delete_FiledFilters_From_dtColumns_Filter_AdvancedFilter(FieldName)
