@@ -254,6 +254,7 @@ Partial Public Class FrmBI
 
                 ' Marks the basic panel as belonging to the row list. A later Case 0 click on any
                 ' list clears filters only when this marker names that same list.
+                If Current_BasicFilter_DataTabale_ <> Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_سطر Then UcBI_BasicFiltering1.Visible = False
                 Current_BasicFilter_DataTabale_ = Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_سطر
                 ' Only one filter panel is shown at a time, so opening the basic panel hides the
                 ' advanced one.
@@ -326,6 +327,7 @@ Partial Public Class FrmBI
 
                 End If
 
+                If Current_AdvancedFilter_DataTabale_ <> Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_سطر Then UcBI_AdvancedFiltering1.Visible = False
                 Current_AdvancedFilter_DataTabale_ = Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_سطر
                 UcBI_BasicFiltering1.Visible = False
                 ' The advanced panel receives the caption, the same name the distinct-value query
@@ -411,6 +413,7 @@ Partial Public Class FrmBI
 
                 End If
 
+                If Current_BasicFilter_DataTabale_ <> Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_ستون Then UcBI_BasicFiltering1.Visible = False
                 Current_BasicFilter_DataTabale_ = Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_ستون
                 UcBI_AdvancedFiltering1.Visible = False
 
@@ -466,6 +469,7 @@ Partial Public Class FrmBI
 
                 End If
 
+                If Current_AdvancedFilter_DataTabale_ <> Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_ستون Then UcBI_AdvancedFiltering1.Visible = False
                 Current_AdvancedFilter_DataTabale_ = Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_ستون
                 UcBI_BasicFiltering1.Visible = False
                 Dim FieldCaption As String = WelmeviaValidation.Validating.GetStringValue(dtColumns_Columns.Rows(cbo_dtColumns_Columns.SelectedIndex).Item("FieldCaption"), "")
@@ -549,6 +553,7 @@ Partial Public Class FrmBI
 
                 End If
 
+                If Current_BasicFilter_DataTabale_ <> Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_داده Then UcBI_BasicFiltering1.Visible = False
                 Current_BasicFilter_DataTabale_ = Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_داده
                 UcBI_AdvancedFiltering1.Visible = False
 
@@ -604,6 +609,7 @@ Partial Public Class FrmBI
 
                 End If
 
+                If Current_AdvancedFilter_DataTabale_ <> Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_داده Then UcBI_AdvancedFiltering1.Visible = False
                 Current_AdvancedFilter_DataTabale_ = Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_داده
                 UcBI_BasicFiltering1.Visible = False
                 Dim FieldCaption As String = WelmeviaValidation.Validating.GetStringValue(dtColumns_Data.Rows(cbo_dtColumns_Data.SelectedIndex).Item("FieldCaption"), "")
