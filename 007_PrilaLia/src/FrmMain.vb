@@ -33,6 +33,9 @@ Public Class FrmMain
         Try
             ' The panel is emptied first; otherwise the filtered buttons would be added on top of
             ' the old ones.
+            For i As Integer = Me.Panel_Fields.Controls.Count - 1 To 0 Step -1
+                Me.Panel_Fields.Controls(i).Dispose()
+            Next
             Me.Panel_Fields.Controls.Clear()
             Add_Fields(Me.txtSearch.Text.Trim())
         Catch ex As Exception
