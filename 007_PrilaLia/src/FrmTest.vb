@@ -15,8 +15,8 @@ Public Class FrmTest
 
     Private Sub Panel1_DragEnter(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Panel1.DragEnter
         Try
-            ' Every drag is accepted as Move, whatever its data format.
-            e.Effect = DragDropEffects.Move
+            ' Every drag is accepted as Copy, whatever its data format.
+            e.Effect = DragDropEffects.Copy
         Catch ex As Exception
             Msg.Err(ex.Message, "خطا")
         End Try
