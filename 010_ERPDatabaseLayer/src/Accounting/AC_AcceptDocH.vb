@@ -135,6 +135,9 @@ Public Class AC_AcceptDocH
     Try
       Dim Value_ As Object = Get_MAX_RowID(AC_DocH_ID_)
       If Value_ = -1 Then
+        If Get_COUNT_RowID(AC_DocH_ID_) <> 0 Then
+          Exit Function
+        End If
         Value_ = DBNull.Value
       End If
 
@@ -201,6 +204,7 @@ Public Class AC_AcceptDocH
       End If
     End Try
 
+    If Ds_.Tables.Count = 0 Then Ds_.Tables.Add()
     Select_By_RowID = Ds_.Tables(0)
   End Function
 
@@ -320,6 +324,7 @@ Public Class AC_AcceptDocH
       End If
     End Try
 
+    If Ds_.Tables.Count = 0 Then Ds_.Tables.Add()
     Select_All = Ds_.Tables(0)
   End Function
 
@@ -375,7 +380,7 @@ Public Class AC_AcceptDocH
   End Function
 
   Public Function Is_Accepted(ByVal AC_DocH_ID_ As Int64) As Boolean
-    Is_Accepted = False
+    Is_Accepted = True
     Dim Cn_ As New SqlClient.SqlConnection(ERP_Common.PublicVariables.CnString)
     Dim Command_ As New SqlClient.SqlCommand
     Try
@@ -401,9 +406,7 @@ Public Class AC_AcceptDocH
           .AddWithValue("@AC_DocH_ID", AC_DocH_ID_)
         End With
 
-        If Validating.GetNumericValue(.ExecuteScalar, 0) > 0 Then
-          Is_Accepted = True
-        End If
+        Is_Accepted = (Validating.GetNumericValue(.ExecuteScalar, 0) > 0)
       End With
 
     Catch Ex As SqlException
