@@ -184,6 +184,7 @@ Public Class AC_AcceptDocLevel
             Da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
     Public Function Select_By_RowID(ByVal RowID_ As Int64) As DataTable
@@ -214,6 +215,7 @@ Public Class AC_AcceptDocLevel
             Da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
     Public Function Get_RowID(ByVal AcceptLevel_ As Int32) As Int64
@@ -261,10 +263,11 @@ Public Class AC_AcceptDocLevel
         Try
             Dim SqlTxt As String = ""
             SqlTxt += " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            SqlTxt += "SELECT MIN(A.RowID) " & vbCrLf
+            SqlTxt += "SELECT (SELECT TOP 1 A.RowID " & vbCrLf
             SqlTxt += "FROM AC_AcceptDocLevel A" & vbCrLf
             SqlTxt += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             SqlTxt += "AND (A.AcceptLevel > @AcceptLevel)" & vbCrLf
+            SqlTxt += "ORDER BY A.AcceptLevel, A.RowID)" & vbCrLf
             SqlTxt += "" & vbCrLf
 
             Cn.Open()
@@ -382,9 +385,9 @@ Public Class AC_AcceptDocLevel
             SqlTxt += "SELECT COUNT(*) " & vbCrLf
             SqlTxt += "FROM AC_AcceptDocLevel A" & vbCrLf
             SqlTxt += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            SqlTxt += "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlTxt += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlTxt += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlTxt += "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlTxt += "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlTxt += "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlTxt += "AND (A.RowID <> @RowID)" & vbCrLf
             SqlTxt += "" & vbCrLf
 
