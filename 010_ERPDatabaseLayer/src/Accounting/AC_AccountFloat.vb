@@ -295,6 +295,9 @@ Namespace Accounting
 				End If
 			End Try
 
+			If DS_.Tables.Count = 0 Then
+				Return New DataTable
+			End If
 			Return DS_.Tables(0)
 		End Function
 
@@ -667,9 +670,9 @@ Namespace Accounting
                 SSQL_ &= "SELECT COUNT(*) " & vbCrLf
                 SSQL_ &= "FROM AC_AccountFloat A" & vbCrLf
                 SSQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SSQL_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                SSQL_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                SSQL_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                SSQL_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
                 SSQL_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SSQL_ &= vbCrLf
 
@@ -719,9 +722,9 @@ Namespace Accounting
                 SSQL_ &= "SELECT COUNT(*) " & vbCrLf
                 SSQL_ &= "FROM AC_AccountFloat A" & vbCrLf
                 SSQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SSQL_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SSQL_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SSQL_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SSQL_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SSQL_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SSQL_ &= vbCrLf
 
@@ -772,9 +775,9 @@ Namespace Accounting
 				Query_ &= "FROM AC_AccountFloat A " & vbCrLf
 				Query_ &= "WHERE (1=1)" & vbCrLf
                 Query_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                Query_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                Query_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                Query_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                Query_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                Query_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                Query_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
                 Query_ &= "" & vbCrLf
 
 				Dim SSQL_ As String = ""
@@ -826,9 +829,9 @@ Namespace Accounting
                 SSQL_ &= "SELECT RowID " & vbCrLf
                 SSQL_ &= "FROM AC_AccountFloat A" & vbCrLf
                 SSQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SSQL_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SSQL_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SSQL_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SSQL_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SSQL_ &= vbCrLf
 
                 Connection_.Open()
@@ -870,9 +873,9 @@ Namespace Accounting
                 SSQL_ &= "SELECT RowID " & vbCrLf
                 SSQL_ &= "FROM AC_AccountFloat A" & vbCrLf
                 SSQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SSQL_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                SSQL_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                SSQL_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                SSQL_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                SSQL_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
                 SSQL_ &= vbCrLf
 
                 Connection_.Open()
@@ -1027,7 +1030,7 @@ Namespace Accounting
                 SSQL_ &= "(" & vbCrLf
                 SSQL_ &= "SELECT A.RowCode" & vbCrLf
                 SSQL_ &= "FROM AC_AccountFloat A" & vbCrLf
-                SSQL_ &= "WHERE (ISNUMERIC(A.RowCode) = 1)" & vbCrLf
+                SSQL_ &= "WHERE (ISNUMERIC(A.RowCode) = 1) AND (A.RowCode NOT LIKE N'%[^0-9]%')" & vbCrLf
                 SSQL_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
                 SSQL_ &= ")V" & vbCrLf
                 SSQL_ &= "" & vbCrLf
