@@ -224,6 +224,7 @@ Public Class AC_AccountFloatGroup
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then Ds.Tables.Add()
         Return Ds.Tables(0)
 
     End Function
@@ -295,6 +296,7 @@ Public Class AC_AccountFloatGroup
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then Ds.Tables.Add()
         Return Ds.Tables(0)
 
     End Function
@@ -359,6 +361,7 @@ Public Class AC_AccountFloatGroup
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then Ds.Tables.Add()
         Return Ds.Tables(0)
 
     End Function
@@ -376,9 +379,9 @@ Public Class AC_AccountFloatGroup
             SQL_IsUnique &= "SELECT COUNT(*) " & vbNewLine
             SQL_IsUnique &= "FROM AC_AccountFloatGroup A" & vbNewLine
             SQL_IsUnique &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SQL_IsUnique &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbNewLine
-            SQL_IsUnique &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbNewLine
-            SQL_IsUnique &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbNewLine
+            SQL_IsUnique &= "AND ((A.RowCode = @RowCode)" & vbNewLine
+            SQL_IsUnique &= "OR (A.RowCode = @RowCode_Farsi)" & vbNewLine
+            SQL_IsUnique &= "OR (A.RowCode = @RowCode_Arabic))" & vbNewLine
             SQL_IsUnique &= "AND (A.RowID <> @RowID)" & vbNewLine
             SQL_IsUnique &= "" & vbNewLine
 
@@ -427,9 +430,9 @@ Public Class AC_AccountFloatGroup
             SQL_IsUnique &= "SELECT COUNT(*) " & vbNewLine
             SQL_IsUnique &= "FROM AC_AccountFloatGroup A" & vbNewLine
             SQL_IsUnique &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SQL_IsUnique &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SQL_IsUnique &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SQL_IsUnique &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SQL_IsUnique &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SQL_IsUnique &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SQL_IsUnique &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SQL_IsUnique &= "AND (A.RowID <> @RowID)" & vbNewLine
             SQL_IsUnique &= "" & vbNewLine
 
@@ -480,9 +483,9 @@ Public Class AC_AccountFloatGroup
             SqlStr_ &= "FROM AC_AccountFloatGroup A " & vbNewLine
             SqlStr_ &= "WHERE (1=1)" & vbNewLine
             SqlStr_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SqlStr_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SqlStr_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SqlStr_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SqlStr_ &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SqlStr_ &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SqlStr_ &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SqlStr_ &= "" & vbNewLine
 
             Dim SqlStr As String = ""
@@ -522,6 +525,7 @@ Public Class AC_AccountFloatGroup
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then Ds.Tables.Add()
         Return Ds.Tables(0)
     End Function
 
@@ -578,7 +582,7 @@ Public Class AC_AccountFloatGroup
     End Function
 
     Public Function Get_RowID_By_FixRecordID(ByVal FixRecordID_ As String) As Int64
-        Dim Result As Int64 = 1
+        Dim Result As Int64 = -1
         Dim Cn As New SqlConnection(PublicVariables.CnString)
         Dim Comm As New SqlCommand
 
@@ -640,9 +644,9 @@ Public Class AC_AccountFloatGroup
             SQL_GetRowID &= "SELECT RowID " & vbNewLine
             SQL_GetRowID &= "FROM AC_AccountFloatGroup A" & vbNewLine
             SQL_GetRowID &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SQL_GetRowID &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SQL_GetRowID &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SQL_GetRowID &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SQL_GetRowID &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SQL_GetRowID &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SQL_GetRowID &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SQL_GetRowID &= "" & vbNewLine
 
             Cn.Open()
@@ -738,6 +742,7 @@ Public Class AC_AccountFloatGroup
                 .ErrNumber = Err.Number & "/" & sql_Err.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_IsFixRecord"
             End With
+            Result = True
 
         Catch ex As Exception
 
@@ -746,6 +751,7 @@ Public Class AC_AccountFloatGroup
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Get_IsFixRecord"
             End With
+            Result = True
 
         Finally
             Comm = Nothing
