@@ -273,6 +273,7 @@ ByVal RowID_ As Long _
             da.Fill(dt)
         Catch ex As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(ex))
+            dt.Tables.Add()
         Finally
             SQL_.Dispose()
             da.Dispose()
@@ -340,6 +341,7 @@ ByVal IsActive_ As Enums.IsActive, ByVal Where_ As String, ByVal SortFileds_ As 
             da.Fill(dt)
         Catch ex As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(ex))
+            dt.Tables.Add()
         Finally
             SQL_.Dispose()
             da.Dispose()
@@ -392,6 +394,7 @@ ByVal IsActive_ As Enums.IsActive, ByVal GN_Company_ID_ As Integer, ByVal AC_Fin
             da.Fill(dt)
         Catch ex As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(ex))
+            dt.Tables.Add()
         Finally
             SQL_.Dispose()
             da.Dispose()
@@ -411,12 +414,12 @@ ByVal IsActive_ As Enums.IsActive, ByVal GN_Company_ID_ As Integer, ByVal AC_Fin
             _SQL &= "FROM AC_AccountGroup A" & vbCrLf
             _SQL &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
             _SQL &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            _SQL &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            _SQL &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            _SQL &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
-            _SQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            _SQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            _SQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            _SQL &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            _SQL &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            _SQL &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
+            _SQL &= "AND ((A.RowName = @RowName)" & vbCrLf
+            _SQL &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            _SQL &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             _SQL &= vbCrLf
 
             cn.Open()
@@ -457,9 +460,9 @@ ByVal IsActive_ As Enums.IsActive, ByVal GN_Company_ID_ As Integer, ByVal AC_Fin
             _SQL &= "FROM AC_AccountGroup A" & vbCrLf
             _SQL &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
             _SQL &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            _SQL &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            _SQL &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            _SQL &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            _SQL &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            _SQL &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            _SQL &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             _SQL &= "AND (A.RowID <> @RowID)" & vbCrLf
             _SQL &= vbCrLf
 
@@ -504,9 +507,9 @@ ByVal IsActive_ As Enums.IsActive, ByVal GN_Company_ID_ As Integer, ByVal AC_Fin
             _SQL &= "FROM AC_AccountGroup A" & vbCrLf
             _SQL &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
             _SQL &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            _SQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            _SQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            _SQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            _SQL &= "AND ((A.RowName = @RowName)" & vbCrLf
+            _SQL &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            _SQL &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             _SQL &= "AND (A.RowID <> @RowID)" & vbCrLf
             _SQL &= vbCrLf
 
@@ -554,9 +557,9 @@ ByVal RowName_ As String, ByVal Where_ As String _
             Temp_SQL_ &= "WHERE (1=1)" & vbCrLf
             Temp_SQL_ &= "AND (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
             Temp_SQL_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Temp_SQL_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Temp_SQL_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Temp_SQL_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Temp_SQL_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Temp_SQL_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Temp_SQL_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Temp_SQL_ &= vbCrLf
 
             Dim strSql_ As String = ""
@@ -582,6 +585,7 @@ ByVal RowName_ As String, ByVal Where_ As String _
             da.Fill(dt)
         Catch ex As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(ex))
+            dt.Tables.Add()
         Finally
             SQL_.Dispose()
             da.Dispose()
