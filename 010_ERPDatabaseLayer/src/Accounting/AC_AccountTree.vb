@@ -181,6 +181,7 @@ Namespace Accounting
                 End If
 
             Catch SqlExp As SqlException
+                ErrSql(GetFarsiException(SqlExp))
             Finally
                 Command_.Dispose()
             End Try
@@ -231,6 +232,7 @@ Namespace Accounting
                 End If
 
             Catch SqlExp As SqlException
+                ErrSql(GetFarsiException(SqlExp))
             Finally
                 Command_.Dispose()
             End Try
@@ -1391,7 +1393,7 @@ Namespace Accounting
                     CommandText_ &= "AND(CTE.RowID NOT IN (SELECT ISNULL(A.AC_AccountTree_ID,-1) FROM CTE A))" & vbCrLf
                 End If
 
-                CommandText_ &= "AND  (CTE.FullRowCode LIKE N'' + @FullRowCode + '')" & vbCrLf
+                CommandText_ &= "AND  (CTE.FullRowCode = @FullRowCode)" & vbCrLf
 
                 CommandText_ &= vbCrLf
                 CommandText_ &= vbCrLf
@@ -1462,7 +1464,7 @@ Namespace Accounting
                 If OnlyShowLastNodes_ Then
                     Query_ &= "AND (A.RowID NOT IN(SELECT ISNULL(AT.AC_AccountTree_ID,-1) FROM AC_AccountTree AT GROUP BY AT.AC_AccountTree_ID))" & vbCrLf
                 End If
-                Query_ &= "AND (A.FullRowCode LIKE N'' + @FullRowCode + '')" & vbCrLf
+                Query_ &= "AND (A.FullRowCode = @FullRowCode)" & vbCrLf
                 Query_ &= IsActiveQuery_ & vbCrLf
                 Query_ &= vbCrLf
 
@@ -1554,7 +1556,7 @@ Namespace Accounting
                 CommandText_ &= "FROM CTE" & vbCrLf
 
                 CommandText_ &= "WHERE (1=1) " & vbCrLf
-                CommandText_ &= "AND  (CTE.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
+                CommandText_ &= "AND  (CTE.RowCode = @RowCode)" & vbCrLf
                 CommandText_ &= "AND  (CTE.AccountLevel = @AccountLevel)" & vbCrLf
                 CommandText_ &= vbCrLf
                 CommandText_ &= vbCrLf
@@ -1710,13 +1712,13 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
-                CommandText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
                 If AC_AccountTree_ID_ = -1 Then
                     CommandText_ &= "AND (A.AC_AccountTree_ID IS NULL)" & vbCrLf
@@ -1769,9 +1771,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID = @AC_AccountTree_ID)" & vbCrLf
@@ -1824,9 +1826,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID = @AC_AccountTree_ID)" & vbCrLf
@@ -1879,9 +1881,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID IS NULL)" & vbCrLf
@@ -1934,9 +1936,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID IS NULL)" & vbCrLf
@@ -1989,9 +1991,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID = @AC_AccountTree_ID)" & vbCrLf
@@ -2044,9 +2046,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID = @AC_AccountTree_ID)" & vbCrLf
@@ -2099,9 +2101,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID IS NULL)" & vbCrLf
@@ -2154,9 +2156,9 @@ Namespace Accounting
                 CommandText_ &= "FROM AC_AccountTree A" & vbCrLf
                 CommandText_ &= "WHERE (A.AC_FinancialYear_ID = @AC_FinancialYear_ID)" & vbCrLf
                 CommandText_ &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                CommandText_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                CommandText_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
                 CommandText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText_ &= "AND (A.AC_AccountTree_ID IS NULL)" & vbCrLf
@@ -2247,7 +2249,7 @@ Namespace Accounting
                 Da_.SelectCommand = Cm_
                 Da_.Fill(Ds_)
             Catch SqlExp As SqlException
-
+                Throw
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
@@ -2319,6 +2321,7 @@ Namespace Accounting
                 Result_ = True
 
             Catch SqlExp As SqlException
+                ErrSql(GetFarsiException(SqlExp))
             End Try
             Return Result_
         End Function
