@@ -76,7 +76,7 @@ Public Class AC_AccountTreePath
             End If
 
         Catch ex As SqlException
-
+            Err_.ErrDesc = ex.Message
         Finally
             cmd.Dispose()
         End Try
@@ -118,6 +118,7 @@ Public Class AC_AccountTreePath
             da_.SelectCommand = cmd
             da_.Fill(DS_)
         Catch ex As SqlException
+            Throw
 
         Finally
             cmd.Dispose()
