@@ -288,6 +288,7 @@ Public Class AC_AccountTree_ForOtherParts
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
@@ -370,6 +371,7 @@ Public Class AC_AccountTree_ForOtherParts
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
     End Function
 
@@ -538,6 +540,7 @@ Public Class AC_AccountTree_ForOtherParts
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
     End Function
 
