@@ -305,12 +305,12 @@ Partial Public Class AC_AutoDoc
                 Dim TotalPrice_Claculated_CostOfGood_ As Decimal = 0
                 Dim CM_GoodGroup_ID_ As Int64 = -1
                 CM_Good_ID_ = Validating.GetNumericValue(WH_InputDocD_DT_.Rows(I).Item("CM_Good_ID"), -1)
-                ' A null TotalPrice reads as -1. Only positive totals are debited below, but every
-                ' line total is added to the sum credited after the loop. The credit equals the
-                ' debits only when every line total is positive. For example, lines of 400 and 600
+                ' A null TotalPrice reads as -1. Only positive totals are debited below, and only
+                ' those are added to the sum credited after the loop, so the credit equals the
+                ' debits. For example, lines of 400 and 600
                 ' give debits of 400 and 600 and one credit of 1000.
                 TotalPrice_Claculated_CostOfGood_ = Validating.GetNumericValue(WH_InputDocD_DT_.Rows(I).Item("TotalPrice"), -1)
-                TotalPrice_Claculated_CostOfGood_Sum += TotalPrice_Claculated_CostOfGood_
+                If TotalPrice_Claculated_CostOfGood_ > 0 Then TotalPrice_Claculated_CostOfGood_Sum += TotalPrice_Claculated_CostOfGood_
                 CM_GoodGroup_ID_ = CM_Good_.Get_CM_GoodGroup_ID(CM_Good_ID_)
 
                 ' The inventory account falls back from the good to its group to the warehouse,
@@ -355,15 +355,15 @@ Partial Public Class AC_AutoDoc
                 End Select
             Next
             ' The counter account is looked up only after every debit line is written. A missing
-            ' account returns False with those debit lines already inserted. This credit sits
-            ' outside the Select Case, so it is written in either mode.
+            ' account returns False with those debit lines already inserted. Like the debits,
+            ' this credit is written in insert mode only.
             Dim AC_AccountTree_ID_InputDocHTypeAccounting_ As Int64 = AC_AccountTree_ForOtherParts_.Get_AC_AccountTree_ID(51, WH_InputDocHTypeAccounting_ID_)
             If AC_AccountTree_ID_InputDocHTypeAccounting_ = -1 Then
                 Err_.ErrDesc = "سر فصل مربوط به حساب مقابل موجودی کالا در نوع رسید انبار از نظر حسابداری یافت نشد"
                 Exit Function
             Else
                 ' One summed credit closes all the per-line debits of the receipt.
-                If TotalPrice_Claculated_CostOfGood_Sum > 0 Then
+                If TotalPrice_Claculated_CostOfGood_Sum > 0 AndAlso AutoDocMode_ = AutoDocMode.INSERT Then
                     DocIDent_ = Functions.Get_UniqueIdentifier.ToString
                     Value_SortInDocH_ = AC_DocD_.Get_New_SortInDocH(AC_DocH_ID_)
                     Index_SortInDocH_ += 1
