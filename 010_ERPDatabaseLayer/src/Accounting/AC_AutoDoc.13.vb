@@ -109,7 +109,7 @@ localReturn:
             If dt.Rows.Count > 0 Then
                 FA_AssetGroup_ID_ = CLng(WelmeviaValidation.GetNumericValue(dt.Rows(0)("FA_AssetGroup_ID"), -1))
                 FA_Asset_ID_ = CLng(WelmeviaValidation.GetNumericValue(dt.Rows(0)("FA_Asset_ID"), -1))
-                Price1_ = WelmeviaValidation.GetNumericValue(dt.Rows(0)("Price1"), -1)
+                Price1_ = WelmeviaValidation.GetNumericValue(dt.Rows(0)("Price1"), 0)
                 RowCode_ = WelmeviaValidation.GetStringValue(dt.Rows(0)("RowCode"), "")
                 RowName_ = WelmeviaValidation.GetStringValue(dt.Rows(0)("RowName"), "")
             Else
@@ -154,6 +154,7 @@ localReturn:
             Select Case AutoDocMode_
                 Case AutoDocMode.INSERT
                     '''''''''''insert AC_DocD
+                    If Price1_ <> 0 Then
                     GUID_ = Get_UniqueIdentifier().ToString
                     ' SortInDocH_ is read again before each insert, so every new line is placed
                     ' after whatever the header already holds, including the line just written.
@@ -175,6 +176,7 @@ localReturn:
                     If Not AC_DocD_.Insert_(AC_DocH_ID_, AC_AccountTree_ID_2_, -1, -1, -1, _
                                             ERP_Common.Enums.GN_Fix_Systems._9_Fix_Accounting, 0, Price1_, SortInDocH_, _
                                             Fix_AutoDocNo_, FA_AssetOperation_ID_, Sort_, Description_, GUID_, True) Then GoTo localReturn
+                    End If
                 Case AutoDocMode.UPDATE
             End Select
             RetVal = True
