@@ -86,8 +86,9 @@ Partial Public Class AC_AutoDoc
 
                 Dim AC_AccountTree_ID_BNAccount_ As Long = .Get_AC_AccountTree_ID(1, TR_BankAccount_ID_)
                 ' The destination bank-account ledger is required only when
-                ' PayToBankAccountOrCoffer_ is 1. For any other value it may stay -1.
-                If AC_AccountTree_ID_BNAccount_ = -1 And PayToBankAccountOrCoffer_ = 1 Then Err_.ErrDesc = "سر فصل مربوط به موجودی حساب بانکی یافت نشد" : Exit Function
+                ' PayToBankAccountOrCoffer_ is 1, or when a paid fee above zero has type 1.
+                ' Otherwise it may stay -1.
+                If AC_AccountTree_ID_BNAccount_ = -1 And (PayToBankAccountOrCoffer_ = 1 Or (PayToWage2_ > 0 And PayToWage2Type_ = 1)) Then Err_.ErrDesc = "سر فصل مربوط به موجودی حساب بانکی یافت نشد" : Exit Function
 
                 Dim AC_AccountTree_ID_CostPaid_Wage1_ As Long = .Get_AC_AccountTree_ID(33, 1)
                 ' Each fee ledger is required only when its fee is above zero, so a zero fee never
