@@ -371,9 +371,9 @@ Label_1:
                     BN_Loan_.Get_BN_Fix_LoanType_Caption(BN_Loan_ID_)
                     LoanNo_ = Validating.GetNumericValue(dt_BN_Loan.Rows(0).Item("LoanNo"), -1)
                     BN_Account_ID_ = .Get_BN_Account_ID(BN_Loan_ID_)
-                    BankAccountNo_ = BN_Account_.Get_AccountNo(BN_Account_ID_)
+                    BankAccountNo_ = BN_Account_.Get_AccountNo(BN_Account_ID_Source_)
                     BN_Account_.Get_BN_Fix_AccountType1_ID(BN_Account_ID_)
-                    BN_Fix_AccountType1_Caption_ = BN_Account_.Get_BN_Fix_AccountType1_Caption(BN_Account_ID_)
+                    BN_Fix_AccountType1_Caption_ = BN_Account_.Get_BN_Fix_AccountType1_Caption(BN_Account_ID_Source_)
                 Else
                     '------------------------------------------------------------
                     ERP_Common.PublicVariables.Err_.ErrDesc = "وام در پایگاه داده یافت نشد"
