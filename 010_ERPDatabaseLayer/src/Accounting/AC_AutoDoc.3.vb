@@ -294,6 +294,9 @@ Namespace Accounting
                 Dim TR_GuarantyType_ID As Int64 = -1
                 Dim TR_GuarantyTypeObverse_ID As Int64 = -1
                 Dim TR_ChequeRecH_ID As Int64 = -1
+                Dim TR_Fix_ChequeRecFromType_ID As TR_Fix_ChequeRecFromType = 0
+                Dim AC_AccountTree_ID_Payer As Int64 = -1
+                Dim AC_AccountFloat_ID_Payer As Int64 = -1
 
                 '---------------------------------------------------
                 Dim TR_ChequeRecD As New Treasury.TR_ChequeRecD
@@ -318,6 +321,9 @@ Namespace Accounting
                 If dT_TR_ChequeRecH.Rows.Count > 0 Then
                     GN_Person_ID = CLng(GetNumericValue(dT_TR_ChequeRecH.Rows(0)("GN_Person_ID"), -1))
                     TR_Coffer_ID_FromTR_ChequeRecH = CLng(GetNumericValue(dT_TR_ChequeRecH.Rows(0)("TR_Coffer_ID"), -1))
+                    TR_Fix_ChequeRecFromType_ID = CInt(GetNumericValue(dT_TR_ChequeRecH.Rows(0)("TR_Fix_ChequeRecFromType_ID"), -1))
+                    AC_AccountTree_ID_Payer = CLng(GetNumericValue(dT_TR_ChequeRecH.Rows(0)("AC_AccountTree_ID_Payer"), -1))
+                    AC_AccountFloat_ID_Payer = CLng(GetNumericValue(dT_TR_ChequeRecH.Rows(0)("AC_AccountFloat_ID_Payer"), -1))
                     Amount = CDec(GetNumericValue(dT_TR_ChequeRecH.Rows(0)("Tot"), -1))
                     BankName = GetStringValue(dT_TR_ChequeRecH.Rows(0)("BankName"), "")
                     ShobeName = GetStringValue(dT_TR_ChequeRecH.Rows(0)("ShobeName"), "")
@@ -363,8 +369,9 @@ Namespace Accounting
                 End If
                 '--------------------------------------بررسی وجود سرفصل اسناد دریافتنی اشخاص شرکتها
                 Dim AC_AccountTree_ID_Person As Int64 = AC_AccountTree_ForOtherParts.Get_AC_AccountTree_ID(AC_FixFreeParts.GN_PersonIDData, GN_Person_ID)
-                ' Needed only for TypeTwo, the only path that posts to the person's account.
-                If AC_AccountTree_ID_Person = -1 And TR_Fix_ChequeType_ID = CInt(TR_Fix_ChequeTypes.TypeTwo) Then
+                ' Needed only for a TypeTwo cheque not received from a float payer, the only
+                ' path that posts to the person's account.
+                If AC_AccountTree_ID_Person = -1 And TR_Fix_ChequeType_ID = CInt(TR_Fix_ChequeTypes.TypeTwo) And TR_Fix_ChequeRecFromType_ID <> Enums.TR_Fix_ChequeRecFromType.TypeFloat Then
                     Err_.ErrDesc = "سر فصل مربوط به حسابهای دریافتنی اشخاص یا شرکتها یافت نشد"
                     Exit Function
                 End If
@@ -377,6 +384,13 @@ Namespace Accounting
                 Dim dT_GN_Person As DataTable = GN_Person.Select_By_RowID(GN_Person_ID)
                 If dT_GN_Person.Rows.Count > 0 Then
                     AC_AccountFloat_ID_Person = CLng(GetNumericValue(dT_GN_Person.Rows(0)("AC_AccountFloat_ID"), -1))
+                End If
+                ' For a TypeFloat source the receipt posted to the payer's account, so the
+                ' collection lines use the payer account and float from the cheque header.
+                If TR_Fix_ChequeRecFromType_ID = Enums.TR_Fix_ChequeRecFromType.TypeFloat Then
+                    AC_AccountTree_ID_GuarantyTypeObverse = AC_AccountTree_ID_Payer
+                    AC_AccountTree_ID_Person = AC_AccountTree_ID_Payer
+                    AC_AccountFloat_ID_Person = AC_AccountFloat_ID_Payer
                 End If
                 '---------------------------------------------------------------------------------------
 
