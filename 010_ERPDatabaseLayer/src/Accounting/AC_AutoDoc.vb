@@ -251,7 +251,7 @@ Namespace Accounting
                 ' Each heading check in this block fails only when the branch that will post to
                 ' that heading applies. A heading missing for a side that is not used does not
                 ' stop the entry.
-                If AC_AccountTree_ID_De = -1 And TR_Fix_ChequeType_ID = 1 Then
+                If AC_AccountTree_ID_De = -1 And TR_Fix_ChequeType_ID = 1 And IsTodayCheque = False Then
                     Err_.ErrDesc = "سر فصل مربوط به اسناد پرداختنی حساب بانکی یافت نشد"
                     Exit Function
                 End If
