@@ -47,6 +47,7 @@ Namespace Accounting
                     ' on that date.
                     Case ERP_Common.Enums.AC_AutoDocCreateinMode.Automatic
                         Ac_DocH_ID = Get_Ac_DocH_ID_IN_AutomaticMode(FDate_, GN_Fix_Systems_ID_)
+                        If Ac_DocH_ID = -1 Then Exit Function
 
                     ' One header per source transaction.
                     Case ERP_Common.Enums.AC_AutoDocCreateinMode.Manual
@@ -322,7 +323,7 @@ Exit_Label:
 
         ''' <summary>
         ''' Finds the header for this system and date, creating it when absent. Returns -1 when the
-        ''' insert fails or an exception is raised; the exception is not recorded in Err_.
+        ''' insert fails or an exception is raised; the exception is recorded in Err_.
         ''' </summary>
         Private Function Get_Ac_DocH_ID_IN_AutomaticMode(ByVal FDate_ As String, ByVal GN_Fix_Systems_ID_ As ERP_Common.Enums.GN_Fix_Systems) As Long
             Dim Result As Long = -1
@@ -344,6 +345,12 @@ Exit_Label:
                     Result = ERP_DatabaseLayer.General.Functions.Get_RowID_By_UniqueIdentifier("AC_DocH", __UniqueIdentifier)
                 End If
             Catch ex As Exception
+                Result = -1
+                With Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AutoDoc.Get_Ac_DocH_ID_IN_AutomaticMode"
+                End With
             End Try
 Exit_Label:
             Return Result
