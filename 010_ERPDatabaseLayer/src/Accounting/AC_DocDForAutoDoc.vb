@@ -163,6 +163,7 @@ Public Class AC_DocDForAutoDoc
         Catch SqlExp As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(SqlExp))
         Finally
+            cmd.Dispose()
         End Try
         Return ReturnValue
     End Function
@@ -345,7 +346,7 @@ Public Class AC_DocDForAutoDoc
     Public Function Get_RowID(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, _
                                     ByVal AutoDocID_ As Long, _
                                     ByVal AutoDoc_Recognition_ As Long) As Long
-        Dim ReturnValue As Long = 1
+        Dim ReturnValue As Long = -1
         Dim cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
 
@@ -661,8 +662,8 @@ Public Class AC_DocDForAutoDoc
     Public Function Is_dt_Balanced() As Boolean
         Dim ReturnValue As Boolean = False
         Try
-            Dim SumBed As Long = Validating.GetNumericValue(dt.Compute("SUM(BedTot)", ""), 0)
-            Dim SumBes As Long = Validating.GetNumericValue(dt.Compute("SUM(BesTot)", ""), 0)
+            Dim SumBed As Decimal = Validating.GetNumericValue(dt.Compute("SUM(BedTot)", ""), 0)
+            Dim SumBes As Decimal = Validating.GetNumericValue(dt.Compute("SUM(BesTot)", ""), 0)
             If SumBed = SumBes Then
                 ReturnValue = True
             End If
