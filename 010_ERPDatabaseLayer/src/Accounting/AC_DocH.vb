@@ -828,10 +828,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -1511,7 +1513,7 @@ Namespace Accounting
 
         Public Function Get_RowID(ByVal DocNo_ As Long) As Long
 
-            Dim R As Long = 1
+            Dim R As Long = -1
 
             Dim CN As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim CMD As New SqlClient.SqlCommand
@@ -1680,7 +1682,7 @@ Namespace Accounting
         Public Function Get_RowID_By_GN_Fix_Systems_ID(ByVal GN_Fix_Systems_ID_ As ERP_Common.Enums.GN_Fix_Systems _
                                                        , ByVal FDate_ As String) As Long
 
-            Dim R As Long = 1
+            Dim R As Long = -1
 
             Dim CN As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim CMD As New SqlClient.SqlCommand
