@@ -115,7 +115,7 @@ Public Class AC_ExpenseCenter
             End If
 
         Catch e As SqlClient.SqlException
-
+            Msg.ErrSql(Msg.GetFarsiException(e))
         Finally
             Cmd.Dispose()
         End Try
@@ -171,6 +171,7 @@ Public Class AC_ExpenseCenter
                 Result = True
             End If
         Catch e As SqlClient.SqlException
+            Msg.ErrSql(Msg.GetFarsiException(e))
         Finally
             Cmd.Dispose()
         End Try
@@ -551,9 +552,9 @@ Public Class AC_ExpenseCenter
             Else
                 SqlTxt &= "AND (A.AC_ExpenseCenter_ID = @AC_ExpenseCenter_ID)" & vbCrLf
             End If
-            SqlTxt &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            SqlTxt &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            SqlTxt &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            SqlTxt &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            SqlTxt &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            SqlTxt &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             SqlTxt &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlTxt &= vbCrLf
 
@@ -601,9 +602,9 @@ Public Class AC_ExpenseCenter
             Else
                 SqlTxt &= "AND (A.AC_ExpenseCenter_ID = @AC_ExpenseCenter_ID)" & vbCrLf
             End If
-            SqlTxt &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlTxt &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlTxt &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlTxt &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlTxt &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlTxt &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlTxt &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlTxt &= vbCrLf
 
@@ -679,6 +680,7 @@ Public Class AC_ExpenseCenter
                 DA.Fill(DS)
             End With
         Catch e As SqlClient.SqlException
+            Throw
         Finally
             Cmd.Dispose()
             DA.Dispose()
@@ -748,6 +750,7 @@ Public Class AC_ExpenseCenter
 
             Result = True
         Catch e As SqlClient.SqlException
+            Msg.ErrSql(Msg.GetFarsiException(e))
         End Try
 
 
