@@ -63,6 +63,7 @@ Namespace Accounting
                 Res = True
             End If
         Catch Ex As SqlException
+            Msg.ErrSql(Msg.GetFarsiException(Ex))
         Finally
             Command.Dispose()
         End Try
@@ -81,6 +82,7 @@ Namespace Accounting
                 Res = True
             End If
         Catch Ex As SqlException
+            Msg.ErrSql(Msg.GetFarsiException(Ex))
         Finally
             Command.Dispose()
         End Try
@@ -100,6 +102,7 @@ Namespace Accounting
             Da.SelectCommand = Cm
             Da.Fill(Ds)
         Catch Ex As SqlException
+            Throw
         Finally
             Cm.Dispose()
             Da.Dispose()
