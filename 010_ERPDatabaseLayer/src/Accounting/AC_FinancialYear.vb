@@ -139,7 +139,7 @@ Namespace Accounting
                 Da.Dispose()
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
-            Return Ds.Tables(0)
+            Return If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
 
         Public Function Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive, ByVal GN_Company_ID_ As Int64, ByVal Where_ As String) As DataTable
@@ -200,7 +200,7 @@ Namespace Accounting
                 Da.Dispose()
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
-            Return Ds.Tables(0)
+            Return If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
 
         Public Function ____Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive, ByVal GN_Company_ID_ As Int64, ByVal Where_ As String) As DataTable
@@ -254,9 +254,9 @@ Namespace Accounting
                 Sql_ += "SELECT COUNT(*) " & ControlChars.NewLine
                 Sql_ += "FROM AC_FinancialYear A" & ControlChars.NewLine
                 Sql_ += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-                Sql_ += "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-                Sql_ += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-                Sql_ += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+                Sql_ += "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+                Sql_ += "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+                Sql_ += "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
                 Sql_ += "AND (A.RowID <> @RowID)" & ControlChars.NewLine
                 Sql_ += ControlChars.NewLine
 
@@ -335,7 +335,7 @@ Namespace Accounting
                 Da.Dispose()
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
-            Return Ds.Tables(0)
+            Return If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
         '---------------------------------------------------------------------------------------
         '---------------------------------------------------------------------------------------
