@@ -65,12 +65,14 @@ Namespace Accounting
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 da.Dispose()
@@ -117,12 +119,14 @@ x:          Select_By_RowID = ds.Tables(0)
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 da.Dispose()
@@ -188,12 +192,14 @@ x:          Select_All = ds.Tables(0)
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 da.Dispose()
@@ -235,12 +241,14 @@ x:          Select_By_RowID = ds.Tables(0)
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 da.Dispose()
@@ -297,6 +305,7 @@ x:          Select_All = ds.Tables(0)
                 da.Fill(ds)
             Catch SQLExc As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(SQLExc))
+                Return New DataTable
             Finally
                 Cm.Dispose()
                 da.Dispose()
@@ -377,6 +386,7 @@ x:          Select_All = ds.Tables(0)
                 da.Fill(ds)
             Catch SQLExc As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(SQLExc))
+                Return New DataTable
             Finally
                 Cm.Dispose()
                 da.Dispose()
