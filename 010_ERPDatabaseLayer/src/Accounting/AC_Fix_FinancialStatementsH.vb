@@ -100,6 +100,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If dt.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return dt.Tables(0)
         End Function
         Public Function Select_All(ByVal Where_ As String) As DataTable
@@ -151,6 +152,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If dt.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return dt.Tables(0)
         End Function
 #End Region
