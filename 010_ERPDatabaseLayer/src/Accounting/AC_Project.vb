@@ -121,6 +121,7 @@ Public Class AC_Project
 
             _Return = True
         Catch SQLException_ As SqlClient.SqlException
+            Msg.ErrSql(Msg.GetFarsiException(SQLException_))
         Finally
             Command.Dispose()
         End Try
@@ -192,6 +193,7 @@ Public Class AC_Project
 
             _Return = True
         Catch SQLException_ As SqlClient.SqlException
+            Msg.ErrSql(Msg.GetFarsiException(SQLException_))
         Finally
             Command.Dispose()
         End Try
@@ -310,6 +312,7 @@ Public Class AC_Project
             If ServerConnection_.State = ConnectionState.Open Then ServerConnection_.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -712,9 +715,9 @@ Public Class AC_Project
             Else
                 sql_select += "AND (A." + AC_Project_ID + " = @" + AC_Project_ID + ")" + vbCrLf
             End If
-            sql_select += "AND ((A." + RowCode + " LIKE N'' + @" + RowCode + " + '')" + vbCrLf
-            sql_select += "OR (A." + RowCode + " LIKE N'' + @RowCode_Farsi + '')" + vbCrLf
-            sql_select += "OR (A." + RowCode + " LIKE N'' + @RowCode_Arabic + ''))" + vbCrLf
+            sql_select += "AND ((A." + RowCode + " = @" + RowCode + ")" + vbCrLf
+            sql_select += "OR (A." + RowCode + " = @RowCode_Farsi)" + vbCrLf
+            sql_select += "OR (A." + RowCode + " = @RowCode_Arabic))" + vbCrLf
             sql_select += "AND (A." + RowID + " <> @" + RowID + ")" + vbCrLf
             sql_select += "" + vbCrLf
 
@@ -769,9 +772,9 @@ Public Class AC_Project
             Else
                 sql_select += "AND (A." + AC_Project_ID + " = @" + AC_Project_ID + ")" + vbCrLf
             End If
-            sql_select += "AND ((A." + RowName + " LIKE N'' + @" + RowName + " + '')" + vbCrLf
-            sql_select += "OR (A." + RowName + " LIKE N'' + @RowName_Farsi + '')" + vbCrLf
-            sql_select += "OR (A." + RowName + " LIKE N'' + @RowName_Arabic + ''))" + vbCrLf
+            sql_select += "AND ((A." + RowName + " = @" + RowName + ")" + vbCrLf
+            sql_select += "OR (A." + RowName + " = @RowName_Farsi)" + vbCrLf
+            sql_select += "OR (A." + RowName + " = @RowName_Arabic))" + vbCrLf
             sql_select += "AND (A." + RowID + " <> @" + RowID + ")" + vbCrLf
             sql_select += "" + vbCrLf
 
@@ -853,6 +856,7 @@ Public Class AC_Project
             DA.Fill(DS)
 
         Catch SQLException_ As SqlClient.SqlException
+            Throw
         Finally
             Command.Dispose()
             DA.Dispose()
