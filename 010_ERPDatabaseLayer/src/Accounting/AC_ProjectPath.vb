@@ -110,7 +110,7 @@ Public Class AC_ProjectPath
             da.SelectCommand = da_com
             da.Fill(ds)
         Catch ex As SqlException
-
+            Throw
         Finally
             da_com.Dispose()
             da.Dispose()
@@ -118,7 +118,7 @@ Public Class AC_ProjectPath
                 con.Close()
             End If
         End Try
-        ' If the query failed, ds holds no table and this index throws.
+        ' A failed query has already been rethrown above, so ds holds the result table here.
         Return ds.Tables(0)
     End Function
 
