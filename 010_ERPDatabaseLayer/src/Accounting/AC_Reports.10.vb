@@ -72,6 +72,7 @@ Partial Public Class AC_Reports
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
@@ -141,6 +142,7 @@ Partial Public Class AC_Reports
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
@@ -221,6 +223,7 @@ Partial Public Class AC_Reports
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
@@ -291,6 +294,7 @@ Partial Public Class AC_Reports
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
@@ -373,6 +377,7 @@ Partial Public Class AC_Reports
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
