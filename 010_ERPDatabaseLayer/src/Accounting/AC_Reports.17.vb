@@ -78,6 +78,7 @@ Partial Public Class AC_Reports
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
