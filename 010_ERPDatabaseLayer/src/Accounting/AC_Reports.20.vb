@@ -233,6 +233,7 @@ Namespace Accounting
       End If
       Q += "" & vbNewLine
 
+      out.SELECT_ = Q
       out.SELECT_ &= vbNewLine
       out.SELECT_ &= vbNewLine
 
