@@ -343,6 +343,7 @@ Namespace Accounting
 
             End Try
 
+            If Ds_1.Tables.Count = 0 Then Return New DataTable
             Return Ds_1.Tables(0)
         End Function
 
@@ -489,6 +490,7 @@ Namespace Accounting
 
             End Try
 
+            If Ds_1.Tables.Count = 0 Then Return New DataTable
             Return Ds_1.Tables(0)
         End Function
 #End Region
