@@ -151,6 +151,7 @@ Namespace Accounting
                 Da.Fill(Ds)
             Catch SqlExp As SqlException
                 ErrSql(GetFarsiException(SqlExp))
+                Return New DataTable
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -293,6 +294,7 @@ Namespace Accounting
                 Da.Fill(Ds)
             Catch SqlExp As SqlException
                 ErrSql(GetFarsiException(SqlExp))
+                Return New DataTable
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -447,6 +449,7 @@ Namespace Accounting
                 Da.Fill(Ds)
             Catch SqlExp As SqlException
                 ErrSql(GetFarsiException(SqlExp))
+                Return New DataTable
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
