@@ -158,6 +158,7 @@ Partial Public Class AC_Reports
             DA.Fill(DS)
         Catch SqlExc As SqlException
             ErrSql(GetFarsiException(SqlExc))
+            Return New DataTable
         Finally
             lcCmLocal.Dispose()
             DA.Dispose()
@@ -301,6 +302,7 @@ Partial Public Class AC_Reports
             DA.Fill(DS)
         Catch SqlExc As SqlException
             ErrSql(GetFarsiException(SqlExc))
+            Return New DataTable
         Finally
             lcCmLocal.Dispose()
             DA.Dispose()
@@ -455,6 +457,7 @@ Partial Public Class AC_Reports
             DA.Fill(DS)
         Catch SqlExc As SqlException
             ErrSql(GetFarsiException(SqlExc))
+            Return New DataTable
         Finally
             lcCmLocal.Dispose()
             DA.Dispose()
