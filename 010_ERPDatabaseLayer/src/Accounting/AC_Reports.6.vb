@@ -149,6 +149,7 @@ Namespace Accounting
 
             Catch ex As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(ex))
+                Return New DataTable
             Finally
                 SelectCommand_.Dispose()
                 DAdapter.Dispose()
@@ -289,6 +290,7 @@ Namespace Accounting
 
             Catch ex As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(ex))
+                Return New DataTable
             Finally
                 SelectCommand_.Dispose()
                 DAdapter.Dispose()
@@ -437,6 +439,7 @@ Namespace Accounting
 
             Catch ex As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(ex))
+                Return New DataTable
             Finally
                 SelectCommand_.Dispose()
                 DAdapter.Dispose()
