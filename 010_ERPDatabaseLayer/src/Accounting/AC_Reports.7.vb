@@ -167,6 +167,7 @@ Partial Public Class AC_Reports
 
         Catch SqlExc As SqlClient.SqlException
             WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExc))
+            Return New DataTable
         Finally
             Cmd.Dispose()
             DA.Dispose()
@@ -335,6 +336,7 @@ Partial Public Class AC_Reports
 
         Catch SqlExc As SqlClient.SqlException
             WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExc))
+            Return New DataTable
         Finally
             Cmd.Dispose()
             DA.Dispose()
@@ -361,7 +363,7 @@ Partial Public Class AC_Reports
             SubPart &= "INTO #AC_AccountFloat" & vbCrLf
             SubPart &= "FROM AC_AccountFloat A" & vbCrLf
             SubPart &= "WHERE (A.GN_Company_ID = @GN_Company_ID) " & vbCrLf
-            SubPart &= "AND (A.RowCode LIKE N'' + @AC_AccountFloat_ID_C + '' )" & vbCrLf
+            SubPart &= "AND (A.RowCode = @AC_AccountFloat_ID_C)" & vbCrLf
             SubPart &= ";" & vbCrLf
 
 
@@ -510,6 +512,7 @@ Partial Public Class AC_Reports
 
         Catch SqlExc As SqlClient.SqlException
             WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExc))
+            Return New DataTable
         Finally
             Cmd.Dispose()
             DA.Dispose()
