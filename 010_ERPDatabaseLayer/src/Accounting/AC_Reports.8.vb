@@ -25,7 +25,7 @@ Partial Public Class AC_Reports
             _Str__Temp_Table &= "INTO #AC_AccountFloat" & vbCrLf
             _Str__Temp_Table &= "FROM AC_AccountFloat A" & vbCrLf
             _Str__Temp_Table &= "WHERE (A.GN_Company_ID = @GN_Company_ID) " & vbCrLf
-            _Str__Temp_Table &= "AND (A.RowCode LIKE N'' + @AC_AccountFloat_ID_C + '' )" & vbCrLf
+            _Str__Temp_Table &= "AND (A.RowCode = @AC_AccountFloat_ID_C)" & vbCrLf
             _Str__Temp_Table &= ";" & vbCrLf
 
             _Str__Temp_Table &= "SELECT A.* " & vbCrLf
@@ -148,6 +148,7 @@ Partial Public Class AC_Reports
                 MySqlConnection.Close()
             End If
         End Try
+        If MyDataSet.Tables.Count = 0 Then Return New DataTable()
         Return MyDataSet.Tables(0)
     End Function
 
@@ -164,7 +165,7 @@ Partial Public Class AC_Reports
             _Str__Temp_Table &= "INTO #AC_AccountFloat" & vbCrLf
             _Str__Temp_Table &= "FROM AC_AccountFloat A" & vbCrLf
             _Str__Temp_Table &= "WHERE (A.GN_Company_ID = @GN_Company_ID) " & vbCrLf
-            _Str__Temp_Table &= "AND (A.RowCode LIKE N'' + @AC_AccountFloat_ID_C + '' )" & vbCrLf
+            _Str__Temp_Table &= "AND (A.RowCode = @AC_AccountFloat_ID_C)" & vbCrLf
             _Str__Temp_Table &= ";" & vbCrLf
 
             _Str__Temp_Table &= "SELECT A.* " & vbCrLf
@@ -287,6 +288,7 @@ Partial Public Class AC_Reports
                 MySqlConnection.Close()
             End If
         End Try
+        If MyDataSet.Tables.Count = 0 Then Return New DataTable()
         Return MyDataSet.Tables(0)
     End Function
 
@@ -406,6 +408,7 @@ Partial Public Class AC_Reports
                 MySqlConnection.Close()
             End If
         End Try
+        If MyDataSet.Tables.Count = 0 Then Return New DataTable()
         Return MyDataSet.Tables(0)
     End Function
 
