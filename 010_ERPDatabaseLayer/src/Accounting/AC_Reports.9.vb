@@ -216,6 +216,7 @@ Namespace Accounting
 
             Catch ee As SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ee))
+                Return New DataTable
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -430,6 +431,7 @@ Namespace Accounting
 
             Catch ee As SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ee))
+                Return New DataTable
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -516,6 +518,7 @@ Namespace Accounting
 
             Catch ee As SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ee))
+                Return New DataTable
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
