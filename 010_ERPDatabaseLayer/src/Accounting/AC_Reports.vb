@@ -32,10 +32,10 @@ Partial Public Class AC_Reports
             FromWhere = FromWhere & ",ISNULL(V4.SumBed,0) AS SumBed" & vbCrLf
             FromWhere = FromWhere & ",ISNULL(V4.SumBes,0) AS SumBes" & vbCrLf
             FromWhere = FromWhere & ",CASE WHEN V4.SumBedMinusSumBes < 0 THEN 0" & vbCrLf
-            FromWhere = FromWhere & "ELSE V4.SumBedMinusSumBes" & vbCrLf
+            FromWhere = FromWhere & "ELSE ISNULL(V4.SumBedMinusSumBes,0)" & vbCrLf
             FromWhere = FromWhere & "END AS SumBedMinusSumBes" & vbCrLf
             FromWhere = FromWhere & ",CASE WHEN V4.SumBesMinusSumBed < 0 THEN 0" & vbCrLf
-            FromWhere = FromWhere & "ELSE V4.SumBesMinusSumBed" & vbCrLf
+            FromWhere = FromWhere & "ELSE ISNULL(V4.SumBesMinusSumBed,0)" & vbCrLf
             FromWhere = FromWhere & "END AS SumBesMinusSumBed" & vbCrLf
             FromWhere = FromWhere & ",V3.MonBed" & vbCrLf
             FromWhere = FromWhere & ",V3.MonBes" & vbCrLf
@@ -179,6 +179,7 @@ Partial Public Class AC_Reports
             If SqlConnection1.State = ConnectionState.Open Then SqlConnection1.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
     Public Function Taraz_2(ByVal FDate_1_ As String, ByVal FDate_2_ As String, ByVal DocNo_1_ As Long, ByVal DocNo_2_ As Long, _
@@ -337,6 +338,7 @@ Partial Public Class AC_Reports
             If SqlConnection1.State = ConnectionState.Open Then SqlConnection1.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
