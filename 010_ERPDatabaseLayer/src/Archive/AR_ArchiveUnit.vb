@@ -258,6 +258,7 @@ Namespace Archive
                 cn.Dispose()
 
             End Try
+            If DT.Tables.Count = 0 Then Return New DataTable
             Return DT.Tables(0)
 
         End Function
@@ -331,6 +332,7 @@ Namespace Archive
 
             End Try
 
+            If DT.Tables.Count = 0 Then Return New DataTable
             Return DT.Tables(0)
 
         End Function
@@ -352,9 +354,9 @@ Namespace Archive
                 Sql_Command = Sql_Command & "SELECT COUNT(*) " & vbCrLf
                 Sql_Command = Sql_Command & "FROM AR_ArchiveUnit A" & vbCrLf
                 Sql_Command = Sql_Command & "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                Sql_Command = Sql_Command & "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                Sql_Command = Sql_Command & "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                Sql_Command = Sql_Command & "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                Sql_Command = Sql_Command & "AND ((A.RowName = @RowName)" & vbCrLf
+                Sql_Command = Sql_Command & "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                Sql_Command = Sql_Command & "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 Sql_Command = Sql_Command & "AND (A.RowID <> @RowID)" & vbCrLf
                 Sql_Command = Sql_Command & vbCrLf
 
