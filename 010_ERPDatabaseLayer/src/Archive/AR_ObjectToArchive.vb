@@ -309,6 +309,7 @@ Public Class AR_ObjectToArchive
             End If
 
         End Try
+        If myDataSet.Tables.Count = 0 Then Return New DataTable
         Return myDataSet.Tables(0)
     End Function
 
@@ -404,6 +405,7 @@ Public Class AR_ObjectToArchive
                 myConnection.Close()
             End If
         End Try
+        If myDataSet.Tables.Count = 0 Then Return New DataTable
         Return myDataSet.Tables(0)
     End Function
 #End Region
@@ -421,9 +423,9 @@ Public Class AR_ObjectToArchive
             SqlStr &= "FROM " & TableName_ & " A" & vbCrLf
             SqlStr &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbCrLf
             SqlStr &= "AND (A." & AR_ObjectToArchiveType_ID & " = @" & AR_ObjectToArchiveType_ID & ")" & vbCrLf
-            SqlStr &= "AND ((A." & RowCode & " LIKE N'' + @" & RowCode & " + '')" & vbCrLf
-            SqlStr &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Farsi + '')" & vbCrLf
-            SqlStr &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Arabic + ''))" & vbCrLf
+            SqlStr &= "AND ((A." & RowCode & " = @" & RowCode & ")" & vbCrLf
+            SqlStr &= "OR (A." & RowCode & " = @" & RowCode & "_Farsi)" & vbCrLf
+            SqlStr &= "OR (A." & RowCode & " = @" & RowCode & "_Arabic))" & vbCrLf
             SqlStr &= "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
             SqlStr &= "" & vbCrLf
 
