@@ -187,6 +187,7 @@ Public Class AR_ObjectToArchiveD
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DS.Tables(0)
     End Function
     Public Function Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive, ByVal AR_ObjectToArchive_ID_ As Int64, ByVal Where_ As String) As DataTable
@@ -250,6 +251,7 @@ Public Class AR_ObjectToArchiveD
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DS.Tables(0)
     End Function
     Public Function Select_For_ArchiveOperation(ByVal IsActive_ As ERP_Common.Enums.IsActive, ByVal AR_ObjectToArchiveType_ID_ As Int64, ByVal AR_ObjectToArchive_ID_ As Int64, ByVal Where_ As String) As DataTable
@@ -318,6 +320,7 @@ Public Class AR_ObjectToArchiveD
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DS.Tables(0)
     End Function
     Public Function IsUnique_AR_ObjectToArchiveTypeColumns_ID(ByVal AR_ObjectToArchiveTypeColumns_ID_ As Int64, ByVal AR_ObjectToArchive_ID_ As Int64, ByVal RowID_ As Int64) As Boolean
