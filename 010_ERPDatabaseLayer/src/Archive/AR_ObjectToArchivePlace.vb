@@ -349,6 +349,7 @@ Namespace Archive
                 Da.Dispose()
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
 
@@ -429,6 +430,7 @@ Namespace Archive
                 Da.Dispose()
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
 
