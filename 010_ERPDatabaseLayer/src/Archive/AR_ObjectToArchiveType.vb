@@ -283,6 +283,7 @@ Namespace Archive
                 If cn.State = ConnectionState.Open Then cn.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
 
         End Function
@@ -361,6 +362,7 @@ Namespace Archive
                 If cn.State = ConnectionState.Open Then cn.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
 
         End Function
@@ -382,9 +384,9 @@ Namespace Archive
                     & "FROM AR_ObjectToArchiveType A" & vbNewLine _
                     & "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine _
                     & "AND (A.AR_ArchiveUnit_ID = @AR_ArchiveUnit_ID)" & vbNewLine _
-                    & "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine _
-                          & "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine _
-                          & "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine _
+                    & "AND ((A.RowName = @RowName)" & vbNewLine _
+                          & "OR (A.RowName = @RowName_Farsi)" & vbNewLine _
+                          & "OR (A.RowName = @RowName_Arabic))" & vbNewLine _
                     & "AND (A.RowID <> @RowID)" & vbNewLine _
                     & vbNewLine
 
