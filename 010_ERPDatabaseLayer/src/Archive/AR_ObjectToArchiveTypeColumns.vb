@@ -280,6 +280,7 @@ Public Class AR_ObjectToArchiveTypeColumns
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
 
+        If Ds_.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return Ds_.Tables(0)
 
     End Function
@@ -355,6 +356,7 @@ Public Class AR_ObjectToArchiveTypeColumns
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
 
+        If Ds_.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return Ds_.Tables(0)
 
     End Function
@@ -379,9 +381,9 @@ Public Class AR_ObjectToArchiveTypeColumns
             Query_ &= "FROM AR_ObjectToArchiveTypeColumns A" & vbCrLf
             Query_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             Query_ &= "AND (A.AR_ObjectToArchiveType_ID = @AR_ObjectToArchiveType_ID)" & vbCrLf
-            Query_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Query_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Query_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Query_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Query_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Query_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Query_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             Query_ &= "" & vbCrLf
 
