@@ -163,7 +163,7 @@ Namespace Archive
                 ' Closes only when the connection reached the Open state.
                 If Cn.State = Data.ConnectionState.Open Then Cn.Close()
             End Try
-            Select_By_RowID = Ds.Tables(0)
+            If Ds.Tables.Count > 0 Then Select_By_RowID = Ds.Tables(0) Else Select_By_RowID = New DataTable
         End Function
 
 #End Region
