@@ -64,12 +64,14 @@ Namespace Archive
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "AR_ObjectToArchive"
                 End With
+                Return Dt_
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "AR_ObjectToArchive"
                 End With
+                Return Dt_
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
@@ -139,12 +141,14 @@ Namespace Archive
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "AR_ObjectToArchiveD"
                 End With
+                Return Dt_
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "AR_ObjectToArchiveD"
                 End With
+                Return Dt_
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
@@ -211,12 +215,14 @@ Namespace Archive
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "AR_ObjectToArchivePlace"
                 End With
+                Return Dt_
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "AR_ObjectToArchivePlace"
                 End With
+                Return Dt_
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
