@@ -719,6 +719,9 @@ Public Class BN_Account
             End If
         End Try
 
+        If ds_.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds_.Tables(0)
     End Function
 
@@ -800,6 +803,9 @@ Public Class BN_Account
             End If
         End Try
 
+        If ds_.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds_.Tables(0)
     End Function
 
@@ -877,6 +883,9 @@ Public Class BN_Account
             End If
         End Try
 
+        If ds_.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds_.Tables(0)
     End Function
 
@@ -2468,6 +2477,9 @@ Public Class BN_Account
             End If
         End Try
 
+        If ds_.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds_.Tables(0)
     End Function
 
