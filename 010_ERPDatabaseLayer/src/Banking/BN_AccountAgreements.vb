@@ -260,6 +260,7 @@ Public Class BN_AccountAgreements
                 Cn_.Close()
             End If
         End Try
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
@@ -331,6 +332,7 @@ Public Class BN_AccountAgreements
                 Cn_.Close()
             End If
         End Try
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
