@@ -202,6 +202,9 @@ Public Class BN_AccountBalanceCoefficient
             End If
         End Try
 
+        If sqlDataSet_.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return sqlDataSet_.Tables(0)
     End Function
 
@@ -273,6 +276,9 @@ Public Class BN_AccountBalanceCoefficient
             End If
         End Try
 
+        If sqlDataSet_.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return sqlDataSet_.Tables(0)
     End Function
 
