@@ -462,6 +462,7 @@ Public Class BN_AccountBook
             If cnLocal.State = ConnectionState.Open Then cnLocal.Close()
         End Try
 
+        If myDS.Tables.Count = 0 Then Return New DataTable
         Return myDS.Tables(0)
 
     End Function
@@ -547,6 +548,7 @@ Public Class BN_AccountBook
             If cnLocal.State = ConnectionState.Open Then cnLocal.Close()
         End Try
 
+        If myDS.Tables.Count = 0 Then Return New DataTable
         Return myDS.Tables(0)
 
     End Function
