@@ -612,6 +612,7 @@ Public Class BN_AccountBookPage
                 Cn_.Close()
             End If
         End Try
+        If DT_.Tables.Count = 0 Then Return New DataTable
         Return DT_.Tables(0)
     End Function
 
@@ -692,6 +693,7 @@ Public Class BN_AccountBookPage
                 Cn_.Close()
             End If
         End Try
+        If DT_.Tables.Count = 0 Then Return New DataTable
         Return DT_.Tables(0)
     End Function
 
