@@ -253,6 +253,7 @@ Public Class BN_AccountOwner
          Da.Dispose()
          If Cn.State = ConnectionState.Open Then Cn.Close()
       End Try
+      If Ds.Tables.Count = 0 Then Return New DataTable
       Return Ds.Tables(0)
    End Function
 
@@ -347,6 +348,7 @@ Public Class BN_AccountOwner
          Da.Dispose()
          If Cn.State = ConnectionState.Open Then Cn.Close()
       End Try
+      If Ds.Tables.Count = 0 Then Return New DataTable
       Return Ds.Tables(0)
    End Function
 
@@ -492,6 +494,7 @@ Public Class BN_AccountOwner
          Da.Dispose()
          If Cn.State = ConnectionState.Open Then Cn.Close()
       End Try
+      If Ds.Tables.Count = 0 Then Return New DataTable
       Return Ds.Tables(0)
    End Function
 
@@ -583,6 +586,7 @@ Public Class BN_AccountOwner
          Da.Dispose()
          If Cn.State = ConnectionState.Open Then Cn.Close()
       End Try
+      If Ds.Tables.Count = 0 Then Return New DataTable
       Return Ds.Tables(0)
    End Function
 
