@@ -346,6 +346,7 @@ Public Class BN_AccountSignatureHolder
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -459,6 +460,7 @@ Public Class BN_AccountSignatureHolder
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -585,6 +587,7 @@ Public Class BN_AccountSignatureHolder
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
