@@ -328,6 +328,9 @@ Partial Public Class BN_AccountTransaction
         End Try
 
         ' For an unknown RowID the table comes back with its columns but zero rows.
+        If DataSet_.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return DataSet_.Tables(0)
     End Function
 #End Region
