@@ -150,10 +150,12 @@ Partial Public Class BN_AccountTransaction
             Err_.ErrDesc = exSql.Message
             Err_.ErrNumber = Err.Number & "/" & exSql.ErrorCode
             Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
+            Throw
         Finally
             Cm.Dispose()
             Da.Dispose()
@@ -218,10 +220,12 @@ Partial Public Class BN_AccountTransaction
             Err_.ErrDesc = exSql.Message
             Err_.ErrNumber = Err.Number & "/" & exSql.ErrorCode
             Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_RowIDs"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_RowIDs"
+            Throw
         Finally
             Cm.Dispose()
             Da.Dispose()
