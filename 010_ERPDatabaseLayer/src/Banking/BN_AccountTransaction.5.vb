@@ -79,6 +79,7 @@ Namespace Banking
                 End If
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
 
@@ -138,6 +139,7 @@ Namespace Banking
                 End If
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
         Public Function Select_One_Account_Last_10_Transactions(ByVal IsActive_ As Enums.IsActive _
@@ -212,6 +214,7 @@ Namespace Banking
                 End If
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
         Public Function Get_PayToFDate(ByVal RowID_ As Int64) As String
