@@ -151,6 +151,7 @@ Namespace Banking
                 End If
             End Try
 
+            If Dt_.Tables.Count = 0 Then Dt_.Tables.Add()
             Return Dt_.Tables(0)
 
         End Function
@@ -266,6 +267,7 @@ Namespace Banking
                 End If
             End Try
 
+            If Dt_.Tables.Count = 0 Then Dt_.Tables.Add()
             Return Dt_.Tables(0)
 
         End Function
@@ -346,7 +348,12 @@ Namespace Banking
                     System.IO.File.WriteAllText("LogFile.txt", Log_, System.Text.Encoding.UTF8)
                 End If
             Catch ex As Exception
-
+                Get_AllocatedLoan = 0
+                With Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Get_AllocatedLoan"
+                End With
             End Try
 
         End Function
