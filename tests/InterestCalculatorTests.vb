@@ -85,6 +85,14 @@ Public Class InterestCalculatorTests
             Application.DoEvents()
             Assert.False(CBool(CType(Frm_.GridEX1.DataSource, DataTable).Rows(0)("MustPaid")))
             Assert.Contains("امروز برای آنها سود واریز می شود : 0", Frm_.lblMsg.Text)
+
+            ' A deposit of 500,000 entered last but dated 1404/01/10: the balance is 1,500,000 from the 10th and
+            ' 2,500,000 from the 16th, and each day without a transaction takes the balance of the latest date before it.
+            Insert("INSERT INTO BN_AccountTransaction (GN_Company_ID, BN_Account_ID, BN_Fix_AccountTransactionType_ID, FDate, InPrice, OutPrice, RemainedPrice) VALUES (1, " & Account_ & ", 10, N'1404/01/10', 500000, 0, 1500000)")
+            TestDatabase.Scalar(Cn, "UPDATE BN_AccountTransaction SET RemainedPrice = 2500000 WHERE BN_Account_ID = " & Account_ & " AND FDate = N'1404/01/16'")
+            Frm_.ucFDateToday.Value = "1404/02/01"
+            Frm_.Fill_Grid()
+            Assert.Equal(Math.Round(18D * (9D * 1000000D + 6D * 1500000D + 16D * 2500000D) / 36500D, 4), Math.Round(CDec(CType(Frm_.GridEX1.DataSource, DataTable).Rows(0)("InterestPrice")), 4))
         Finally
             Frm_.Close()
         End Try

@@ -147,6 +147,7 @@ Partial Public Class BN_AccountTransaction
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
@@ -210,7 +211,7 @@ Partial Public Class BN_AccountTransaction
             SelectCommand &= "FROM BN_AccountTransaction A" & vbCrLf
             SelectCommand &= "WHERE (A.BN_Account_ID = @BN_Account_ID)" & vbCrLf
             SelectCommand &= "AND (A.FDate < @FDate)" & vbCrLf
-            SelectCommand &= "ORDER BY A.RowID DESC" & vbCrLf
+            SelectCommand &= "ORDER BY A.FDate DESC, A.RowID DESC" & vbCrLf
             SelectCommand &= "" & vbCrLf
             SelectCommand &= "SELECT @RemainedPrice" & vbCrLf
             SelectCommand &= "" & vbCrLf
