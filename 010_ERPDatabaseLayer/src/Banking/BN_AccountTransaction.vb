@@ -271,6 +271,7 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlexp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
                 End With
+                Throw
 
             Catch Exp As Exception
                 With Err_
@@ -278,6 +279,7 @@ Namespace Banking
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -333,6 +335,7 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlexp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
                 End With
+                Throw
 
             Catch Exp As Exception
                 With Err_
@@ -340,6 +343,7 @@ Namespace Banking
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -434,6 +438,7 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlexp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
                 End With
+                Throw
 
             Catch Exp As Exception
                 With Err_
@@ -441,6 +446,7 @@ Namespace Banking
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
