@@ -202,6 +202,7 @@ Public Class BN_AccountTransactionSitvasion
                 Cn.Close()
             End If
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DS.Tables(0)
     End Function
     Public Function Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive _
@@ -269,6 +270,7 @@ Public Class BN_AccountTransactionSitvasion
                 Cn.Close()
             End If
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DS.Tables(0)
     End Function
 
