@@ -182,6 +182,7 @@ Namespace Banking
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If ApplyTo_.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return ApplyTo_.Tables(0)
 
         End Function
@@ -260,6 +261,7 @@ Namespace Banking
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If ApplyTo_.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return ApplyTo_.Tables(0)
 
         End Function
