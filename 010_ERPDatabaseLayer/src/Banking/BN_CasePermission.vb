@@ -316,6 +316,7 @@ Public Class BN_CasePermission
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return ds.Tables(0)
     End Function
     '############################
@@ -390,7 +391,7 @@ Public Class BN_CasePermission
             If SC_UserInfo_ID_Requester_ <> -1 Then
                 SQL_Where_ += "AND (" & "A." & SC_UserInfo_ID_Requester & " = @" & SC_UserInfo_ID_Requester & ")" & vbCrLf
             End If
-            If BN_Fix_CasePermissionStatus_IDs_.Trim.Length > 0 Then
+            If BN_Fix_CasePermissionStatus_IDs_ IsNot Nothing AndAlso BN_Fix_CasePermissionStatus_IDs_.Trim.Length > 0 Then
                 SQL_Where_ += "AND (" & "A." & BN_Fix_CasePermissionStatus_ID & " IN(" & BN_Fix_CasePermissionStatus_IDs_ & "))" & vbCrLf
             End If
             SQL_Where_ += IsActive_Where_ & vbCrLf
@@ -436,6 +437,7 @@ Public Class BN_CasePermission
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return ds.Tables(0)
     End Function
     '############################
