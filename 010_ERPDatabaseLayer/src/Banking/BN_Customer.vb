@@ -158,6 +158,7 @@ Public Class BN_Customer
                                    ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_By_RowID"
         Dim Records_v As New DataSet
+        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -194,6 +195,7 @@ Public Class BN_Customer
                               ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_All"
         Dim Records_v As New DataSet
+        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -343,6 +345,7 @@ Public Class BN_Customer
                                               ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_For_DateOfBirth_SMS"
         Dim Records_v As New DataSet
+        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -427,6 +430,7 @@ Public Class BN_Customer
                                          ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_With_RowNumber"
         Dim Records_v As New DataSet
+        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -447,6 +451,7 @@ Public Class BN_Customer
             Fields_v += ", A.RowID " + vbNewLine
             Fields_v += "FROM BN_Customer A " + vbNewLine
             Fields_v += "WHERE (1=1)" + vbNewLine
+            Fields_v += "AND (A.GN_Company_ID = @GN_Company_ID)" + vbNewLine
             Fields_v += Filter_IsActive_v + vbNewLine
 
             'Create Where
@@ -463,6 +468,7 @@ Public Class BN_Customer
                 .Connection = cnSQL
                 .CommandType = CommandType.Text
                 .CommandText = SqlStr_v
+                .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
             End With
             'Retrive Data & Fill DataSet
             Adapter_v.SelectCommand = cmd
