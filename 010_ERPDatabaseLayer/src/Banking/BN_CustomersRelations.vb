@@ -197,6 +197,7 @@ Public Class BN_CustomersRelations
 			If Cn.State = ConnectionState.Open Then Cn.Close()
 		End Try
 
+		If DT.Tables.Count = 0 Then Return New DataTable(TableName_)
 		Return DT.Tables(0)
 	End Function
 
@@ -269,6 +270,7 @@ Public Class BN_CustomersRelations
 
 		End Try
 
+		If DT.Tables.Count = 0 Then Return New DataTable(TableName_)
 		Return DT.Tables(0)
 	End Function
 
