@@ -236,7 +236,7 @@ Namespace Banking
                     cn.Close()
                 End If
             End Try
-            Return Ds.Tables(0)
+            Return If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
         '------------------------------------------------------------------------------------------Sp_Select_BN_DepositAccountType_All()
         Public Function Select_All(Optional ByVal IsActive_ As Enums.IsActive = Enums.IsActive.All _
@@ -298,7 +298,7 @@ Namespace Banking
                     cn.Close()
                 End If
             End Try
-            Return Ds.Tables(0)
+            Return If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
         '-------------------------------------------------------------------------------------Sp_BN_DepositAccountType_Get_DefaultInterest()
         Public Function Get_DefaultInterest(ByVal RowID_ As Long) As Decimal
@@ -382,9 +382,9 @@ Namespace Banking
                 str &= "SELECT COUNT(*) " & vbCrLf
                 str &= "FROM " & TableName_ & " A" & vbCrLf
                 str &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbCrLf
-                str &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbCrLf
-                str &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & vbCrLf
-                str &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + '')" & ")" & vbCrLf
+                str &= "AND ((A." & RowName & " = @" & RowName & ")" & vbCrLf
+                str &= "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & vbCrLf
+                str &= "OR (A." & RowName & " = @" & RowName & "_Arabic" & ")" & ")" & vbCrLf
                 str &= "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
                 str &= vbCrLf
                 cn.Open()
