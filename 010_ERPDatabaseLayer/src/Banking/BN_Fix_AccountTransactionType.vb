@@ -143,6 +143,7 @@ Namespace Banking
 
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return ds.Tables(0)
         End Function
 #End Region
