@@ -77,6 +77,7 @@ Public Class BN_Fix_AccountTransactionType3
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -122,6 +123,7 @@ Public Class BN_Fix_AccountTransactionType3
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
