@@ -90,6 +90,7 @@ Public Class BN_Fix_AccountType1
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
     '----------------------------------------------------------------------------------------------------
@@ -137,6 +138,7 @@ Public Class BN_Fix_AccountType1
             Da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
     '----------------------------------------------------------------------------------------------------
