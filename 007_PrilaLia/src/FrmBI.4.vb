@@ -66,6 +66,7 @@ Partial Public Class FrmBI
                     Exit Select
                 End If
 
+                If Current_BasicFilter_DataTabale_ <> Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_فیلتر Then UcBI_BasicFiltering1.Visible = False
                 Current_BasicFilter_DataTabale_ = Current_BasicFilter_DataTabale.دیتاتیبل_فیلدهای_فیلتر
                 ' Only one filter panel is shown over the grid at a time.
                 UcBI_AdvancedFiltering1.Visible = False
@@ -130,6 +131,7 @@ Partial Public Class FrmBI
                     UcBI_AdvancedFiltering1.Visible = False
                     Exit Select
                 End If
+                If Current_AdvancedFilter_DataTabale_ <> Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_فیلتر Then UcBI_AdvancedFiltering1.Visible = False
                 Current_AdvancedFilter_DataTabale_ = Current_AdvancedFilter_DataTabale.دیتاتیبل_فیلدهای_فیلتر
 
                 UcBI_BasicFiltering1.Visible = False
