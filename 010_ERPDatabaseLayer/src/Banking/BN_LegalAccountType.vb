@@ -280,9 +280,9 @@ Public Class BN_LegalAccountType
             Sql_ &= "SELECT COUNT(*) " & vbCrLf
             Sql_ &= "FROM " & TableName_ & " A" & vbCrLf
             Sql_ &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbCrLf
-            Sql_ &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbCrLf
-            Sql_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & vbCrLf
-            Sql_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + ''))" & vbCrLf
+            Sql_ &= "AND ((A." & RowName & " = @" & RowName & ")" & vbCrLf
+            Sql_ &= "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & vbCrLf
+            Sql_ &= "OR (A." & RowName & " = @" & RowName & "_Arabic" & "))" & vbCrLf
             Sql_ &= "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
             Sql_ &= "" & vbCrLf
 

@@ -448,9 +448,9 @@ Public Class BN_LoanFor
             SqlStr_Core_ += "SELECT COUNT(*) " & vbNewLine
             SqlStr_Core_ += "FROM BN_LoanFor A" & vbNewLine
             SqlStr_Core_ += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SqlStr_Core_ += "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SqlStr_Core_ += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SqlStr_Core_ += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SqlStr_Core_ += "AND ((A.RowName = @RowName)" & vbNewLine
+            SqlStr_Core_ += "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SqlStr_Core_ += "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SqlStr_Core_ += "AND (A.RowID <> @RowID)" & vbNewLine
             SqlStr_Core_ += "" & vbNewLine
 

@@ -460,9 +460,9 @@ Public Class CR_CallOutcomeType
             SqlText_ &= "FROM CR_CallOutcomeType A" & vbCrLf
             
             SqlText_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            SqlText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlText_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlText_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlText_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             
             SqlText_ &= vbCrLf

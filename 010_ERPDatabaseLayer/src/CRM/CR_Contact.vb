@@ -1232,9 +1232,9 @@ Public Class CR_Contact
             Select_ &= "SELECT COUNT(*) " & vbCrLf
             Select_ &= "FROM " & TableName_ & " A" & vbCrLf
             Select_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Select_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            Select_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            Select_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            Select_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            Select_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            Select_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             Select_ &= "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
             Select_ &= vbCrLf
             '================================================================================================ 

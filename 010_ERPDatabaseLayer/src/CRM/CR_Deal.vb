@@ -799,9 +799,9 @@ Public Class CR_Deal
             Query &= "SELECT COUNT(*) " & vbCrLf
             Query &= "FROM CR_Deal A" & vbCrLf
             Query &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Query &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            Query &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            Query &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            Query &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            Query &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            Query &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             Query &= "AND (A.RowID <> @RowID)" & vbCrLf
             Query &= vbCrLf
 

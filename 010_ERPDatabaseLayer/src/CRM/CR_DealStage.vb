@@ -441,9 +441,9 @@ Namespace CRM
                 DoCalc_ &= "SELECT COUNT(*) " & vbCrLf
                 DoCalc_ &= "FROM CR_DealStage A" & vbCrLf
                 DoCalc_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                DoCalc_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                DoCalc_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                DoCalc_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                DoCalc_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                DoCalc_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                DoCalc_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 DoCalc_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 DoCalc_ &= "" + vbCrLf
 

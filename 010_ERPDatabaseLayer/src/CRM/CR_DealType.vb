@@ -463,9 +463,9 @@ Public Class CR_DealType
             _SQL &= "SELECT COUNT(*) " & vbNewLine
             _SQL &= "FROM CR_DealType A" & vbNewLine
             _SQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            _SQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            _SQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            _SQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            _SQL &= "AND ((A.RowName = @RowName)" & vbNewLine
+            _SQL &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            _SQL &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             _SQL &= "AND (A.RowID <> @RowID)" & vbNewLine
             _SQL &= vbNewLine
             '-----------------------------------

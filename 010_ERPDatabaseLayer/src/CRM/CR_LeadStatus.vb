@@ -564,9 +564,9 @@ Public Class CR_LeadStatus
             SQL_ &= "SELECT COUNT(*) " & vbCrLf
             SQL_ &= "FROM CR_LeadStatus A" & vbCrLf
             SQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            SQL_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SQL_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SQL_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SQL_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SQL_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SQL_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SQL_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             SQL_ &= vbCrLf
 

@@ -457,9 +457,9 @@ Public Class CR_LifecycleStage
             Str_SQL &= "SELECT COUNT(*) " & ControlChars.CrLf
             Str_SQL &= "FROM " & TableName_ & " A" & ControlChars.CrLf
             Str_SQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.CrLf
-            Str_SQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.CrLf
-            Str_SQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.CrLf
-            Str_SQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.CrLf
+            Str_SQL &= "AND ((A.RowName = @RowName)" & ControlChars.CrLf
+            Str_SQL &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.CrLf
+            Str_SQL &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.CrLf
             Str_SQL &= "AND (A.RowID <> @RowID)" & ControlChars.CrLf
             Str_SQL &= "" & ControlChars.CrLf
 

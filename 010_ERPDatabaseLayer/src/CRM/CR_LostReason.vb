@@ -509,9 +509,9 @@ Public Class CR_LostReason
       strSQL_1_ += "SELECT COUNT(*) " & vbCrLf
       strSQL_1_ += "FROM CR_LostReason A" & vbCrLf
       strSQL_1_ += "WHERE (A.GN_Company_ID = @" & GN_Company_ID & ")" & vbCrLf
-      strSQL_1_ += "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbCrLf
-      strSQL_1_ += "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & vbCrLf
-      strSQL_1_ += "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + ''))" & vbCrLf
+      strSQL_1_ += "AND ((A." & RowName & " = @" & RowName & ")" & vbCrLf
+      strSQL_1_ += "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & vbCrLf
+      strSQL_1_ += "OR (A." & RowName & " = @" & RowName & "_Arabic" & "))" & vbCrLf
       strSQL_1_ += "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
       strSQL_1_ += vbCrLf
       cn.Open()

@@ -522,9 +522,9 @@ Namespace CRM
                 sqlStr = sqlStr & "SELECT COUNT(*) " & vbCrLf
                 sqlStr = sqlStr & "FROM CR_OriginalSource A" & vbCrLf
                 sqlStr = sqlStr & "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                sqlStr = sqlStr & "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                sqlStr = sqlStr & "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                sqlStr = sqlStr & "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                sqlStr = sqlStr & "AND ((A.RowName = @RowName)" & vbCrLf
+                sqlStr = sqlStr & "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                sqlStr = sqlStr & "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 sqlStr = sqlStr & "AND (A.RowID <> @RowID)" & vbCrLf
                 sqlStr = sqlStr & "" & vbCrLf
 

@@ -1062,9 +1062,9 @@ Public Class CR_Task
             SqlTXT &= "SELECT COUNT(*) " & vbNewLine
             SqlTXT &= "FROM CR_Task A" & vbNewLine
             SqlTXT &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SqlTXT &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbNewLine
-            SqlTXT &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbNewLine
-            SqlTXT &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbNewLine
+            SqlTXT &= "AND ((A.RowCode = @RowCode)" & vbNewLine
+            SqlTXT &= "OR (A.RowCode = @RowCode_Farsi)" & vbNewLine
+            SqlTXT &= "OR (A.RowCode = @RowCode_Arabic))" & vbNewLine
             SqlTXT &= "AND (A.RowID <> @RowID)" & vbNewLine
             SqlTXT &= "" & vbNewLine
             '------------------------------------------------------------------

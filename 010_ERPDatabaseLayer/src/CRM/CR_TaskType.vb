@@ -525,9 +525,9 @@ Public Class CR_TaskType
             SqlTxt &= "SELECT COUNT(*) " & vbNewLine
             SqlTxt &= "FROM CR_TaskType A" & vbNewLine
             SqlTxt &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SqlTxt &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SqlTxt &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SqlTxt &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SqlTxt &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SqlTxt &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SqlTxt &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SqlTxt &= "AND (A.RowID <> @RowID)" & vbNewLine
             SqlTxt &= "" & vbNewLine
 

@@ -619,9 +619,9 @@ Public Class CR_Team
             strSelect_ += "SELECT COUNT(*) " + ControlChars.CrLf
             strSelect_ += "FROM CR_Team A" + ControlChars.CrLf
             strSelect_ += "WHERE (A.GN_Company_ID = @GN_Company_ID)" + ControlChars.CrLf
-            strSelect_ += "AND ((A.RowName LIKE N'' + @RowName + '')" + ControlChars.CrLf
-            strSelect_ += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" + ControlChars.CrLf
-            strSelect_ += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" + ControlChars.CrLf
+            strSelect_ += "AND ((A.RowName = @RowName)" + ControlChars.CrLf
+            strSelect_ += "OR (A.RowName = @RowName_Farsi)" + ControlChars.CrLf
+            strSelect_ += "OR (A.RowName = @RowName_Arabic))" + ControlChars.CrLf
             strSelect_ += "AND (A.RowID <> @RowID)" + ControlChars.CrLf
             strSelect_ += ControlChars.CrLf
 

@@ -864,9 +864,9 @@ Public Class CR_Ticket
             Select_Query &= "SELECT COUNT(*) " & vbNewLine
             Select_Query &= "FROM CR_Ticket A" & vbNewLine
             Select_Query &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            Select_Query &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbNewLine
-            Select_Query &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbNewLine
-            Select_Query &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbNewLine
+            Select_Query &= "AND ((A.RowCode = @RowCode)" & vbNewLine
+            Select_Query &= "OR (A.RowCode = @RowCode_Farsi)" & vbNewLine
+            Select_Query &= "OR (A.RowCode = @RowCode_Arabic))" & vbNewLine
             Select_Query &= "AND (A.RowID <> @RowID)" & vbNewLine
             Select_Query &= "" & vbNewLine
 

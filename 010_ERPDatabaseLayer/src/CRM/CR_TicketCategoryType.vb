@@ -559,9 +559,9 @@ Public Class CR_TicketCategoryType
             Str_Select &= "SELECT COUNT(*) " & vbCrLf
             Str_Select &= "FROM CR_TicketCategoryType A" & vbCrLf
             Str_Select &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Str_Select &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Str_Select &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Str_Select &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Str_Select &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Str_Select &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Str_Select &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Str_Select &= "AND (A.RowID <> @RowID)" & vbCrLf
             Str_Select &= "" & vbCrLf
 

@@ -485,9 +485,9 @@ Public Class CR_TicketResolutionType
             Qry &= "SELECT COUNT(*) " & vbNewLine
             Qry &= "FROM CR_TicketResolutionType A" & vbNewLine
             Qry &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            Qry &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            Qry &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            Qry &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            Qry &= "AND ((A.RowName = @RowName)" & vbNewLine
+            Qry &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            Qry &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             Qry &= "AND (A.RowID <> @RowID)" & vbNewLine
             Qry &= vbNewLine
 

@@ -480,9 +480,9 @@ Public Class CR_TicketSource
             Query_ &= "SELECT COUNT(*) " & vbNewLine
             Query_ &= "FROM CR_TicketSource A" & vbNewLine
             Query_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            Query_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            Query_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            Query_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            Query_ &= "AND ((A.RowName = @RowName)" & vbNewLine
+            Query_ &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            Query_ &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             Query_ &= "AND (A.RowID <> @RowID)" & vbNewLine
             Query_ &= vbNewLine
             CN_.Open()

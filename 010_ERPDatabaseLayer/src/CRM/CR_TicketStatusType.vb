@@ -425,9 +425,9 @@ Public Class CR_TicketStatusType
             Str += "SELECT COUNT(*) " + vbCrLf
             Str += "FROM CR_TicketStatusType A" + vbCrLf
             Str += "WHERE (A.GN_Company_ID = @GN_Company_ID)" + vbCrLf
-            Str += "AND ((A.RowName LIKE N'' + @RowName + '')" + vbCrLf
-            Str += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" + vbCrLf
-            Str += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" + vbCrLf
+            Str += "AND ((A.RowName = @RowName)" + vbCrLf
+            Str += "OR (A.RowName = @RowName_Farsi)" + vbCrLf
+            Str += "OR (A.RowName = @RowName_Arabic))" + vbCrLf
             Str += "AND (A.RowID <> @RowID)" + vbCrLf
             Str += vbCrLf
             cn.Open()

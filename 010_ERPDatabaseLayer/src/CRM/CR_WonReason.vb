@@ -510,9 +510,9 @@ Public Class CR_WonReason
             StrSql = StrSql & "FROM " & TableName_ & " A" & vbCrLf
             StrSql = StrSql & "WHERE (A." & GN_Company_ID & " = @GN_Company_ID)" & vbCrLf
 
-            StrSql = StrSql & "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            StrSql = StrSql & "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            StrSql = StrSql & "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            StrSql = StrSql & "AND ((A.RowName = @RowName)" & vbCrLf
+            StrSql = StrSql & "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            StrSql = StrSql & "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
             StrSql = StrSql & "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
             StrSql = StrSql & vbCrLf

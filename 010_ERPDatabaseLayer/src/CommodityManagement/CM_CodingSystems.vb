@@ -418,9 +418,9 @@ Namespace CommodityManagement
                 SqlStr_ &= "SELECT COUNT(*) " & vbCrLf
                 SqlStr_ &= "FROM CM_CodingSystems A" & vbCrLf
                 SqlStr_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SqlStr_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SqlStr_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SqlStr_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SqlStr_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SqlStr_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SqlStr_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SqlStr_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SqlStr_ &= "" & vbCrLf
 

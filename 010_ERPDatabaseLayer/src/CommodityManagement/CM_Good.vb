@@ -385,7 +385,7 @@ Public Class CM_Good
             End If
 
             If Barcode_.Trim() <> "" Then
-                strSelect &= "AND (GCB.Barcode LIKE N'' + @Barcode + '')" & vbCrLf
+                strSelect &= "AND (GCB.Barcode = @Barcode)" & vbCrLf
             End If
 
             Select Case FilterGoods_
@@ -476,9 +476,9 @@ Public Class CM_Good
             strQuery &= "SELECT COUNT(*) " & vbCrLf
             strQuery &= "FROM CM_Good A" & vbCrLf
             strQuery &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            strQuery &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            strQuery &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            strQuery &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            strQuery &= "AND ((A.RowName = @RowName)" & vbCrLf
+            strQuery &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            strQuery &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             strQuery &= "AND (A.RowID <> @RowID)" & vbCrLf
             strQuery &= "" & vbCrLf
 

@@ -286,9 +286,9 @@ Namespace CommodityManagement
                 Query_ &= "SELECT COUNT(*) " & vbCrLf
                 Query_ &= "FROM CM_GoodCodes A" & vbCrLf
                 Query_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                Query_ &= "AND ((A.Barcode LIKE N'' + @Barcode + '')" & vbCrLf
-                Query_ &= "OR (A.Barcode LIKE N'' + @Barcode_Farsi + '')" & vbCrLf
-                Query_ &= "OR (A.Barcode LIKE N'' + @Barcode_Arabic + ''))" & vbCrLf
+                Query_ &= "AND ((A.Barcode = @Barcode)" & vbCrLf
+                Query_ &= "OR (A.Barcode = @Barcode_Farsi)" & vbCrLf
+                Query_ &= "OR (A.Barcode = @Barcode_Arabic))" & vbCrLf
                 Query_ &= "AND (A.CM_Good_ID <> @CM_Good_ID)" & vbCrLf
                 Query_ &= "" & vbCrLf
 
@@ -425,7 +425,7 @@ Namespace CommodityManagement
                     Select_Statement_1 &= "AND (G.CanSale = 0)" & vbCrLf
                 End If
                 If IsExactlyEqual_ Then
-                    Select_Statement_1 &= "AND (A.Barcode LIKE N'' + @Barcode + '')" & vbCrLf
+                    Select_Statement_1 &= "AND (A.Barcode = @Barcode)" & vbCrLf
                 Else
                     Select_Statement_1 &= "AND (A.Barcode LIKE N'%' + @Barcode + '%')" & vbCrLf
                 End If

@@ -393,9 +393,9 @@ Namespace CommodityManagement
                 _Query = _Query & "SELECT COUNT(*) " & vbNewLine
                 _Query = _Query & "FROM CM_GoodGroup A" & vbNewLine
                 _Query = _Query & "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-                _Query = _Query & "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-                _Query = _Query & "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-                _Query = _Query & "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+                _Query = _Query & "AND ((A.RowName = @RowName)" & vbNewLine
+                _Query = _Query & "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+                _Query = _Query & "OR (A.RowName = @RowName_Arabic))" & vbNewLine
                 _Query = _Query & "AND (A.RowID <> @RowID)" & vbNewLine
                 _Query = _Query & vbNewLine
 

@@ -254,9 +254,9 @@ Namespace CommodityManagement
                 _SQL &= "FROM CM_GoodTechnicalNoH A" & vbCrLf
                 _SQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
                 _SQL &= "AND (A.CM_Good_ID = @CM_Good_ID)" & vbCrLf
-                _SQL &= "AND ((A.TechnicalNo LIKE N'' + @RowName + '')" & vbCrLf
-                _SQL &= "OR (A.TechnicalNo LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                _SQL &= "OR (A.TechnicalNo LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                _SQL &= "AND ((A.TechnicalNo = @RowName)" & vbCrLf
+                _SQL &= "OR (A.TechnicalNo = @RowName_Farsi)" & vbCrLf
+                _SQL &= "OR (A.TechnicalNo = @RowName_Arabic))" & vbCrLf
                 _SQL &= "AND (A.RowID <> @RowID)" & vbCrLf
                 _SQL &= "" & vbCrLf
 

@@ -281,9 +281,9 @@ Public Class CM_MeasureGroup
             Str_ &= "SELECT COUNT(*) " & vbCrLf
             Str_ &= "FROM CM_MeasureGroup A" & vbCrLf
             Str_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Str_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Str_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Str_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Str_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Str_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Str_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Str_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             Str_ &= vbCrLf
 

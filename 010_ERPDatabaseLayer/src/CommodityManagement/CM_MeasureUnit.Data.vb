@@ -363,9 +363,9 @@ Partial Public Class CM_MeasureUnit
             SqlStr &= "FROM CM_MeasureUnit A" & vbNewLine
             SqlStr &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
             SqlStr &= "AND (A.CM_MeasureGroup_ID = @CM_MeasureGroup_ID)" & vbNewLine
-            SqlStr &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SqlStr &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SqlStr &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SqlStr &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SqlStr &= "AND (A.RowID <> @RowID)" & vbNewLine
             SqlStr &= vbNewLine
 
@@ -431,9 +431,9 @@ Partial Public Class CM_MeasureUnit
             SqlStr &= "SELECT RowID " & vbNewLine
             SqlStr &= "FROM CM_MeasureUnit A" & vbNewLine
             SqlStr &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SqlStr &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SqlStr &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SqlStr &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SqlStr &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SqlStr &= vbNewLine
 
             Cn.Open()

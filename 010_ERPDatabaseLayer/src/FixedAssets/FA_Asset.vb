@@ -715,9 +715,9 @@ Namespace FixedAssets
                     Sql &= "AND (A.FA_Asset_ID = @FA_Asset_ID)" & vbCrLf
                 End If
 
-                Sql &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                Sql &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                Sql &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                Sql &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                Sql &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                Sql &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
                 Sql &= "AND (A.RowID <> @RowID)" & vbCrLf
                 Sql &= "" & vbCrLf

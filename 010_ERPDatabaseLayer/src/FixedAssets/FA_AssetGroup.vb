@@ -429,9 +429,9 @@ Public Class FA_AssetGroup
                 SqlStr &= "AND (A.FA_AssetGroup_ID = @FA_AssetGroup_ID)" & vbCrLf
             End If
 
-            SqlStr &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            SqlStr &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            SqlStr &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            SqlStr &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            SqlStr &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            SqlStr &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             SqlStr &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlStr &= "" & vbCrLf
 
@@ -501,9 +501,9 @@ Public Class FA_AssetGroup
                 SqlStr &= "AND (A.FA_AssetGroup_ID = @FA_AssetGroup_ID)" & vbCrLf
             End If
 
-            SqlStr &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlStr &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlStr &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlStr &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlStr &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlStr &= "" & vbCrLf
 

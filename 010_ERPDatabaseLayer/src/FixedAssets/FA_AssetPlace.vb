@@ -435,9 +435,9 @@ Namespace FixedAssets
                 Else
                     SqlStr_ &= "AND (A.FA_AssetPlace_ID = @" & FA_AssetPlace_ID & ")" & vbNewLine
                 End If
-                SqlStr_ &= "AND ((A." & RowCode & " LIKE N'' + @" & RowCode & " + '')" & vbNewLine
-                SqlStr_ &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Farsi + '')" & vbNewLine
-                SqlStr_ &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Arabic + ''))" & vbNewLine
+                SqlStr_ &= "AND ((A." & RowCode & " = @" & RowCode & ")" & vbNewLine
+                SqlStr_ &= "OR (A." & RowCode & " = @" & RowCode & "_Farsi)" & vbNewLine
+                SqlStr_ &= "OR (A." & RowCode & " = @" & RowCode & "_Arabic))" & vbNewLine
 
                 SqlStr_ &= "AND (A.RowID <> @" & RowID & ")" & vbNewLine
 
@@ -505,9 +505,9 @@ Namespace FixedAssets
                 Else
                     SqlStr_ &= "AND (A.FA_AssetPlace_ID = @" & FA_AssetPlace_ID & ")" & vbNewLine
                 End If
-                SqlStr_ &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbNewLine
-                SqlStr_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi + '')" & vbNewLine
-                SqlStr_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic + ''))" & vbNewLine
+                SqlStr_ &= "AND ((A." & RowName & " = @" & RowName & ")" & vbNewLine
+                SqlStr_ &= "OR (A." & RowName & " = @" & RowName & "_Farsi)" & vbNewLine
+                SqlStr_ &= "OR (A." & RowName & " = @" & RowName & "_Arabic))" & vbNewLine
 
                 SqlStr_ &= "AND (A.RowID <> @" & RowID & ")" & vbNewLine
 

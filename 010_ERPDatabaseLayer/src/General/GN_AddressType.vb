@@ -516,9 +516,9 @@ Public Class GN_AddressType
             SqlAll_ &= "SELECT COUNT(*) " & vbCrLf
             SqlAll_ &= "FROM GN_AddressType A" & vbCrLf
             SqlAll_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            SqlAll_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlAll_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlAll_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlAll_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlAll_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlAll_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlAll_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlAll_ &= vbCrLf
 

@@ -734,9 +734,9 @@ Public Class GN_Company
             CmdTxt += "SELECT COUNT(*) " + ControlChars.NewLine
             CmdTxt += "FROM GN_Company A" + ControlChars.NewLine
             CmdTxt += "WHERE (A.RowID <> @RowID)" + ControlChars.NewLine
-            CmdTxt += "AND ((A.RowName LIKE N'' + @RowName + '')" + ControlChars.NewLine
-            CmdTxt += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" + ControlChars.NewLine
-            CmdTxt += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" + ControlChars.NewLine
+            CmdTxt += "AND ((A.RowName = @RowName)" + ControlChars.NewLine
+            CmdTxt += "OR (A.RowName = @RowName_Farsi)" + ControlChars.NewLine
+            CmdTxt += "OR (A.RowName = @RowName_Arabic))" + ControlChars.NewLine
             CmdTxt += "" + ControlChars.NewLine
 
             Cn.Open()

@@ -504,9 +504,9 @@ Namespace General
                 SqlStr &= "SELECT COUNT(*) " & vbNewLine
                 SqlStr &= "FROM " & TableName_ & " A" & vbNewLine
                 SqlStr &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbNewLine
-                SqlStr &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbNewLine
-                SqlStr &= "OR (A." & RowName & " LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-                SqlStr &= "OR (A." & RowName & " LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+                SqlStr &= "AND ((A." & RowName & " = @" & RowName & ")" & vbNewLine
+                SqlStr &= "OR (A." & RowName & " = @RowName_Farsi)" & vbNewLine
+                SqlStr &= "OR (A." & RowName & " = @RowName_Arabic))" & vbNewLine
                 SqlStr &= "AND (A." & RowID & " <> @" & RowID & ")" & vbNewLine
                 SqlStr &= vbNewLine
 

@@ -539,9 +539,9 @@ Public Class GN_Currencies
             str_ &= "SELECT COUNT(*) " & vbCrLf
             str_ &= "FROM GN_Currencies A" & vbCrLf
             str_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            str_ &= "AND ((A.ISO_4217_AlphabeticCode LIKE N'' + @RowName + '')" & vbCrLf
-            str_ &= "OR (A.ISO_4217_AlphabeticCode LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            str_ &= "OR (A.ISO_4217_AlphabeticCode LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            str_ &= "AND ((A.ISO_4217_AlphabeticCode = @RowName)" & vbCrLf
+            str_ &= "OR (A.ISO_4217_AlphabeticCode = @RowName_Farsi)" & vbCrLf
+            str_ &= "OR (A.ISO_4217_AlphabeticCode = @RowName_Arabic))" & vbCrLf
             str_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             str_ &= vbCrLf
             '---------------------------------------------------------------------------------------------
@@ -593,9 +593,9 @@ Public Class GN_Currencies
             str_ &= "SELECT COUNT(*) " & vbCrLf
             str_ &= "FROM GN_Currencies A" & vbCrLf
             str_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            str_ &= "AND ((A.ISO_4217_NumericCode LIKE N'' + @RowName + '')" & vbCrLf
-            str_ &= "OR (A.ISO_4217_NumericCode LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            str_ &= "OR (A.ISO_4217_NumericCode LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            str_ &= "AND ((A.ISO_4217_NumericCode = @RowName)" & vbCrLf
+            str_ &= "OR (A.ISO_4217_NumericCode = @RowName_Farsi)" & vbCrLf
+            str_ &= "OR (A.ISO_4217_NumericCode = @RowName_Arabic))" & vbCrLf
             str_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             str_ &= vbCrLf
             '---------------------------------------------------------------------------------------------

@@ -285,9 +285,9 @@ Public Class GN_Education
             Str_SQL &= "SELECT COUNT(*) " & vbCrLf
             Str_SQL &= "FROM " & TableName_ & " A" & vbCrLf
             Str_SQL &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbCrLf
-            Str_SQL &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbCrLf
-            Str_SQL &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & vbCrLf
-            Str_SQL &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + ''))" & vbCrLf
+            Str_SQL &= "AND ((A." & RowName & " = @" & RowName & ")" & vbCrLf
+            Str_SQL &= "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & vbCrLf
+            Str_SQL &= "OR (A." & RowName & " = @" & RowName & "_Arabic" & "))" & vbCrLf
             Str_SQL &= "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
             Str_SQL &= vbCrLf
 

@@ -307,9 +307,9 @@ Public Class GN_Jobs
             SQL &= "SELECT COUNT(*) " & vbNewLine
             SQL &= "FROM GN_Jobs A" & vbNewLine
             SQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SQL &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SQL &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SQL &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SQL &= "AND (A.RowID <> @RowID)" & vbNewLine
             SQL &= vbNewLine
 

@@ -479,9 +479,9 @@ Namespace General
                 Sql &= "SELECT COUNT(*) " & vbNewLine
                 Sql &= "FROM GN_Language A" & vbNewLine
                 Sql &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-                Sql &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-                Sql &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-                Sql &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+                Sql &= "AND ((A.RowName = @RowName)" & vbNewLine
+                Sql &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+                Sql &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
                 Sql &= "AND (A.RowID <> @RowID)" & vbNewLine
                 Sql &= vbNewLine
                 '-----------------------------

@@ -310,7 +310,7 @@ Public Class GN_Note
             QrySel_1 &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             ' There are no wildcards around @Batch_ID, so this matches the whole value, but a % or
             ' _ inside Batch_ID_ still acts as a LIKE pattern.
-            QrySel_1 &= "AND (A.Batch_ID LIKE N'' + @Batch_ID + '')" & vbCrLf
+            QrySel_1 &= "AND (A.Batch_ID = @Batch_ID)" & vbCrLf
             QrySel_1 &= "AND (A.DocumentID = @DocumentID)" & vbCrLf
             QrySel_1 &= IsActive & vbCrLf
 
@@ -430,7 +430,7 @@ Public Class GN_Note
             Query &= "FROM GN_Note A" & vbCrLf
             Query &= "WHERE (1=1)" & vbCrLf
             Query &= "AND (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Query &= "AND (A.Batch_ID LIKE N'' + @Batch_ID + '')" & vbCrLf
+            Query &= "AND (A.Batch_ID = @Batch_ID)" & vbCrLf
             Query &= "AND (A.DocumentID = @DocumentID)" & vbCrLf
             Query &= "" & vbCrLf
 

@@ -958,9 +958,9 @@ Public Class GN_Person
             SqlText_ &= "FROM GN_Person A" & vbCrLf
             SqlText_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
 
-            SqlText_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            SqlText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            SqlText_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            SqlText_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            SqlText_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            SqlText_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
             SqlText_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlText_ &= "" & vbCrLf

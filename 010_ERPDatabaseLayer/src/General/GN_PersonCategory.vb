@@ -421,9 +421,9 @@ Namespace General
                 Else
                     Query_ &= "AND (A." & GN_PersonCategory_ID & " = @" & GN_PersonCategory_ID & ")" & vbNewLine
                 End If
-                Query_ &= "AND ((A." & RowCode & " LIKE N'' + @" & RowCode & " + '')" & vbNewLine
-                Query_ &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Farsi" & " + '')" & vbNewLine
-                Query_ &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Arabic" & " + ''))" & vbNewLine
+                Query_ &= "AND ((A." & RowCode & " = @" & RowCode & ")" & vbNewLine
+                Query_ &= "OR (A." & RowCode & " = @" & RowCode & "_Farsi" & ")" & vbNewLine
+                Query_ &= "OR (A." & RowCode & " = @" & RowCode & "_Arabic" & "))" & vbNewLine
                 Query_ &= "AND (A." & RowID & " <> @" & RowID & ")" & vbNewLine
                 Query_ &= vbNewLine
 
@@ -486,9 +486,9 @@ Namespace General
                 Else
                     Query_ &= "AND (A." & GN_PersonCategory_ID & " = @" & GN_PersonCategory_ID & ")" & vbNewLine
                 End If
-                Query_ &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbNewLine
-                Query_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & vbNewLine
-                Query_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + ''))" & vbNewLine
+                Query_ &= "AND ((A." & RowName & " = @" & RowName & ")" & vbNewLine
+                Query_ &= "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & vbNewLine
+                Query_ &= "OR (A." & RowName & " = @" & RowName & "_Arabic" & "))" & vbNewLine
                 Query_ &= "AND (A." & RowID & " <> @" & RowID & ")" & vbNewLine
                 Query_ &= vbNewLine
 

@@ -318,9 +318,9 @@ Public Class GN_PersonCategoryType
             Str_Select &= "FROM GN_PersonCategoryType A" & vbCrLf
             Str_Select &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             Str_Select &= "AND (A.GN_Fix_PersonType_ID = @GN_Fix_PersonType_ID)" & vbCrLf
-            Str_Select &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Str_Select &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Str_Select &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Str_Select &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Str_Select &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Str_Select &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Str_Select &= "AND (A.RowID <> @RowID)" & vbCrLf
             Str_Select &= "" & vbCrLf
             Connection_.Open()

@@ -538,9 +538,9 @@ Public Class GN_Person_GN_Fix_PersonType
             Query_ &= "FROM GN_Person_GN_Fix_PersonType A" & vbCrLf
             Query_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             Query_ &= "AND (A.GN_Fix_PersonType_ID = @GN_Fix_PersonType_ID)" & vbCrLf
-            Query_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-            Query_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            Query_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            Query_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            Query_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            Query_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             Query_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             Query_ &= "" & vbCrLf
 

@@ -433,9 +433,9 @@ Namespace General
                 SSQL &= "SELECT COUNT(*) " & vbCrLf
                 SSQL &= "FROM GN_PhoneNumberType A" & vbCrLf
                 SSQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SSQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SSQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SSQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SSQL &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SSQL &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SSQL &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SSQL &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SSQL &= vbCrLf
 

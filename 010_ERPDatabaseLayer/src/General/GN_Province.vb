@@ -292,9 +292,9 @@ Public Class GN_Province
             StrSQL &= "SELECT COUNT(*) " & ControlChars.NewLine
             StrSQL &= "FROM GN_Province A" & ControlChars.NewLine
             StrSQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-            StrSQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-            StrSQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-            StrSQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+            StrSQL &= "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+            StrSQL &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+            StrSQL &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
             StrSQL &= "AND (A.RowID <> @RowID)" & ControlChars.NewLine
             StrSQL &= "" & ControlChars.NewLine
 

@@ -454,9 +454,9 @@ Namespace General
                 SQL_ += "SELECT COUNT(*) " & vbNewLine
                 SQL_ += "FROM " & TableName_ & " A" & vbNewLine
                 SQL_ += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-                SQL_ += "AND ((A." & RowName & " LIKE N'' + @RowName + '')" & vbNewLine
-                SQL_ += "OR (A." & RowName & " LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-                SQL_ += "OR (A." & RowName & " LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+                SQL_ += "AND ((A." & RowName & " = @RowName)" & vbNewLine
+                SQL_ += "OR (A." & RowName & " = @RowName_Farsi)" & vbNewLine
+                SQL_ += "OR (A." & RowName & " = @RowName_Arabic))" & vbNewLine
                 SQL_ += "AND (A." & RowID & " <> @" & RowID & ")" & vbNewLine
                 SQL_ += vbNewLine
 

@@ -347,9 +347,9 @@ Namespace HumanAndOrganization
                 Else
                     Query_ &= "AND (A.HO_OrganizationChart_ID = @HO_OrganizationChart_ID)" & vbCrLf
                 End If
-                Query_ &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbCrLf
-                Query_ &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-                Query_ &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+                Query_ &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+                Query_ &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+                Query_ &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
 
                 Query_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 Query_ &= vbCrLf
@@ -398,9 +398,9 @@ Namespace HumanAndOrganization
                 Else
                     Query_ &= "AND (A.HO_OrganizationChart_ID = @HO_OrganizationChart_ID)" & vbCrLf
                 End If
-                Query_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                Query_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                Query_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                Query_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                Query_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                Query_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
                 Query_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 Query_ &= vbCrLf

@@ -301,9 +301,9 @@ Public Class HO_Post
             _SqlQ &= "SELECT COUNT(*) " & vbNewLine
             _SqlQ &= "FROM " & TableName_ & " A" & vbNewLine
             _SqlQ &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbNewLine
-            _SqlQ &= "AND ((A." & RowCode & " LIKE N'' + @" & RowCode & " + '')" & vbNewLine
-            _SqlQ &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Farsi" & " + '')" & vbNewLine
-            _SqlQ &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Arabic" & " + ''))" & vbNewLine
+            _SqlQ &= "AND ((A." & RowCode & " = @" & RowCode & ")" & vbNewLine
+            _SqlQ &= "OR (A." & RowCode & " = @" & RowCode & "_Farsi" & ")" & vbNewLine
+            _SqlQ &= "OR (A." & RowCode & " = @" & RowCode & "_Arabic" & "))" & vbNewLine
             _SqlQ &= "AND (A." & RowID & " <> @" & RowID & ")" & vbNewLine
             _SqlQ &= "" & vbNewLine
 
@@ -354,9 +354,9 @@ Public Class HO_Post
             _SqlQ &= "SELECT COUNT(*) " & vbNewLine
             _SqlQ &= "FROM " & TableName_ & " A" & vbNewLine
             _SqlQ &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbNewLine
-            _SqlQ &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & vbNewLine
-            _SqlQ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & vbNewLine
-            _SqlQ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + ''))" & vbNewLine
+            _SqlQ &= "AND ((A." & RowName & " = @" & RowName & ")" & vbNewLine
+            _SqlQ &= "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & vbNewLine
+            _SqlQ &= "OR (A." & RowName & " = @" & RowName & "_Arabic" & "))" & vbNewLine
             _SqlQ &= "AND (A." & RowID & " <> @" & RowID & ")" & vbNewLine
             _SqlQ &= "" & vbNewLine
 

@@ -429,9 +429,9 @@ Namespace PRIVABEX
                 SqlStr &= "SELECT COUNT(*) " & vbCrLf
                 SqlStr &= "FROM AT_Order A" & vbCrLf
                 SqlStr &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SqlStr &= "AND ((A.OrderNumber LIKE N'' + @OrderNumber + '')" & vbCrLf
-                SqlStr &= "OR (A.OrderNumber LIKE N'' + @OrderNumber_Farsi + '')" & vbCrLf
-                SqlStr &= "OR (A.OrderNumber LIKE N'' + @OrderNumber_Arabic + ''))" & vbCrLf
+                SqlStr &= "AND ((A.OrderNumber = @OrderNumber)" & vbCrLf
+                SqlStr &= "OR (A.OrderNumber = @OrderNumber_Farsi)" & vbCrLf
+                SqlStr &= "OR (A.OrderNumber = @OrderNumber_Arabic))" & vbCrLf
                 SqlStr &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SqlStr &= vbCrLf
 

@@ -365,9 +365,9 @@ Namespace PRIVABEX
                 CommandText_ &= "SELECT COUNT(*) " & ControlChars.NewLine
                 CommandText_ &= "FROM AT_OrderOptionType A" & ControlChars.NewLine
                 CommandText_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-                CommandText_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-                CommandText_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+                CommandText_ &= "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+                CommandText_ &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+                CommandText_ &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
                 CommandText_ &= "AND (A.RowID <> @RowID)" & ControlChars.NewLine
                 CommandText_ &= "" & ControlChars.NewLine
 

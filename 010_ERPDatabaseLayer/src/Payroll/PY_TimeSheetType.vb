@@ -321,9 +321,9 @@ Namespace Payroll
                 SQL_ &= "FROM " & TableName_ & " A" & vbCrLf
                 SQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
 
-                SQL_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SQL_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SQL_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SQL_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SQL_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SQL_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SQL_ &= "AND (A.RowID <> @RowID)" & vbCrLf
 
                 SQL_ &= "" & vbCrLf

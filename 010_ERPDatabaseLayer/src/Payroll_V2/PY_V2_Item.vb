@@ -482,9 +482,9 @@ Namespace Payroll_V2
                 StrSql_Main &= "FROM " & TableName_ & " A" & vbCrLf
                 StrSql_Main &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbCrLf
                 StrSql_Main &= "AND (A." & PY_V2_Fix_ItemType_ID & " = @" & PY_V2_Fix_ItemType_ID & ")" & vbCrLf
-                StrSql_Main &= "AND ((A." & RowName & " LIKE N'' + @RowName + '')" & vbCrLf
-                StrSql_Main &= "OR (A." & RowName & " LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                StrSql_Main &= "OR (A." & RowName & " LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                StrSql_Main &= "AND ((A." & RowName & " = @RowName)" & vbCrLf
+                StrSql_Main &= "OR (A." & RowName & " = @RowName_Farsi)" & vbCrLf
+                StrSql_Main &= "OR (A." & RowName & " = @RowName_Arabic))" & vbCrLf
                 StrSql_Main &= "AND (A." & RowID & " <> @" & RowID & ")" & vbCrLf
                 StrSql_Main &= "" & vbCrLf
                 '========================================================================================

@@ -364,9 +364,9 @@ Namespace Payroll_V2
                 CommandText &= "SELECT COUNT(*) " & vbCrLf
                 CommandText &= "FROM PY_V2_TaxTableH A" & vbCrLf
                 CommandText &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                CommandText &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                CommandText &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                CommandText &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                CommandText &= "AND ((A.RowName = @RowName)" & vbCrLf
+                CommandText &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                CommandText &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 CommandText &= "AND (A.RowID <> @RowID)" & vbCrLf
                 CommandText &= "" & vbCrLf
 

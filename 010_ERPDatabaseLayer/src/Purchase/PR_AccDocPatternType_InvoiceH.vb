@@ -250,9 +250,9 @@ Public Class PR_AccDocPatternType_InvoiceH
             Sql_Str_ &= "SELECT COUNT(*) " & vbNewLine
             Sql_Str_ &= "FROM " & TableName_ & " A" & vbNewLine
             Sql_Str_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            Sql_Str_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            Sql_Str_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            Sql_Str_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            Sql_Str_ &= "AND ((A.RowName = @RowName)" & vbNewLine
+            Sql_Str_ &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            Sql_Str_ &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             Sql_Str_ &= "AND (A.RowID <> @RowID)" & vbNewLine
             Sql_Str_ &= "" & vbNewLine
 

@@ -327,9 +327,9 @@ Namespace Purchase
                 SqlStr &= "SELECT COUNT(*) " & vbCrLf
                 SqlStr &= "FROM PR_AccDocPatternType_InvoiceReturnH A" & vbCrLf
                 SqlStr &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SqlStr &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SqlStr &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SqlStr &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SqlStr &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SqlStr &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SqlStr &= vbCrLf
 

@@ -251,9 +251,9 @@ Public Class PR_InvoiceDecreaseType
             Sql_Qry &= "SELECT COUNT(*) " & vbCrLf
             Sql_Qry &= "FROM PR_InvoiceDecreaseType A" & vbCrLf
             Sql_Qry &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Sql_Qry &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Sql_Qry &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Sql_Qry &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Sql_Qry &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Sql_Qry &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Sql_Qry &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Sql_Qry &= "AND (A.RowID <> @RowID)" & vbCrLf
             Sql_Qry &= "" & vbCrLf
             cnAcc.Open()

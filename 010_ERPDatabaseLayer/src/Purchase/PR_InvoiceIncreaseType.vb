@@ -328,9 +328,9 @@ Namespace Purchase
                 Sql_ &= "SELECT COUNT(*) " & vbCrLf
                 Sql_ &= "FROM PR_InvoiceIncreaseType A" & vbCrLf
                 Sql_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                Sql_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                Sql_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                Sql_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                Sql_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+                Sql_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                Sql_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 Sql_ &= "AND (A.RowID <> @RowID)" & vbCrLf
                 Sql_ &= "" & vbCrLf
 

@@ -1178,9 +1178,9 @@ Public Class SK_CertificateH
             QueryStr &= "FROM SK_CertificateH A" & vbCrLf
             QueryStr &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
 
-            QueryStr &= "AND ((A.CertificateNo LIKE N'' + @CertificateNo + '')" & vbCrLf
-            QueryStr &= "OR (A.CertificateNo LIKE N'' + @CertificateNo_Farsi + '')" & vbCrLf
-            QueryStr &= "OR (A.CertificateNo LIKE N'' + @CertificateNo_Arabic + ''))" & vbCrLf
+            QueryStr &= "AND ((A.CertificateNo = @CertificateNo)" & vbCrLf
+            QueryStr &= "OR (A.CertificateNo = @CertificateNo_Farsi)" & vbCrLf
+            QueryStr &= "OR (A.CertificateNo = @CertificateNo_Arabic))" & vbCrLf
 
             QueryStr &= "AND (A.RowID <> @RowID)" & vbCrLf
             QueryStr &= "" & vbCrLf
@@ -1545,7 +1545,7 @@ Public Class SK_CertificateH
             QueryStr &= "SELECT TOP (1) A.RowID" & vbCrLf
 
             QueryStr &= "FROM SK_CertificateH A" & vbCrLf
-            QueryStr &= "WHERE (A.CertificateNo LIKE N'' + @CertificateNo + '')" & vbCrLf
+            QueryStr &= "WHERE (A.CertificateNo = @CertificateNo)" & vbCrLf
 
             QueryStr &= "" & vbCrLf
 

@@ -276,9 +276,9 @@ Namespace QuameFen
                 SQL_Where &= "SELECT COUNT(*) " & vbCrLf
                 SQL_Where &= "FROM SK_CertificatePattern A" & vbCrLf
                 SQL_Where &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SQL_Where &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                SQL_Where &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                SQL_Where &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                SQL_Where &= "AND ((A.RowName = @RowName)" & vbCrLf
+                SQL_Where &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SQL_Where &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 SQL_Where &= "AND (A.RowID <> @RowID)" & vbCrLf
                 SQL_Where &= vbCrLf
 

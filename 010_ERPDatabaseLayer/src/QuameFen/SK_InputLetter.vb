@@ -341,9 +341,9 @@ Public Class SK_InputLetter
             Query1 += "SELECT COUNT(*) " & vbCrLf
             Query1 += "FROM SK_InputLetter A" & vbCrLf
             Query1 += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Query1 += "AND ((A.LetterNo LIKE N'' + @RowName + '')" & vbCrLf
-            Query1 += "OR (A.LetterNo LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Query1 += "OR (A.LetterNo LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Query1 += "AND ((A.LetterNo = @RowName)" & vbCrLf
+            Query1 += "OR (A.LetterNo = @RowName_Farsi)" & vbCrLf
+            Query1 += "OR (A.LetterNo = @RowName_Arabic))" & vbCrLf
             Query1 += "AND (A.RowID <> @RowID)" & vbCrLf
             Query1 += "" & vbCrLf
 

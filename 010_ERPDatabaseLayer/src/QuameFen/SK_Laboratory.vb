@@ -296,9 +296,9 @@ Namespace QuameFen
                 sql_ &= "SELECT COUNT(*) " & Chr(13) & Chr(10)
                 sql_ &= "FROM SK_Laboratory A" & Chr(13) & Chr(10)
                 sql_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & Chr(13) & Chr(10)
-                sql_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & Chr(13) & Chr(10)
-                sql_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & Chr(13) & Chr(10)
-                sql_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & Chr(13) & Chr(10)
+                sql_ &= "AND ((A.RowName = @RowName)" & Chr(13) & Chr(10)
+                sql_ &= "OR (A.RowName = @RowName_Farsi)" & Chr(13) & Chr(10)
+                sql_ &= "OR (A.RowName = @RowName_Arabic))" & Chr(13) & Chr(10)
                 sql_ &= "AND (A.RowID <> @RowID)" & Chr(13) & Chr(10)
                 sql_ &= Chr(13) & Chr(10)
 

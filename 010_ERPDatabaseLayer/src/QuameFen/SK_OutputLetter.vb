@@ -461,9 +461,9 @@ Namespace QuameFen
                 str_Q &= "SELECT COUNT(*) " & vbCrLf
                 str_Q &= "FROM SK_OutputLetter A" & vbCrLf
                 str_Q &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                str_Q &= "AND ((A.LetterNo LIKE N'' + @RowName + '')" & vbCrLf
-                str_Q &= "OR (A.LetterNo LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                str_Q &= "OR (A.LetterNo LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                str_Q &= "AND ((A.LetterNo = @RowName)" & vbCrLf
+                str_Q &= "OR (A.LetterNo = @RowName_Farsi)" & vbCrLf
+                str_Q &= "OR (A.LetterNo = @RowName_Arabic))" & vbCrLf
                 str_Q &= "AND (A.RowID <> @RowID)" & vbCrLf
 
                 str_Q &= "" & vbCrLf

@@ -337,9 +337,9 @@ Public Class SK_Quantity
             Qry_ &= "SELECT COUNT(*) " & vbCrLf
             Qry_ &= "FROM SK_Quantity A" & vbCrLf
             Qry_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Qry_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Qry_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Qry_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Qry_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Qry_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Qry_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Qry_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             Qry_ &= vbCrLf
 

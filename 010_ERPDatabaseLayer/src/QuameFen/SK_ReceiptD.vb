@@ -1501,9 +1501,9 @@ Public Class SK_ReceiptD
             SqlStr_ &= "SELECT COUNT(*) " + vbCrLf
             SqlStr_ &= "FROM SK_ReceiptD A" + vbCrLf
             SqlStr_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" + vbCrLf
-            SqlStr_ &= "AND ((A.ItemNo LIKE N'' + @ItemNo + '')" + vbCrLf
-            SqlStr_ &= "OR (A.ItemNo LIKE N'' + @ItemNo_Farsi + '')" + vbCrLf
-            SqlStr_ &= "OR (A.ItemNo LIKE N'' + @ItemNo_Arabic + ''))" + vbCrLf
+            SqlStr_ &= "AND ((A.ItemNo = @ItemNo)" + vbCrLf
+            SqlStr_ &= "OR (A.ItemNo = @ItemNo_Farsi)" + vbCrLf
+            SqlStr_ &= "OR (A.ItemNo = @ItemNo_Arabic))" + vbCrLf
             SqlStr_ &= "AND (A.RowID <> @RowID)" + vbCrLf
             SqlStr_ &= "" + vbCrLf
             Cn_.Open()
@@ -1558,9 +1558,9 @@ Public Class SK_ReceiptD
             SqlStr_ &= "SELECT COUNT(*) " + vbCrLf
             SqlStr_ &= "FROM SK_ReceiptD A" + vbCrLf
             SqlStr_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" + vbCrLf
-            SqlStr_ &= "AND ((A.ItemCode LIKE N'' + @ItemCode + '')" + vbCrLf
-            SqlStr_ &= "OR (A.ItemCode LIKE N'' + @ItemCode_Farsi + '')" + vbCrLf
-            SqlStr_ &= "OR (A.ItemCode LIKE N'' + @ItemCode_Arabic + ''))" + vbCrLf
+            SqlStr_ &= "AND ((A.ItemCode = @ItemCode)" + vbCrLf
+            SqlStr_ &= "OR (A.ItemCode = @ItemCode_Farsi)" + vbCrLf
+            SqlStr_ &= "OR (A.ItemCode = @ItemCode_Arabic))" + vbCrLf
             SqlStr_ &= "AND (A.RowID <> @RowID)" + vbCrLf
             SqlStr_ &= "" + vbCrLf
             Cn_.Open()
@@ -1967,7 +1967,7 @@ Public Class SK_ReceiptD
             StrQuery_ += " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " + vbCrLf
             StrQuery_ &= "SELECT TOP (1) A.RowID" + vbCrLf
             StrQuery_ &= "FROM SK_ReceiptD A" + vbCrLf
-            StrQuery_ &= "WHERE (A.ItemNo LIKE N'' + @ItemNo + '')" + vbCrLf
+            StrQuery_ &= "WHERE (A.ItemNo = @ItemNo)" + vbCrLf
             StrQuery_ &= "" + vbCrLf
             Cn_.Open()
             Cmd_.Connection = Cn_
@@ -2009,7 +2009,7 @@ Public Class SK_ReceiptD
             StrQuery_ += " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " + vbCrLf
             StrQuery_ &= "SELECT TOP (1) A.RowID" + vbCrLf
             StrQuery_ &= "FROM SK_ReceiptD A" + vbCrLf
-            StrQuery_ &= "WHERE (A.ItemSerial LIKE N'' + @ItemSerial + '')" + vbCrLf
+            StrQuery_ &= "WHERE (A.ItemSerial = @ItemSerial)" + vbCrLf
             StrQuery_ &= "ORDER BY RowID DESC " + vbCrLf
             StrQuery_ &= "" + vbCrLf
             Cn_.Open()
@@ -2052,7 +2052,7 @@ Public Class SK_ReceiptD
             StrQuery_ += " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " + vbCrLf
             StrQuery_ &= "SELECT TOP (1) A.RowID" + vbCrLf
             StrQuery_ &= "FROM SK_ReceiptD A" + vbCrLf
-            StrQuery_ &= "WHERE (A.ItemCode LIKE N'' + @ItemCode + '')" + vbCrLf
+            StrQuery_ &= "WHERE (A.ItemCode = @ItemCode)" + vbCrLf
             StrQuery_ &= "ORDER BY RowID DESC " + vbCrLf
             StrQuery_ &= "" + vbCrLf
             Cn_.Open()

@@ -482,9 +482,9 @@ Public Class SK_ReceiptH
             SQL_QUERY &= "FROM SK_ReceiptH A" & vbCrLf
             SQL_QUERY &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
 
-            SQL_QUERY &= "AND ((A.DocNo LIKE N'' + @DocNo + '')" & vbCrLf
-            SQL_QUERY &= "OR (A.DocNo LIKE N'' + @DocNo_Farsi + '')" & vbCrLf
-            SQL_QUERY &= "OR (A.DocNo LIKE N'' + @DocNo_Arabic + ''))" & vbCrLf
+            SQL_QUERY &= "AND ((A.DocNo = @DocNo)" & vbCrLf
+            SQL_QUERY &= "OR (A.DocNo = @DocNo_Farsi)" & vbCrLf
+            SQL_QUERY &= "OR (A.DocNo = @DocNo_Arabic))" & vbCrLf
 
             SQL_QUERY &= "AND (A.RowID <> @RowID)" & vbCrLf
 

@@ -730,7 +730,7 @@ Namespace QuameFen
                             & "SELECT SIH.DocNo " & vbNewLine _
                             & "FROM SK_SaleInvoiceD A" & vbNewLine _
                             & "LEFT JOIN SK_SaleInvoiceH SIH ON A.SK_SaleInvoiceH_ID = SIH.RowID" & vbNewLine _
-                            & "WHERE (A.ItemNo LIKE N'' + @ItemNo + '')" & vbNewLine _
+                            & "WHERE (A.ItemNo = @ItemNo)" & vbNewLine _
                             & "" & vbNewLine _
                             & ""
 

@@ -285,9 +285,9 @@ Public Class SK_Specialist
             strSQL_ &= "SELECT COUNT(*) " & Environment.NewLine
             strSQL_ &= "FROM SK_Specialist A" & Environment.NewLine
             strSQL_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & Environment.NewLine
-            strSQL_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & Environment.NewLine
-            strSQL_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & Environment.NewLine
-            strSQL_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & Environment.NewLine
+            strSQL_ &= "AND ((A.RowName = @RowName)" & Environment.NewLine
+            strSQL_ &= "OR (A.RowName = @RowName_Farsi)" & Environment.NewLine
+            strSQL_ &= "OR (A.RowName = @RowName_Arabic))" & Environment.NewLine
             strSQL_ &= "AND (A.RowID <> @RowID)" & Environment.NewLine
             strSQL_ &= "" & Environment.NewLine
 

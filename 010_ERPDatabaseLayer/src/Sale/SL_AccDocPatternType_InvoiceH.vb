@@ -303,9 +303,9 @@ Namespace Sale
         strSQL &= "SELECT COUNT(*) " & ControlChars.NewLine
         strSQL &= "FROM SL_AccDocPatternType_InvoiceH A" & ControlChars.NewLine
         strSQL &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-        strSQL &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-        strSQL &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-        strSQL &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+        strSQL &= "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+        strSQL &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+        strSQL &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
         strSQL &= "AND (A.RowID <> @RowID)" & ControlChars.NewLine
         strSQL &= "" & ControlChars.NewLine
         msConnection.Open()

@@ -326,9 +326,9 @@ Namespace Sale
                     .Append("SELECT COUNT(*) ") : .Append(vbNewLine)
                     .Append("FROM SL_AccDocPatternType_InvoiceReturnH A") : .Append(vbNewLine)
                     .Append("WHERE (A.GN_Company_ID = @GN_Company_ID)") : .Append(vbNewLine)
-                    .Append("AND ((A.RowName LIKE N'' + @RowName + '')") : .Append(vbNewLine)
-                    .Append("OR (A.RowName LIKE N'' + @RowName_Farsi + '')") : .Append(vbNewLine)
-                    .Append("OR (A.RowName LIKE N'' + @RowName_Arabic + ''))") : .Append(vbNewLine)
+                    .Append("AND ((A.RowName = @RowName)") : .Append(vbNewLine)
+                    .Append("OR (A.RowName = @RowName_Farsi)") : .Append(vbNewLine)
+                    .Append("OR (A.RowName = @RowName_Arabic))") : .Append(vbNewLine)
                     .Append("AND (A.RowID <> @RowID)") : .Append(vbNewLine)
                     .Append("") : .Append(vbNewLine)
                 End With

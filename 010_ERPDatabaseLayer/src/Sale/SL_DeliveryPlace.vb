@@ -313,9 +313,9 @@ Public Class SL_DeliveryPlace
             SQL_FirstPart &= "SELECT COUNT(*) " & vbCrLf
             SQL_FirstPart &= "FROM SL_DeliveryPlace A" & vbCrLf
             SQL_FirstPart &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            SQL_FirstPart &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SQL_FirstPart &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SQL_FirstPart &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SQL_FirstPart &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SQL_FirstPart &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SQL_FirstPart &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SQL_FirstPart &= "AND (A.RowID <> @RowID)" & vbCrLf
             SQL_FirstPart &= "" & vbCrLf
 

@@ -347,9 +347,9 @@ Public Class SL_InvoiceDecreaseType
             strSql_ &= "FROM SL_InvoiceDecreaseType A" & vbCrLf
 
             strSql_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            strSql_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            strSql_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            strSql_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            strSql_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            strSql_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            strSql_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             strSql_ &= "AND (A.RowID <> @RowID)" & vbCrLf
 
             strSql_ &= vbCrLf

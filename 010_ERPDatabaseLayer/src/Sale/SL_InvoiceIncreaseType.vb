@@ -391,9 +391,9 @@ Public Class SL_InvoiceIncreaseType
             FinalCommand &= "SELECT COUNT(*) " & ControlChars.NewLine
             FinalCommand &= "FROM SL_InvoiceIncreaseType A" & ControlChars.NewLine
             FinalCommand &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-            FinalCommand &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-            FinalCommand &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-            FinalCommand &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+            FinalCommand &= "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+            FinalCommand &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+            FinalCommand &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
             FinalCommand &= "AND (A.RowID <> @RowID)" & ControlChars.NewLine
 
             FinalCommand &= "" & ControlChars.NewLine

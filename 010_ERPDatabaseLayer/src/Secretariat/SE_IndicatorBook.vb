@@ -320,9 +320,9 @@ Public Class SE_IndicatorBook
             SqlText &= "FROM SE_IndicatorBook A" & vbCrLf
             SqlText &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             SqlText &= "AND (A.SE_SecretariatUnit_ID = @SE_SecretariatUnit_ID)" & vbCrLf
-            SqlText &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlText &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlText &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlText &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlText &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlText &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlText &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlText &= "" & vbCrLf
 

@@ -409,9 +409,9 @@ Public Class SE_InputLetter
             QueryText &= "FROM SE_InputLetter A" & vbCrLf
             QueryText &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             QueryText &= "AND (A.SE_IndicatorBook_ID = @SE_IndicatorBook_ID)" & vbCrLf
-            QueryText &= "AND ((A.IndicatorBookNo LIKE N'' + @RowCode + '')" & vbCrLf
-            QueryText &= "OR (A.IndicatorBookNo LIKE N'' + @RowCode_Farsi + '')" & vbCrLf
-            QueryText &= "OR (A.IndicatorBookNo LIKE N'' + @RowCode_Arabic + ''))" & vbCrLf
+            QueryText &= "AND ((A.IndicatorBookNo = @RowCode)" & vbCrLf
+            QueryText &= "OR (A.IndicatorBookNo = @RowCode_Farsi)" & vbCrLf
+            QueryText &= "OR (A.IndicatorBookNo = @RowCode_Arabic))" & vbCrLf
             QueryText &= "AND (A.RowID <> @RowID)" & vbCrLf
             QueryText &= "" & vbCrLf
             Sql_Connection.Open()

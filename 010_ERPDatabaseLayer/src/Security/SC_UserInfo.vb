@@ -157,7 +157,7 @@ Namespace Security
                 SQL_ += "and ((A.UserLoginName = N''" & " + @UserLoginName + '') " & vbCrLf
                 SQL_ += "or (A.UserLoginName = N''" & " + @UserLoginName_Farsi + '')" & vbCrLf
                 SQL_ += "or (A.UserLoginName = N''" & " + @UserLoginName_Arabic + ''))" & vbCrLf
-                SQL_ += "and ((ISNULL(A.SecondPassword,N'')" & " = N'' + @UserLoginPassword + '')" & vbCrLf
+                SQL_ += "and ((ISNULL(A.SecondPassword,N'')" & " = @UserLoginPassword)" & vbCrLf
                 SQL_ += "or (A.SecondPassword = N''" & " + @UserLoginPassword_Farsi + '')" & vbCrLf
                 SQL_ += "or (A.SecondPassword = N''" & " + @UserLoginPassword_Arabic + ''))" & vbCrLf
                 SQL_ += "" & vbCrLf

@@ -383,9 +383,9 @@ Public Class TX_Car
             SqlStr &= "SELECT COUNT(*) " & vbCrLf
             SqlStr &= "FROM " & TX_Car.TableName_ & " A" & vbCrLf
             SqlStr &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & vbCrLf
-            SqlStr &= "AND ((A." & RowCode & " LIKE N'' + @" & RowCode & " + '')" & vbCrLf
-            SqlStr &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Farsi" & " + '')" & vbCrLf
-            SqlStr &= "OR (A." & RowCode & " LIKE N'' + @" & RowCode & "_Arabic" & " + ''))" & vbCrLf
+            SqlStr &= "AND ((A." & RowCode & " = @" & RowCode & ")" & vbCrLf
+            SqlStr &= "OR (A." & RowCode & " = @" & RowCode & "_Farsi" & ")" & vbCrLf
+            SqlStr &= "OR (A." & RowCode & " = @" & RowCode & "_Arabic" & "))" & vbCrLf
             SqlStr &= "AND (A." & TX_Car.RowID & " <> @" & TX_Car.RowID & ")" & vbCrLf
             SqlStr &= vbCrLf
             SqlConnection_.Open()

@@ -344,9 +344,9 @@ Public Class TR_BankAccount
             CmdTxt_Main &= "FROM TR_BankAccount A" & vbNewLine
 
             CmdTxt_Main &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            CmdTxt_Main &= "AND ((A.RowCode LIKE N'' + @RowCode + '')" & vbNewLine
-            CmdTxt_Main &= "OR (A.RowCode LIKE N'' + @RowCode_Farsi + '')" & vbNewLine
-            CmdTxt_Main &= "OR (A.RowCode LIKE N'' + @RowCode_Arabic + ''))" & vbNewLine
+            CmdTxt_Main &= "AND ((A.RowCode = @RowCode)" & vbNewLine
+            CmdTxt_Main &= "OR (A.RowCode = @RowCode_Farsi)" & vbNewLine
+            CmdTxt_Main &= "OR (A.RowCode = @RowCode_Arabic))" & vbNewLine
             CmdTxt_Main &= "AND (A.RowID <> @RowID)" & vbNewLine
             CmdTxt_Main &= "" & vbNewLine
 
@@ -402,9 +402,9 @@ Public Class TR_BankAccount
             CmdTxt_Main &= "FROM TR_BankAccount A" & vbNewLine
 
             CmdTxt_Main &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            CmdTxt_Main &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            CmdTxt_Main &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            CmdTxt_Main &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            CmdTxt_Main &= "AND ((A.RowName = @RowName)" & vbNewLine
+            CmdTxt_Main &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            CmdTxt_Main &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             CmdTxt_Main &= "AND (A.RowID <> @RowID)" & vbNewLine
             CmdTxt_Main &= "" & vbNewLine
 

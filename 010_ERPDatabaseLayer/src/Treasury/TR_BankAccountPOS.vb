@@ -341,9 +341,9 @@ Namespace Treasury
                 sSqlMain &= "SELECT COUNT(*) " & ControlChars.NewLine
                 sSqlMain &= "FROM TR_BankAccountPOS A" & ControlChars.NewLine
                 sSqlMain &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-                sSqlMain &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-                sSqlMain &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-                sSqlMain &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+                sSqlMain &= "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+                sSqlMain &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+                sSqlMain &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
                 sSqlMain &= "AND (A.RowID <> @RowID)" & ControlChars.NewLine
                 sSqlMain &= "" & ControlChars.NewLine
 
@@ -399,9 +399,9 @@ Namespace Treasury
                 sSqlMain &= "SELECT RowID " & ControlChars.NewLine
                 sSqlMain &= "FROM TR_BankAccountPOS A" & ControlChars.NewLine
                 sSqlMain &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.NewLine
-                sSqlMain &= "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.NewLine
-                sSqlMain &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.NewLine
-                sSqlMain &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.NewLine
+                sSqlMain &= "AND ((A.RowName = @RowName)" & ControlChars.NewLine
+                sSqlMain &= "OR (A.RowName = @RowName_Farsi)" & ControlChars.NewLine
+                sSqlMain &= "OR (A.RowName = @RowName_Arabic))" & ControlChars.NewLine
                 sSqlMain &= "" & ControlChars.NewLine
 
                 oCn.Open()

@@ -330,9 +330,9 @@ Public Class TR_BankTransactionType
             SqlStr &= "FROM TR_BankTransactionType A" & vbCrLf
             SqlStr &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             SqlStr &= "AND (A.TR_Fix_BankTransactionType_ID = @TR_Fix_BankTransactionType_ID)" & vbCrLf
-            SqlStr &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlStr &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlStr &= "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlStr &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlStr &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlStr &= "AND (A.RowID <> @RowID)" & vbCrLf
             SqlStr &= "" & vbCrLf
 

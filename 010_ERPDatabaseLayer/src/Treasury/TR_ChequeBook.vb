@@ -240,9 +240,9 @@ Public Class TR_ChequeBook
             Sqlstr_ &= "SELECT COUNT(*) " & vbCrLf
             Sqlstr_ &= "FROM TR_ChequeBook A" & vbCrLf
             Sqlstr_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Sqlstr_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Sqlstr_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Sqlstr_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Sqlstr_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Sqlstr_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Sqlstr_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Sqlstr_ &= "AND (A.TR_BankAccount_ID = @TR_BankAccount_ID)" & vbCrLf
             Sqlstr_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             Sqlstr_ &= vbCrLf

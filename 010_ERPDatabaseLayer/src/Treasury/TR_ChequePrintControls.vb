@@ -157,9 +157,9 @@ Namespace Treasury
             Sql_ &= "FROM TR_ChequePrintControls A" & vbCrLf
             Sql_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             Sql_ &= "AND (A.TR_ChequePrintPattern_ID = @TR_ChequePrintPattern_ID)" & vbCrLf
-            Sql_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Sql_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Sql_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Sql_ &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Sql_ &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Sql_ &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Sql_ &= "AND (A.RowID <> @RowID)" & vbCrLf
             Sql_ &= vbCrLf
             Connection_.Open()

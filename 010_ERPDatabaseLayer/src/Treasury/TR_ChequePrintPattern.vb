@@ -348,9 +348,9 @@ Namespace Treasury
                 Sql &= "SELECT COUNT(*) " & vbCrLf
                 Sql &= "FROM TR_ChequePrintPattern A" & vbCrLf
                 Sql &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                Sql &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-                Sql &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-                Sql &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+                Sql &= "AND ((A.RowName = @RowName)" & vbCrLf
+                Sql &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                Sql &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 Sql &= "AND (A.RowID <> @RowID)" & vbCrLf
                 Sql &= "" & vbCrLf
 

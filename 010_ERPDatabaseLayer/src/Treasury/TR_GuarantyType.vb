@@ -324,9 +324,9 @@ Public Class TR_GuarantyType
             mCommandText += "FROM TR_GuarantyType A" & ControlChars.CrLf
             mCommandText += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & ControlChars.CrLf
             mCommandText += "AND (A.TR_Fix_GuarantyTypeCategory_ID = @TR_Fix_GuarantyTypeCategory_ID)" & ControlChars.CrLf
-            mCommandText += "AND ((A.RowName LIKE N'' + @RowName + '')" & ControlChars.CrLf
-            mCommandText += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & ControlChars.CrLf
-            mCommandText += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & ControlChars.CrLf
+            mCommandText += "AND ((A.RowName = @RowName)" & ControlChars.CrLf
+            mCommandText += "OR (A.RowName = @RowName_Farsi)" & ControlChars.CrLf
+            mCommandText += "OR (A.RowName = @RowName_Arabic))" & ControlChars.CrLf
             mCommandText += "AND (A.RowID <> @RowID)" & ControlChars.CrLf
             mCommandText += ControlChars.CrLf
             mSqlConnection.Open()

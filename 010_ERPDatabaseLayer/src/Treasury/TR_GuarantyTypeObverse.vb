@@ -283,9 +283,9 @@ Public Class TR_GuarantyTypeObverse
             SqlText += "FROM TR_GuarantyTypeObverse A" & vbCrLf
             SqlText += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             SqlText += "AND (A.TR_Fix_GuarantyTypeCategory_ID = @TR_Fix_GuarantyTypeCategory_ID)" & vbCrLf
-            SqlText += "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            SqlText += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            SqlText += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            SqlText += "AND ((A.RowName = @RowName)" & vbCrLf
+            SqlText += "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            SqlText += "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             SqlText += "AND (A.RowID <> @RowID)" & vbCrLf
             SqlText += "" & vbCrLf
             Connection_.Open()

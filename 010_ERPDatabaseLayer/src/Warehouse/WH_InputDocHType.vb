@@ -338,9 +338,9 @@ Public Class WH_InputDocHType
             Sql_ &= "SELECT COUNT(*) " & vbNewLine
             Sql_ &= "FROM WH_InputDocHType A" & vbNewLine
             Sql_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            Sql_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            Sql_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            Sql_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            Sql_ &= "AND ((A.RowName = @RowName)" & vbNewLine
+            Sql_ &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            Sql_ &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             Sql_ &= "AND (A.RowID <> @RowID)" & vbNewLine
             Sql_ &= "" & vbNewLine
 

@@ -324,9 +324,9 @@ Public Class WH_OutputDocHType
             Query &= "FROM WH_OutputDocHType A" & vbCrLf
 
             Query &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Query &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Query &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Query &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Query &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Query &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Query &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
             Query &= "AND (A.RowID <> @RowID)" & vbCrLf
             Query &= "" & vbCrLf

@@ -260,9 +260,9 @@ Public Class WH_OutputDocHTypeAccounting
             SqlStr_ &= "SELECT COUNT(*) " & ControlChars.CrLf
             SqlStr_ &= "FROM " & TableName_ & " A" & ControlChars.CrLf
             SqlStr_ &= "WHERE (A." & GN_Company_ID & " = @" & GN_Company_ID & ")" & ControlChars.CrLf
-            SqlStr_ &= "AND ((A." & RowName & " LIKE N'' + @" & RowName & " + '')" & ControlChars.CrLf
-            SqlStr_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Farsi" & " + '')" & ControlChars.CrLf
-            SqlStr_ &= "OR (A." & RowName & " LIKE N'' + @" & RowName & "_Arabic" & " + ''))" & ControlChars.CrLf
+            SqlStr_ &= "AND ((A." & RowName & " = @" & RowName & ")" & ControlChars.CrLf
+            SqlStr_ &= "OR (A." & RowName & " = @" & RowName & "_Farsi" & ")" & ControlChars.CrLf
+            SqlStr_ &= "OR (A." & RowName & " = @" & RowName & "_Arabic" & "))" & ControlChars.CrLf
             SqlStr_ &= "AND (A." & RowID & " <> @" & RowID & ")" & ControlChars.CrLf
             SqlStr_ &= "" & ControlChars.CrLf
 

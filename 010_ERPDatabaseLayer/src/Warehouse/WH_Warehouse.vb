@@ -322,9 +322,9 @@ Public Class WH_Warehouse
             SqlTxt_ &= "SELECT COUNT(*) " & vbNewLine
             SqlTxt_ &= "FROM WH_Warehouse A" & vbNewLine
             SqlTxt_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
-            SqlTxt_ &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbNewLine
-            SqlTxt_ &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbNewLine
-            SqlTxt_ &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbNewLine
+            SqlTxt_ &= "AND ((A.RowName = @RowName)" & vbNewLine
+            SqlTxt_ &= "OR (A.RowName = @RowName_Farsi)" & vbNewLine
+            SqlTxt_ &= "OR (A.RowName = @RowName_Arabic))" & vbNewLine
             SqlTxt_ &= "AND (A.RowID <> @RowID)" & vbNewLine
             SqlTxt_ &= vbNewLine
 

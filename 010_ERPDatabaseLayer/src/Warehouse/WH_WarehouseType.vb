@@ -311,9 +311,9 @@ Public Class WH_WarehouseType
             strSql &= "FROM WH_WarehouseType A" & vbCrLf
             strSql &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
 
-            strSql &= "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            strSql &= "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            strSql &= "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            strSql &= "AND ((A.RowName = @RowName)" & vbCrLf
+            strSql &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            strSql &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
 
             strSql &= "AND (A.RowID <> @RowID)" & vbCrLf
             strSql &= "" & vbCrLf

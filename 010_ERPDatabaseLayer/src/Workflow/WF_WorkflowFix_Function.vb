@@ -351,9 +351,9 @@ Public Class WF_WorkflowFix_Function
             Qry_ += "FROM WF_WorkflowFix_Function A" & vbCrLf
             Qry_ += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             Qry_ += "AND (A.WF_Workflow_ID = @WF_Workflow_ID)" & vbCrLf
-            Qry_ += "AND ((A.RowName LIKE N'' + @RowName + '')" & vbCrLf
-            Qry_ += "OR (A.RowName LIKE N'' + @RowName_Farsi + '')" & vbCrLf
-            Qry_ += "OR (A.RowName LIKE N'' + @RowName_Arabic + ''))" & vbCrLf
+            Qry_ += "AND ((A.RowName = @RowName)" & vbCrLf
+            Qry_ += "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Qry_ += "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Qry_ += "AND (A.RowID <> @RowID)" & vbCrLf
             Qry_ += vbCrLf
 
