@@ -60,10 +60,12 @@ Public Class BN_Fix_LoanType2
             Err_.ErrDesc = Ex.Message
             Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrNumber = Err.Number
             Err_.ErrDesc = Err.Description
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Command_SelectAll.Dispose()
             DA_.Dispose()
@@ -101,10 +103,12 @@ Public Class BN_Fix_LoanType2
             Err_.ErrDesc = Ex.Message
             Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrNumber = Err.Number
             Err_.ErrDesc = Err.Description
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Command_Select.Dispose()
             DA_.Dispose()
