@@ -71,12 +71,14 @@ Public Class BN_Fix_LoanWageType
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(SqlExc.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Cmd_.Dispose()
             DtAdpt_.Dispose()
@@ -121,12 +123,14 @@ Public Class BN_Fix_LoanWageType
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(SqlExc.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Cmd_.Dispose()
             DtAdpt_.Dispose()
