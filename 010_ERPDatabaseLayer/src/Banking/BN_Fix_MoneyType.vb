@@ -84,6 +84,7 @@ Public Class BN_Fix_MoneyType
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
 
+        If DtSet_.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DtSet_.Tables(0)
     End Function
 
@@ -135,6 +136,7 @@ Public Class BN_Fix_MoneyType
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
 
+        If DtSet_.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DtSet_.Tables(0)
     End Function
 
