@@ -113,7 +113,7 @@ Public Class BN_Functions
             SQL_Str += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             SQL_Str += "AND (L.IsSettlement = 'False')" & vbCrLf
             SQL_Str += "AND (A.LoanUsanceFDate BETWEEN @FDate_1 AND @FDate_2)" & vbCrLf
-            SQL_Str += "AND (A.MustPaidTot > (SELECT SUM(LP.LoanPaymentTot) FROM BN_LoanPayment LP WHERE (LP.BN_Loan_ID = A.BN_Loan_ID)))" & vbCrLf
+            SQL_Str += "AND (A.MustPaidTot > (SELECT ISNULL(SUM(LP.LoanPaymentTot),0) FROM BN_LoanPayment LP WHERE (LP.BN_Loan_ID = A.BN_Loan_ID)))" & vbCrLf
             SQL_Str += Where_ & vbCrLf
             SQL_Str += "" & vbCrLf
 
