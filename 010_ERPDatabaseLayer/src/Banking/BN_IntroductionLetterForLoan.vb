@@ -232,6 +232,7 @@ Public Class BN_IntroductionLetterForLoan
 
         End Try
 
+        If Ds_.Tables.Count = 0 Then Return New DataTable
         Return Ds_.Tables(0)
 
     End Function
@@ -397,6 +398,7 @@ Public Class BN_IntroductionLetterForLoan
 
         End Try
 
+        If Ds_.Tables.Count = 0 Then Return New DataTable
         Return Ds_.Tables(0)
 
     End Function
