@@ -213,6 +213,7 @@ Namespace Banking
                 End If
             End Try
 
+            If dataset_.Tables.Count = 0 Then Return New DataTable
             Return dataset_.Tables(0)
         End Function
 
@@ -336,6 +337,7 @@ Namespace Banking
                 End If
             End Try
 
+            If dataset_.Tables.Count = 0 Then Return New DataTable
             Return dataset_.Tables(0)
         End Function
 
@@ -528,6 +530,11 @@ Namespace Banking
                 End If
 
             Catch ex As Exception
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = CStr(Err.Number)
+                    .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Get_EarlyDaysCount_Or_DelayDaysCount"
+                End With
             End Try
             Return returnValue
         End Function
