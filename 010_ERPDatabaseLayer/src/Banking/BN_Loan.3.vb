@@ -66,12 +66,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_RowIDs_By_BN_Account_ID"
                 End With
+                Throw
             Catch exp As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_RowIDs_By_BN_Account_ID"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 adapt_.Dispose()
@@ -139,12 +141,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_RowIDs_By_BN_Account_ID_Sponsered"
                 End With
+                Throw
             Catch exp As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_RowIDs_By_BN_Account_ID_Sponsered"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 adapt_.Dispose()
@@ -215,12 +219,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_All_By_BN_LoanRequestD_ID"
                 End With
+                Throw
             Catch exp As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_All_By_BN_LoanRequestD_ID"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 adapt_.Dispose()
@@ -301,12 +307,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_For_Add_LoanPayment"
                 End With
+                Throw
             Catch exp As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_For_Add_LoanPayment"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 adapt_.Dispose()
@@ -392,12 +400,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_DaftarMoein"
                 End With
+                Throw
             Catch exp As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_DaftarMoein"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 adapt_.Dispose()
