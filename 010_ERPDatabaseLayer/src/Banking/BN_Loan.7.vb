@@ -452,6 +452,7 @@ Partial Public Class BN_Loan
 
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
 
     End Function
