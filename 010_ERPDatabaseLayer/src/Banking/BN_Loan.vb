@@ -263,18 +263,19 @@ Namespace Banking
                 ' مبلغ وام
                 Dim PaidTot_ As Decimal = LoanTot_
                 Dim DueTot_ As Decimal = LoanTot_
-                ' This branch differs from Insert_ for fee type 2: PaidTot also becomes LoanTot +
-                ' WageTot (1,040,000 for 1,000,000 at 4 percent), and PaymentTot is not recomputed
-                ' from DueTot, so it stays LoanTot / PaymentCount (100,000 for 10 payments) or
-                ' NULL.
+                ' This branch matches Insert_ for fee type 2: PaidTot stays LoanTot, DueTot becomes
+                ' LoanTot + WageTot (1,040,000 for 1,000,000 at 4 percent), and PaymentTot is
+                ' recomputed from DueTot (104,000 for 10 payments).
                 If BN_Fix_LoanWageType_ID_ = 1 Then
                     ' با احتساب کارمزد
                     PaidTot_ = LoanTot_ - WageTot_
                     DueTot_ = LoanTot_
                 ElseIf BN_Fix_LoanWageType_ID_ = 2 Then
                     ' بدون کارمزد
-                    PaidTot_ = LoanTot_ + WageTot_
+                    PaidTot_ = LoanTot_
                     DueTot_ = LoanTot_ + WageTot_
+                    'ميزان قسط
+                    PaymentTot_ = DueTot_ / PaymentCount_
                 End If
 
                 Dim mFields() As Object = {BN_Fix_LoanType_ID, BN_Fix_LoanType2_ID, BN_Fix_LoanWageType_ID, BN_LoanFor_ID _
