@@ -623,6 +623,7 @@ Namespace Banking
                 End If
             End Try
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
 
         End Function
@@ -716,6 +717,7 @@ Namespace Banking
                 End If
             End Try
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
 
         End Function
@@ -825,6 +827,7 @@ Namespace Banking
                 End If
             End Try
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
 
         End Function
