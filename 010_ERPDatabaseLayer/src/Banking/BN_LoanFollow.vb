@@ -314,6 +314,7 @@ Namespace Banking
                 Da_.Dispose()
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -392,6 +393,7 @@ Namespace Banking
                 Da_.Dispose()
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -488,6 +490,7 @@ Namespace Banking
                 Da_.Dispose()
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
