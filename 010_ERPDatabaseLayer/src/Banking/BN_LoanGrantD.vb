@@ -185,6 +185,7 @@ Public Class BN_LoanGrantD
             Adapter.Dispose()
             If Connection.State = ConnectionState.Open Then Connection.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return ds.Tables(0)
     End Function
 
@@ -278,6 +279,7 @@ AND (A.BN_LoanGrantH_ID = @BN_LoanGrantH_ID)
             If Connection.State = ConnectionState.Open Then Connection.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return ds.Tables(0)
     End Function
 
