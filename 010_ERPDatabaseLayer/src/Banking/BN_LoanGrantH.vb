@@ -248,6 +248,7 @@ Namespace Banking
                 If Connection.State = ConnectionState.Open Then Connection.Close()
                 Connection = Nothing
             End Try
+            If DS.Tables.Count = 0 Then Return New DataTable
             Return DS.Tables(0)
         End Function
         Public Function Select_All(ByVal IsActive_ As Enums.IsActive, ByVal BN_Account_ID_ As Long _
@@ -291,7 +292,7 @@ Namespace Banking
                 Sql_Select += "LEFT JOIN BN_Customer C ON BAO.BN_Customer_ID = C.RowID" & vbCrLf
                 Sql_Select += "LEFT JOIN GN_Person P ON C.GN_Person_ID = P.RowID" & vbCrLf
                 Sql_Select += "LEFT JOIN SC_UserInfo U1 ON A.InsertedBy = U1.RowID" & vbCrLf
-                Sql_Select += "LEFT JOIN SC_UserInfo U2 ON LRD.UpdatedBy = U2.RowID" & vbCrLf
+                Sql_Select += "LEFT JOIN SC_UserInfo U2 ON A.UpdatedBy = U2.RowID" & vbCrLf
 
                 Sql_Select += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
                 If Not BN_Account_ID_ = -1 Then
@@ -349,6 +350,7 @@ Namespace Banking
                 If Connection.State = ConnectionState.Open Then Connection.Close()
                 Connection = Nothing
             End Try
+            If DS.Tables.Count = 0 Then Return New DataTable
             Return DS.Tables(0)
         End Function
         Public Function IsUnique_BN_LoanRequestD_ID(ByVal BN_LoanRequestD_ID_ As Long, ByVal RowID_ As Long) As Boolean
