@@ -484,7 +484,7 @@ Public Class BN_LoanPayment
             DA_.Dispose()
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
-        Return DS_.Tables(0)
+        Return If(DS_.Tables.Count > 0, DS_.Tables(0), New DataTable)
     End Function
 
     Public Function Select_All(ByVal IsActive_ As Enums.IsActive, _
@@ -562,7 +562,7 @@ Public Class BN_LoanPayment
             Da_.Dispose()
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
-        Return Ds_.Tables(0)
+        Return If(Ds_.Tables.Count > 0, Ds_.Tables(0), New DataTable)
     End Function
 
     Public Function DaftarRozname(ByVal IsActive_ As Enums.IsActive, _
@@ -662,7 +662,7 @@ Public Class BN_LoanPayment
             Da_.Dispose()
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
-        Return Ds_.Tables(0)
+        Return If(Ds_.Tables.Count > 0, Ds_.Tables(0), New DataTable)
     End Function
 
     Public Function DailySummurize(ByVal IsActive_ As Enums.IsActive, _
@@ -758,7 +758,7 @@ Public Class BN_LoanPayment
             Da_.Dispose()
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
-        Return Ds_.Tables(0)
+        Return If(Ds_.Tables.Count > 0, Ds_.Tables(0), New DataTable)
     End Function
 
     Public Function Get_Sum_LoanPaymentTot(ByVal BN_Loan_ID_ As Int64) As Decimal
@@ -1165,7 +1165,7 @@ Public Class BN_LoanPayment
             Da_.Dispose()
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
-        Return Ds_.Tables(0)
+        Return If(Ds_.Tables.Count > 0, Ds_.Tables(0), New DataTable)
     End Function
 
     Public Function Select_TR_BankAccount_ID(ByVal TableName_Where As String, ByVal Where_ As String) As DataTable
@@ -1219,7 +1219,7 @@ Public Class BN_LoanPayment
             Da_.Dispose()
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
-        Return Ds_.Tables(0)
+        Return If(Ds_.Tables.Count > 0, Ds_.Tables(0), New DataTable)
     End Function
 
 
