@@ -275,7 +275,7 @@ Public Class BN_LoanRequestD
             Da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
-        Return Ds.Tables(0)
+        Return If(Ds.Tables.Count > 0, Ds.Tables(0), Dt)
     End Function
 
 
@@ -364,7 +364,7 @@ Public Class BN_LoanRequestD
             Da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
-        Return Ds.Tables(0)
+        Return If(Ds.Tables.Count > 0, Ds.Tables(0), Dt)
     End Function
 
 
