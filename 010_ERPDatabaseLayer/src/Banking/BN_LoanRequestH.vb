@@ -400,6 +400,7 @@ Public Class BN_LoanRequestH
             apt.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -500,6 +501,7 @@ Public Class BN_LoanRequestH
             apt.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -961,6 +963,7 @@ Public Class BN_LoanRequestH
             apt.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
