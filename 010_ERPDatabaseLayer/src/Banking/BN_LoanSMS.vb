@@ -217,6 +217,7 @@ Public Class BN_LoanSMS
             If Cnn_.State = ConnectionState.Open Then Cnn_.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -315,6 +316,7 @@ Public Class BN_LoanSMS
             If Cnn_.State = ConnectionState.Open Then Cnn_.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
 
     End Function
