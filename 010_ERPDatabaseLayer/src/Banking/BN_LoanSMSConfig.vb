@@ -234,6 +234,7 @@ Namespace Banking
                 da.Dispose()
                 If cn.State = ConnectionState.Open Then cn.Close()
             End Try
+            If dc.Tables.Count = 0 Then Return New DataTable
             Return dc.Tables(0)
         End Function
 #End Region
@@ -266,6 +267,7 @@ Namespace Banking
                 da.Dispose()
                 If cn.State = ConnectionState.Open Then cn.Close()
             End Try
+            If dc.Tables.Count = 0 Then Return New DataTable
             Return dc.Tables(0)
         End Function
 #End Region
