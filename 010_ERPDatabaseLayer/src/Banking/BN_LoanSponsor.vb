@@ -363,12 +363,14 @@ Namespace Banking
 					.ErrNumber = Err.Number & "/" & ex.ErrorCode
 					.ErrRutine = ClassFullName_ & "Select_By_RowID"
 				End With
+				Throw
 			Catch ex As System.Exception
 				With ERP_Common.PublicVariables.Err_
 					.ErrDesc = Err.Description
 					.ErrNumber = Err.Number
 					.ErrRutine = ClassFullName_ & "Select_By_RowID"
 				End With
+				Throw
 			Finally
 				SP.Dispose()
 				Da_.Dispose()
@@ -456,12 +458,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As System.Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 SP.Dispose()
                 Da_.Dispose()
