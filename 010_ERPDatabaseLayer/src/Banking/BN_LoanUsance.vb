@@ -297,7 +297,7 @@ Public Class BN_LoanUsance
             AdptMain.Dispose()
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
-        Return Tbl.Tables(0)
+        Return If(Tbl.Tables.Count > 0, Tbl.Tables(0), New DataTable)
     End Function
     Public Function Select_All(ByVal IsActive_ As Enums.IsActive,
                                ByVal BN_Loan_ID_ As Int64,
@@ -361,7 +361,7 @@ Public Class BN_LoanUsance
             AdptMain.Dispose()
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
-        Return Tbl.Tables(0)
+        Return If(Tbl.Tables.Count > 0, Tbl.Tables(0), New DataTable)
 
     End Function
     Public Function Select_For_Dirkard_1(ByVal IsActive_ As Enums.IsActive,
@@ -431,7 +431,7 @@ Public Class BN_LoanUsance
             AdptMain.Dispose()
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
-        Return Tbl.Tables(0)
+        Return If(Tbl.Tables.Count > 0, Tbl.Tables(0), New DataTable)
 
     End Function
     Public Function IsUnique_LoanUsanceNumber(ByVal LoanUsanceNumber_ As Int64,
