@@ -232,6 +232,7 @@ Namespace Banking
                                 ByVal InsertedBy_ As Long, _
                                 ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -530,6 +531,7 @@ Namespace Banking
             ByVal FDate_2_ As String, _
             ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -570,7 +572,7 @@ Namespace Banking
                     Str_SelectCmd &= "AND (A.LoanUsanceFDate <= @FDate_2)" & vbNewLine
                 End If
                 Str_SelectCmd &= ")V" & vbNewLine
-                Str_SelectCmd &= "WHERE (V.MustPaidTot > V.Sum_LoanPaymentTot)" & vbNewLine
+                Str_SelectCmd &= "WHERE (V.MustPaidTot > ISNULL(V.Sum_LoanPaymentTot,0))" & vbNewLine
                 Str_SelectCmd &= "" & vbNewLine
 
                 Dim szQuery As String = ""
@@ -627,6 +629,7 @@ Namespace Banking
             ByVal FDate_2_ As String, _
             ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -720,6 +723,7 @@ Namespace Banking
        ByVal FDate_2_ As String, _
        ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -818,6 +822,7 @@ Namespace Banking
         ByVal FDate_2_ As String, _
         ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -905,6 +910,7 @@ Namespace Banking
         ByVal FDate_2_ As String, _
         ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -1026,6 +1032,7 @@ Namespace Banking
         ByVal FDate_2_ As String, _
         ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -1169,6 +1176,7 @@ Namespace Banking
 
         Public Function BN_Account_IntroductionLetterForLoan_01(ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -1271,6 +1279,7 @@ Namespace Banking
 
         Public Function BN_AccountTransaction_Negative_RemainedPrice(ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
+            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
