@@ -163,6 +163,7 @@ Namespace Banking
                 da.Dispose()
                 If Connection.State = ConnectionState.Open Then Connection.Close()
             End Try
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
 
@@ -251,6 +252,7 @@ Namespace Banking
                 If Connection.State = ConnectionState.Open Then Connection.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
 
@@ -338,6 +340,7 @@ Namespace Banking
                 If Connection.State = ConnectionState.Open Then Connection.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
         End Function
 #End Region
