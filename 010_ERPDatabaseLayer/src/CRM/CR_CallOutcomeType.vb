@@ -236,6 +236,7 @@ Public Class CR_CallOutcomeType
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
     
@@ -320,6 +321,7 @@ Public Class CR_CallOutcomeType
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
     
@@ -400,6 +402,7 @@ Public Class CR_CallOutcomeType
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
     
