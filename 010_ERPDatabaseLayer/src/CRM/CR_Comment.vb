@@ -262,6 +262,9 @@ Public Class CR_Comment
                 Connection.Close()
             End If
         End Try
+        If DS.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return DS.Tables(0)
     End Function
 
@@ -369,8 +372,10 @@ Public Class CR_Comment
             ' Get_InsertedBy returns -1 when the row or value is missing, so a missing owner never
             ' matches the current user.
             If Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID Then
-                Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
-                               "شما مجوز ویرایش دیدگاه های سایر کاربرها را ندارید"
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then
+                    Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+                                   "شما مجوز ویرایش دیدگاه های سایر کاربرها را ندارید"
+                End If
             Else
                 RetVal = True
             End If
@@ -397,8 +402,10 @@ Public Class CR_Comment
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         ElseIf General.Functions.IsAccess(98007, False) = False Then
             If Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID Then
-                Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
-                               "شما مجوز حذف دیدگاه های سایر کاربرها را ندارید"
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then
+                    Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+                                   "شما مجوز حذف دیدگاه های سایر کاربرها را ندارید"
+                End If
             Else
                 RetVal = True
             End If
