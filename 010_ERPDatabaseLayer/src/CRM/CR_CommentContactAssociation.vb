@@ -279,6 +279,7 @@ Public Class CR_CommentContactAssociation
             If Cn_Temp.State = ConnectionState.Open Then Cn_Temp.Close()
         End Try
 
+        If Ds_Temp.Tables.Count = 0 Then Ds_Temp.Tables.Add()
         Return Ds_Temp.Tables(0)
 
     End Function
@@ -361,6 +362,7 @@ Public Class CR_CommentContactAssociation
             If Cn_Temp.State = ConnectionState.Open Then Cn_Temp.Close()
         End Try
 
+        If Ds_Temp.Tables.Count = 0 Then Ds_Temp.Tables.Add()
         Return Ds_Temp.Tables(0)
 
     End Function
@@ -439,6 +441,7 @@ Public Class CR_CommentContactAssociation
             If Cn_Temp.State = ConnectionState.Open Then Cn_Temp.Close()
         End Try
 
+        If Ds_Temp.Tables.Count = 0 Then Ds_Temp.Tables.Add()
         Return Ds_Temp.Tables(0)
 
     End Function
@@ -597,7 +600,7 @@ Public Class CR_CommentContactAssociation
 
             ' چک کردن امکان ویرایش
             Dim Db_ As New CR_Comment
-            If Db_.CanEdit(p_CR_Comment_ID, True) Then
+            If Db_.CanEdit(p_CR_Comment_ID, False) Then
                 CanEdit = True
             End If
         End If
@@ -625,7 +628,7 @@ Public Class CR_CommentContactAssociation
 
             ' چک کردن امکان حذف
             Dim Db_ As New CR_Comment
-            If Db_.CanDelete(p_CR_Comment_ID, True) Then
+            If Db_.CanDelete(p_CR_Comment_ID, False) Then
                 CanDelete = True
             End If
 
