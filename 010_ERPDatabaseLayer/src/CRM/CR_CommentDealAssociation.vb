@@ -325,6 +325,7 @@ Namespace CRM
 
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
 
         End Function
@@ -422,6 +423,7 @@ Namespace CRM
 
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
 
         End Function
@@ -515,6 +517,7 @@ Namespace CRM
 
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
 
         End Function
@@ -693,7 +696,7 @@ Namespace CRM
                 Dim CR_Comment_ID_ As Long = Get_CR_Comment_ID(RowID_)
 
                 Dim ManyBL As New CR_Comment
-                If ManyBL.CanEdit(CR_Comment_ID_, True) = True Then
+                If ManyBL.CanEdit(CR_Comment_ID_, False) = True Then
                     Result_ = True
                 End If
 
@@ -721,7 +724,7 @@ Namespace CRM
                 Dim CR_Comment_ID_ As Long = Get_CR_Comment_ID(RowID_)
 
                 Dim ManyBL As New CR_Comment
-                If ManyBL.CanDelete(CR_Comment_ID_, True) = True Then
+                If ManyBL.CanDelete(CR_Comment_ID_, False) = True Then
                     Result_ = True
                 End If
 
