@@ -428,6 +428,8 @@ Public Class CR_CommentLogAssociation
 
       Finally
 
+         If DS.Tables.Count = 0 Then DS.Tables.Add(New DataTable)
+
          Command.Dispose()
          DA.Dispose()
          If Connection.State = ConnectionState.Open Then Connection.Close()
@@ -518,6 +520,8 @@ Public Class CR_CommentLogAssociation
          End With
 
       Finally
+
+         If DS.Tables.Count = 0 Then DS.Tables.Add(New DataTable)
 
          Command.Dispose()
          DA.Dispose()
@@ -706,7 +710,7 @@ Public Class CR_CommentLogAssociation
             Dim CommentObj As CR_Comment
             Dim CR_Comment_ID_ As Int64 = Get_CR_Comment_ID(RowID_)
             CommentObj = New CR_Comment
-            If CommentObj.CanEdit(CR_Comment_ID_, True) Then CanEdit = True
+            If CommentObj.CanEdit(CR_Comment_ID_, False) Then CanEdit = True
 
       End If
 
@@ -724,7 +728,7 @@ Public Class CR_CommentLogAssociation
          Dim CommentObj As CR_Comment
          Dim CR_Comment_ID_ As Int64 = Get_CR_Comment_ID(RowID_)
          CommentObj = New CR_Comment
-         If CommentObj.CanDelete(CR_Comment_ID_, True) Then CanDelete = True
+         If CommentObj.CanDelete(CR_Comment_ID_, False) Then CanDelete = True
 
       End If
 
