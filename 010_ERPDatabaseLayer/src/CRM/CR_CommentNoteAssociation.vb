@@ -267,6 +267,7 @@ Public Class CR_CommentNoteAssociation
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -354,6 +355,7 @@ Public Class CR_CommentNoteAssociation
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -437,6 +439,7 @@ Public Class CR_CommentNoteAssociation
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -584,7 +587,7 @@ Public Class CR_CommentNoteAssociation
         Else
             Dim _CR_Comment_ID As Int64 = Get_CR_Comment_ID(RowID_)
             Dim ObjSection As New CR_Comment
-            If ObjSection.CanEdit(_CR_Comment_ID, True) Then CanEdit = True
+            If ObjSection.CanEdit(_CR_Comment_ID, False) Then CanEdit = True
         End If
 
         If Not CanEdit And IsShowErrMsg_ Then PublicVariables.Err_.MsgErr()
@@ -599,7 +602,7 @@ Public Class CR_CommentNoteAssociation
         Else
             Dim _CR_Comment_ID As Int64 = Get_CR_Comment_ID(RowID_)
             Dim ObjSection As New CR_Comment
-            If ObjSection.CanDelete(_CR_Comment_ID, True) Then CanDelete = True
+            If ObjSection.CanDelete(_CR_Comment_ID, False) Then CanDelete = True
         End If
 
         If Not CanDelete And IsShowErrMsg_ Then PublicVariables.Err_.MsgErr()
