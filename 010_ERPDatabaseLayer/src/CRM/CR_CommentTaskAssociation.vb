@@ -270,7 +270,7 @@ Public Class CR_CommentTaskAssociation
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
-        Return ds.Tables(0)
+        Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable)
     End Function
     Public Function Select_All(ByVal IsActive_ As Enums.IsActive _
             , ByVal CR_Task_ID_ As Long _
@@ -350,7 +350,7 @@ Public Class CR_CommentTaskAssociation
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
-        Return ds.Tables(0)
+        Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable)
 
     End Function
 
@@ -426,7 +426,7 @@ Public Class CR_CommentTaskAssociation
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
-        Return ds.Tables(0)
+        Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable)
 
     End Function
 
@@ -561,7 +561,7 @@ Public Class CR_CommentTaskAssociation
         Else
             Dim MyCR_Comment_ID_ As Long = Get_CR_Comment_ID(RowID_)
             Dim MyCR_Comment_ As New CR_Comment
-            If MyCR_Comment_.CanEdit(MyCR_Comment_ID_, True) Then
+            If MyCR_Comment_.CanEdit(MyCR_Comment_ID_, False) Then
                 CanEdit = True
             End If
         End If
@@ -578,7 +578,7 @@ Public Class CR_CommentTaskAssociation
         Else
             Dim MyCR_Comment_ID_ As Long = Get_CR_Comment_ID(RowID_)
             Dim MyCR_Comment_ As New CR_Comment
-            If MyCR_Comment_.CanDelete(MyCR_Comment_ID_, True) Then
+            If MyCR_Comment_.CanDelete(MyCR_Comment_ID_, False) Then
                 CanDelete = True
             End If
         End If
