@@ -278,6 +278,9 @@ Public Class CR_CommentTicketAssociation
                 cn.Close()
             End If
         End Try
+        If ds.Tables.Count = 0 Then
+            ds.Tables.Add(New DataTable)
+        End If
         Return ds.Tables(0)
     End Function
 
@@ -592,7 +595,7 @@ Public Class CR_CommentTicketAssociation
 
         Dim CR_Comment_ID_ As Long = Get_CR_Comment_ID(RowID_)
         Dim CR_Comment_ As New CR_Comment
-        If CR_Comment_.CanEdit(CR_Comment_ID_, True) = True Then
+        If CR_Comment_.CanEdit(CR_Comment_ID_, False) = True Then
             I_CanEdit_CanDelete = True
         End If
 ExitFunction:
@@ -614,7 +617,7 @@ ExitFunction:
 
         Dim CR_Comment_ID_ As Long = Get_CR_Comment_ID(RowID_)
         Dim CR_Comment_ As New CR_Comment
-        If CR_Comment_.CanDelete(CR_Comment_ID_, True) = True Then
+        If CR_Comment_.CanDelete(CR_Comment_ID_, False) = True Then
             I_CanEdit_CanDelete = True
         End If
 ExitFunction:
