@@ -399,6 +399,7 @@ Namespace CRM
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Dt_.Tables.Count = 0 Then Return New DataTable
             Return Dt_.Tables(0)
         End Function
 
