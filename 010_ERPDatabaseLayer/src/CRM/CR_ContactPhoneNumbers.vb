@@ -280,6 +280,7 @@ Public Class CR_ContactPhoneNumbers
 
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
 
     End Function
@@ -370,6 +371,7 @@ Public Class CR_ContactPhoneNumbers
 
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
@@ -456,6 +458,7 @@ Public Class CR_ContactPhoneNumbers
 
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
@@ -537,6 +540,7 @@ Public Class CR_ContactPhoneNumbers
 
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
@@ -787,7 +791,7 @@ Public Class CR_ContactPhoneNumbers
         ElseIf General.Functions.IsAccess(98002, False) = False Then
             ''check for owner 
             If Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-                PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & _
+                If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & _
                                                "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
             Else
                 CanEdit = True
@@ -817,7 +821,7 @@ Public Class CR_ContactPhoneNumbers
         ElseIf General.Functions.IsAccess(98005, False) = False Then
             ''check for owner 
             If Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-                PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & _
+                If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & _
                                                "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
             Else
                 CanDelete = True
