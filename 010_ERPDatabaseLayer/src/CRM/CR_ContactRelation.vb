@@ -236,6 +236,7 @@ Public Class CR_ContactRelation
             MyDataAdapter.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If MyDataset.Tables.Count = 0 Then Return New DataTable
         Return MyDataset.Tables(0)
     End Function
 
@@ -307,6 +308,7 @@ Public Class CR_ContactRelation
             MyDataAdapter.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If MyDataset.Tables.Count = 0 Then Return New DataTable
         Return MyDataset.Tables(0)
     End Function
 
@@ -622,7 +624,7 @@ Public Class CR_ContactRelation
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         ElseIf Not General.Functions.IsAccess(98002, False) AndAlso Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID Then
-            Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
         Else
             CanEdit = True
         End If
@@ -635,7 +637,7 @@ Public Class CR_ContactRelation
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         ElseIf Not General.Functions.IsAccess(98005, False) AndAlso Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID Then
-            Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
         Else
             CanDelete = True
         End If
