@@ -400,7 +400,7 @@ Public Class CR_Deal
             If cnn.State = ConnectionState.Open Then cnn.Close()
         End Try
 
-        Return Dt.Tables(0)
+        Return If(Dt.Tables.Count > 0, Dt.Tables(0), New DataTable)
     End Function
 
 
@@ -642,10 +642,10 @@ Public Class CR_Deal
             RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@CR_LostReason_ID", CR_LostReason_ID_), "")
             RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@CR_OriginalSource_ID", CR_OriginalSource_ID_), "")
             RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@CR_Fix_PriorityType_ID", CR_Fix_PriorityType_ID_), "")
-            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@FDate_1", "'" & FDate_1_ & "'"), "")
-            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@FDate_2", "'" & FDate_2_ & "'"), "")
-            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@DocNo_1", DocNo_1_), "")
-            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@DocNo_2", DocNo_2_), "")
+            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@FDate_1", "'" & (FDate_1_ & "").Replace("'", "''") & "'"), "")
+            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@FDate_2", "'" & (FDate_2_ & "").Replace("'", "''") & "'"), "")
+            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@DocNo_1", "N'" & (DocNo_1_ & "").Replace("'", "''") & "'"), "")
+            RetVal.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(RetVal.SELECT_.Replace("@DocNo_2", "N'" & (DocNo_2_ & "").Replace("'", "''") & "'"), "")
 
             cnn.Open()
             cmd.Connection = cnn
@@ -748,7 +748,7 @@ Public Class CR_Deal
             If cnn.State = ConnectionState.Open Then cnn.Close()
         End Try
 
-        Return Dt.Tables(0)
+        Return If(Dt.Tables.Count > 0, Dt.Tables(0), New DataTable)
     End Function
 
 
@@ -1296,7 +1296,7 @@ Public Class CR_Deal
         Try
             Dim Query As String = ""
             Query &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            Query &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbCrLf
+            Query &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbCrLf
             Query &= "FROM" & vbCrLf
             Query &= "(" & vbCrLf
             Query &= "SELECT A.RowCode" & vbCrLf
@@ -1338,7 +1338,7 @@ Public Class CR_Deal
             ERP_Common.PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         ElseIf Not (ERP_DatabaseLayer.General.Functions.IsAccess(98012, False)) AndAlso
                Get_SC_UserInfo_ID_DealOwner(RowID_) <> ERP_Common.PublicVariables.CurrentUserInfo_.RowID Then
-            ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf &
+            If String.IsNullOrEmpty(ERP_Common.PublicVariables.Err_.ErrDesc) Then ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf &
                                                       "شما مجوز ویرایش توافقات سایر کاربرها را ندارید"
         Else
             RetVal = True
@@ -1356,7 +1356,7 @@ Public Class CR_Deal
             ERP_Common.PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         ElseIf Not (ERP_DatabaseLayer.General.Functions.IsAccess(98013, False)) AndAlso
                Get_SC_UserInfo_ID_DealOwner(RowID_) <> ERP_Common.PublicVariables.CurrentUserInfo_.RowID Then
-            ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf &
+            If String.IsNullOrEmpty(ERP_Common.PublicVariables.Err_.ErrDesc) Then ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf &
                                                       "شما مجوز حذف توافقات سایر کاربرها را ندارید"
         Else
             RetVal = True
