@@ -388,6 +388,7 @@ Namespace CRM
                 If (Cn_.State = ConnectionState.Open) Then Cn_.Close()
             End Try
 
+            If (Ds_.Tables.Count = 0) Then Ds_.Tables.Add()
             Return (Ds_.Tables(0))
         End Function
 
@@ -500,6 +501,7 @@ Namespace CRM
                 If (Cn_.State = ConnectionState.Open) Then Cn_.Close()
             End Try
 
+            If (Ds_.Tables.Count = 0) Then Ds_.Tables.Add()
             Return (Ds_.Tables(0))
         End Function
 
@@ -595,6 +597,7 @@ Namespace CRM
                 If (Cn_.State = ConnectionState.Open) Then Cn_.Close()
             End Try
 
+            If (Ds_.Tables.Count = 0) Then Ds_.Tables.Add()
             Return (Ds_.Tables(0))
         End Function
 
@@ -1083,7 +1086,7 @@ Namespace CRM
             Else
                 Dim CR_Deal_ID_ As Int64 = Get_CR_Deal_ID(RowID_)
                 Dim Cls_CR_Deal_ As New CR_Deal
-                If (Cls_CR_Deal_.CanEdit(CR_Deal_ID_, True)) Then
+                If (Cls_CR_Deal_.CanEdit(CR_Deal_ID_, False)) Then
                     Result_ = True
                 End If
             End If
@@ -1108,7 +1111,7 @@ Namespace CRM
             Else
                 Dim CR_Deal_ID_ As Int64 = Get_CR_Deal_ID(RowID_)
                 Dim Cls_CR_Deal_ As New CR_Deal
-                If (Cls_CR_Deal_.CanDelete(CR_Deal_ID_, True)) Then
+                If (Cls_CR_Deal_.CanDelete(CR_Deal_ID_, False)) Then
                     Result_ = True
                 End If
             End If
