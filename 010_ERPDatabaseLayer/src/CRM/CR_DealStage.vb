@@ -253,6 +253,7 @@ Namespace CRM
                 Adapter.Dispose()
                 If (Connection.State = ConnectionState.Open) Then Connection.Close()
             End Try
+            If RetVal.Tables.Count = 0 Then Return New DataTable
             Return RetVal.Tables(0)
         End Function
 
@@ -324,6 +325,7 @@ Namespace CRM
                 Adapter.Dispose()
                 If (Connection.State = ConnectionState.Open) Then Connection.Close()
             End Try
+            If RetVal.Tables.Count = 0 Then Return New DataTable
             Return RetVal.Tables(0)
         End Function
         Public Function Select_RowIDsFor_RenumberSortIndex(ByVal IsActive_ As ERP_Common.Enums.IsActive _
@@ -392,6 +394,7 @@ Namespace CRM
                 Adapter.Dispose()
                 If (Connection.State = ConnectionState.Open) Then Connection.Close()
             End Try
+            If RetVal.Tables.Count = 0 Then Return New DataTable
             Return RetVal.Tables(0)
         End Function
 
