@@ -252,6 +252,7 @@ Public Class CR_DealType
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
 
     End Function
@@ -332,6 +333,7 @@ Public Class CR_DealType
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
 
     End Function
@@ -405,6 +407,7 @@ Public Class CR_DealType
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
 
     End Function
