@@ -326,7 +326,7 @@ Namespace CRM
                 If cn_.State = ConnectionState.Open Then cn_.Close()
             End Try
 
-            Return DS_.Tables(0)
+            Return If(DS_.Tables.Count > 0, DS_.Tables(0), DT_)
 
         End Function
 
@@ -409,7 +409,7 @@ Namespace CRM
                 If cn_.State = ConnectionState.Open Then cn_.Close()
             End Try
 
-            Return DS_.Tables(0)
+            Return If(DS_.Tables.Count > 0, DS_.Tables(0), DT_)
 
         End Function
 
@@ -487,7 +487,7 @@ Namespace CRM
                 If cn_.State = ConnectionState.Open Then cn_.Close()
             End Try
 
-            Return DS_.Tables(0)
+            Return If(DS_.Tables.Count > 0, DS_.Tables(0), DT_)
 
         End Function
 
@@ -568,7 +568,7 @@ Namespace CRM
                 If cn_.State = ConnectionState.Open Then cn_.Close()
             End Try
 
-            Return DS_.Tables(0)
+            Return If(DS_.Tables.Count > 0, DS_.Tables(0), DT_)
 
         End Function
 
@@ -735,7 +735,7 @@ Namespace CRM
 
             ElseIf Not General.Functions.IsAccess(ERP_Common.Enums.EnumUserForms.CR_SearchContacts_Edit_All, False) _
             AndAlso Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-                PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+                If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                     "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
             Else
                 Ret_ = True
@@ -760,7 +760,7 @@ Namespace CRM
 
             ElseIf Not General.Functions.IsAccess(ERP_Common.Enums.EnumUserForms.CR_SearchContacts_Delete_All, False) _
             AndAlso Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-                PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+                If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                     "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
             Else
                 Ret_ = True
