@@ -333,7 +333,7 @@ Public Class CR_LeadStatus
             End If
         End Try
         '-------------------------------------------------------------
-        Return MyDataSet_.Tables(0)
+        Return If(MyDataSet_.Tables.Count > 0, MyDataSet_.Tables(0), New DataTable(TableName_))
         '-------------------------------------------------------------
     End Function
 
@@ -414,7 +414,7 @@ Public Class CR_LeadStatus
             End If
         End Try
         '-------------------------------------------------------------
-        Return MyDataSet_.Tables(0)
+        Return If(MyDataSet_.Tables.Count > 0, MyDataSet_.Tables(0), New DataTable(TableName_))
         '-------------------------------------------------------------
     End Function
 
@@ -493,7 +493,7 @@ Public Class CR_LeadStatus
             End If
         End Try
         '-------------------------------------------------------------
-        Return MyDataSet_.Tables(0)
+        Return If(MyDataSet_.Tables.Count > 0, MyDataSet_.Tables(0), New DataTable(TableName_))
         '-------------------------------------------------------------
     End Function
 
