@@ -343,6 +343,7 @@ Public Class CR_Log
             End If
         End Try
 
+        If (DS_.Tables.Count = 0) Then Return New DataTable(TableName_)
         Return DS_.Tables(0)
     End Function
 
@@ -485,8 +486,9 @@ Public Class CR_Log
             ' A -1 from a failed lookup counts as another user's record, unless the current user's
             ' RowID is itself -1.
             If (Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID) Then
-                Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
-                               "شما مجوز ویرایش ثبت وقایع سایر کاربرها را ندارید" : GoTo err_
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+                               "شما مجوز ویرایش ثبت وقایع سایر کاربرها را ندارید"
+                GoTo err_
             End If
         End If
 
@@ -517,8 +519,9 @@ err_:
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد" : GoTo err_
         ElseIf (ERP_DatabaseLayer.General.Functions.IsAccess(ERP_FunctionalAccess.CR_DeleteOtherUserLog_98009, False) = False) Then
             If (Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID) Then
-                Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
-                                  "شما مجوز حذف ثبت وقایع سایر کاربرها را ندارید" : GoTo err_
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+                                  "شما مجوز حذف ثبت وقایع سایر کاربرها را ندارید"
+                GoTo err_
             End If
         End If
         ' Return True skips the err_ block. Code reaching err_ always has CanDelete still False.
