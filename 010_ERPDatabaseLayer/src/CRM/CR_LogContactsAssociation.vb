@@ -244,6 +244,7 @@ Namespace CRM
                 End If
             End Try
 
+            If DS.Tables.Count = 0 Then DS.Tables.Add(New DataTable)
             Select_By_RowID = DS.Tables(0)
         End Function
         '-------------------------------------------------------------
@@ -341,6 +342,7 @@ Namespace CRM
                 End If
             End Try
 
+            If DS.Tables.Count = 0 Then DS.Tables.Add(New DataTable)
             Select_All = DS.Tables(0)
         End Function
         '-------------------------------------------------------------
@@ -558,7 +560,7 @@ Namespace CRM
             Else
                 Dim CR_Log_ID_ As Long = Get_CR_Log_ID(RowID_)
                 Dim obj_ As New CR_Log()
-                If obj_.CanEdit(CR_Log_ID_, True) Then
+                If obj_.CanEdit(CR_Log_ID_, False) Then
                     CanEdit = True
                 End If
             End If
@@ -577,7 +579,7 @@ Namespace CRM
             Else
                 Dim CR_Log_ID_ As Long = Get_CR_Log_ID(RowID_)
                 Dim obj_ As New CR_Log()
-                If obj_.CanDelete(CR_Log_ID_, True) Then
+                If obj_.CanDelete(CR_Log_ID_, False) Then
                     CanDelete = True
                 End If
             End If
