@@ -284,6 +284,7 @@ Public Class CR_LogDealAssociation
             End If
         End Try
 
+        If DataSet_.Tables.Count = 0 Then Return New DataTable
         Return DataSet_.Tables(0)
 
     End Function
@@ -379,6 +380,7 @@ Public Class CR_LogDealAssociation
             End If
         End Try
 
+        If DataSet_.Tables.Count = 0 Then Return New DataTable
         Return DataSet_.Tables(0)
 
     End Function
@@ -626,7 +628,7 @@ Public Class CR_LogDealAssociation
         Else
             Dim CR_Log_ID_ As Int64 = Get_CR_Log_ID(RowID_)
             Dim thisLog As New CR_Log
-            If thisLog.CanEdit(CR_Log_ID_, True) Then
+            If thisLog.CanEdit(CR_Log_ID_, False) Then
                 Result_ = True
             End If
         End If
@@ -648,7 +650,7 @@ Public Class CR_LogDealAssociation
         Else
             Dim CR_Log_ID_ As Int64 = Get_CR_Log_ID(RowID_)
             Dim thisLog As New CR_Log
-            If thisLog.CanDelete(CR_Log_ID_, True) Then
+            If thisLog.CanDelete(CR_Log_ID_, False) Then
                 Result_ = True
             End If
         End If
