@@ -95,6 +95,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
 
         End Function
@@ -421,6 +422,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
 
         End Function
@@ -506,6 +508,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
+            If ds.Tables.Count = 0 Then Return New DataTable
             Return ds.Tables(0)
 
         End Function
@@ -676,7 +679,7 @@ Namespace CRM
             Else
                 Dim CR_Log_ID__ As Long = Get_CR_Log_ID(RowID_)
                 Dim LogObj As New ERP_DatabaseLayer.CRM.CR_Log
-                If LogObj.CanEdit(CR_Log_ID__, True) Then
+                If LogObj.CanEdit(CR_Log_ID__, False) Then
                     Res_ = True
                 End If
 
@@ -701,7 +704,7 @@ Namespace CRM
             Else
                 Dim CR_Log_ID__ As Long = Get_CR_Log_ID(RowID_)
                 Dim LogObj As New ERP_DatabaseLayer.CRM.CR_Log
-                If LogObj.CanDelete(CR_Log_ID__, True) Then
+                If LogObj.CanDelete(CR_Log_ID__, False) Then
                     Res_ = True
                 End If
 
