@@ -305,6 +305,7 @@ Public Class CR_LostReason
       DA_.Dispose()
       If cn.State = ConnectionState.Open Then cn.Close()
     End Try
+    If DS_.Tables.Count = 0 Then Return New DataTable
     Return DS_.Tables(0)
   End Function
   '********************************************************
@@ -376,6 +377,7 @@ Public Class CR_LostReason
       DA_.Dispose()
       If cn.State = ConnectionState.Open Then cn.Close()
     End Try
+    If DS_.Tables.Count = 0 Then Return New DataTable
     Return DS_.Tables(0)
   End Function
   '********************************************************
@@ -444,6 +446,7 @@ Public Class CR_LostReason
       DA_.Dispose()
       If cn.State = ConnectionState.Open Then cn.Close()
     End Try
+    If DS_.Tables.Count = 0 Then Return New DataTable
     Return DS_.Tables(0)
   End Function
   '********************************************************
