@@ -196,7 +196,8 @@ Public Class CR_Note
             DA.Dispose()
             If Connection_.State = ConnectionState.Open Then Connection_.Close()
         End Try
-        ' One table is returned. It is empty when no row matches the RowID.
+        ' One table is returned. It is empty when no row matches the RowID or the read fails.
+        If Ret.Tables.Count = 0 Then Return New DataTable()
         Return Ret.Tables(0)
     End Function
     Public Function Get_Note(ByVal RowID_ As Int64) As String
