@@ -291,12 +291,14 @@ Namespace CRM
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Sql.Dispose()
                 da.Dispose()
@@ -377,12 +379,14 @@ Namespace CRM
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Sql.Dispose()
                 da.Dispose()
@@ -460,12 +464,14 @@ Namespace CRM
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Finally
                 Sql.Dispose()
                 da.Dispose()
@@ -633,7 +639,7 @@ Namespace CRM
 
                 Dim CR_Note_ID_ As Long = Get_CR_Note_ID(RowID_)
                 Dim CR_Note_ As New CR_Note
-                If CR_Note_.CanEdit(CR_Note_ID_, True) = False Then
+                If CR_Note_.CanEdit(CR_Note_ID_, False) = False Then
                     Exit Do
                 End If
                 RetValue = True
@@ -660,7 +666,7 @@ Namespace CRM
 
                 Dim CR_Note_ID_ As Long = Get_CR_Note_ID(RowID_)
                 Dim CR_Note_ As New CR_Note
-                If CR_Note_.CanDelete(CR_Note_ID_, True) = False Then
+                If CR_Note_.CanDelete(CR_Note_ID_, False) = False Then
                     Exit Do
                 End If
                 RetValue = True
