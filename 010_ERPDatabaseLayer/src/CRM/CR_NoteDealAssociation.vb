@@ -299,7 +299,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
-            Return Db.Tables(0)
+            Return If(Db.Tables.Count > 0, Db.Tables(0), New DataTable(TableName_))
         End Function
 
         Public Function Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive,
@@ -396,7 +396,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
-            Return Db.Tables(0)
+            Return If(Db.Tables.Count > 0, Db.Tables(0), New DataTable(TableName_))
         End Function
 
 
@@ -489,7 +489,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
-            Return Db.Tables(0)
+            Return If(Db.Tables.Count > 0, Db.Tables(0), New DataTable(TableName_))
         End Function
 
 
@@ -657,7 +657,7 @@ Namespace CRM
             Else
                 Dim _CR_Note_ID As Int64 = Get_CR_Note_ID(RowID_)
                 Dim obj_CR_Note As New CR_Note
-                If obj_CR_Note.CanEdit(_CR_Note_ID, True) = True Then
+                If obj_CR_Note.CanEdit(_CR_Note_ID, False) = True Then
                     RetVal = True
                 End If
             End If
@@ -677,7 +677,7 @@ Namespace CRM
             Else
                 Dim _CR_Note_ID As Int64 = Get_CR_Note_ID(RowID_)
                 Dim obj_CR_Note As New CR_Note
-                If obj_CR_Note.CanDelete(_CR_Note_ID, True) = True Then
+                If obj_CR_Note.CanDelete(_CR_Note_ID, False) = True Then
                     RetVal = True
                 End If
             End If
