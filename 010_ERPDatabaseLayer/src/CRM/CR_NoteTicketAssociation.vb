@@ -285,6 +285,7 @@ Public Class CR_NoteTicketAssociation
             End If
 
         End Try
+        If DT.Tables.Count = 0 Then Return New DataTable
         Return DT.Tables(0)
     End Function
 
@@ -383,6 +384,7 @@ Public Class CR_NoteTicketAssociation
             End If
 
         End Try
+        If DT.Tables.Count = 0 Then Return New DataTable
         Return DT.Tables(0)
     End Function
 
@@ -473,6 +475,7 @@ Public Class CR_NoteTicketAssociation
             End If
 
         End Try
+        If DT.Tables.Count = 0 Then Return New DataTable
         Return DT.Tables(0)
     End Function
 
@@ -652,7 +655,7 @@ Public Class CR_NoteTicketAssociation
         Dim CR_Note_ID_ As Long = Me.Get_CR_Note_ID(RowID_)
 
         Dim obj_CR_Note As New ERP_DatabaseLayer.CRM.CR_Note
-        If obj_CR_Note.CanEdit(CR_Note_ID_, True) Then
+        If obj_CR_Note.CanEdit(CR_Note_ID_, False) Then
         Else
             GoTo L_Exit
         End If
@@ -682,7 +685,7 @@ L_Exit:
         Dim CR_Note_ID_ As Long = Me.Get_CR_Note_ID(RowID_)
 
         Dim obj_CR_Note As New ERP_DatabaseLayer.CRM.CR_Note
-        If obj_CR_Note.CanDelete(CR_Note_ID_, True) Then
+        If obj_CR_Note.CanDelete(CR_Note_ID_, False) Then
         Else
             GoTo L_Exit
         End If
