@@ -260,6 +260,7 @@ Namespace CRM
                     Cn.Close()
                 End If
             End Try
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
 
@@ -332,6 +333,7 @@ Namespace CRM
                     Cn.Close()
                 End If
             End Try
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
 
@@ -402,6 +404,7 @@ Namespace CRM
                     Cn.Close()
                 End If
             End Try
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
 
