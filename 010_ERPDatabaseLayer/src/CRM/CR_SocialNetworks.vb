@@ -362,6 +362,7 @@ Namespace CRM
         If cn.State = ConnectionState.Open Then cn.Close()
       End Try
 
+      If RetVal.Tables.Count = 0 Then Return New DataTable
       Return RetVal.Tables(0)
     End Function
 
@@ -441,6 +442,7 @@ Namespace CRM
         If cn.State = ConnectionState.Open Then cn.Close()
       End Try
 
+      If RetVal.Tables.Count = 0 Then Return New DataTable
       Return RetVal.Tables(0)
     End Function
 
