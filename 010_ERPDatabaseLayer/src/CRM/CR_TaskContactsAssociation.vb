@@ -253,7 +253,7 @@ Namespace CRM
                 Da.Dispose()
                 If Cn.State() = ConnectionState.Open Then Cn.Close()
             End Try
-            Select_By_RowID = Ds.Tables(0)
+            If Ds.Tables.Count > 0 Then Select_By_RowID = Ds.Tables(0) Else Select_By_RowID = New DataTable
         End Function
 
         Public Function Select_All(ByVal IsActive_ As IsActive, ByVal CR_IsTaskComplete_ As CR_IsTaskComplete, ByVal CR_Contact_ID_ As Long, ByVal Where_ As String, ByVal SortFileds_ As String) As DataTable
@@ -380,7 +380,7 @@ Namespace CRM
                 Da.Dispose()
                 If Cn.State() = ConnectionState.Open Then Cn.Close()
             End Try
-            Select_All = Ds.Tables(0)
+            If Ds.Tables.Count > 0 Then Select_All = Ds.Tables(0) Else Select_All = New DataTable
         End Function
 
         Public Function Select_RowIDsFor_RenumberSortIndex(ByVal IsActive_ As IsActive, ByVal CR_Contact_ID_ As Long, ByVal Where_ As String, ByVal SortFileds_ As String) As DataTable
@@ -468,7 +468,7 @@ Namespace CRM
                 Da.Dispose()
                 If Cn.State() = ConnectionState.Open Then Cn.Close()
             End Try
-            Select_RowIDsFor_RenumberSortIndex = Ds.Tables(0)
+            If Ds.Tables.Count > 0 Then Select_RowIDsFor_RenumberSortIndex = Ds.Tables(0) Else Select_RowIDsFor_RenumberSortIndex = New DataTable
         End Function
 
         Function Get_New_SortIndex(ByVal CR_Contact_ID_ As Long) As Decimal
@@ -602,7 +602,7 @@ Namespace CRM
             Else
                 Dim CR_Task_ID As Long = Get_CR_Task_ID(RowID_)
                 Dim CRTask As New CR_Task
-                If CRTask.CanEdit(CR_Task_ID, True) Then
+                If CRTask.CanEdit(CR_Task_ID, False) Then
                     CanEdit = True
                 End If
             End If
@@ -620,7 +620,7 @@ Namespace CRM
             Else
                 Dim CR_Task_ID As Long = Get_CR_Task_ID(RowID_)
                 Dim CRTask As New CR_Task
-                If CRTask.CanDelete(CR_Task_ID, True) Then
+                If CRTask.CanDelete(CR_Task_ID, False) Then
                     CanDelete = True
                 End If
             End If
