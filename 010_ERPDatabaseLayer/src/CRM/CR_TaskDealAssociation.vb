@@ -251,7 +251,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
-            Select_By_RowID = Ds.Tables(0)
+            Select_By_RowID = If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
 
         Public Function Select_All(ByVal IsActive_ As Enums.IsActive, _
@@ -375,7 +375,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
-            Select_All = Ds.Tables(0)
+            Select_All = If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
 
         Public Function Select_RowIDsFor_RenumberSortIndex(ByVal IsActive_ As Enums.IsActive, _
@@ -456,7 +456,7 @@ Namespace CRM
                 If Cn.State = ConnectionState.Open Then Cn.Close()
             End Try
 
-            Select_RowIDsFor_RenumberSortIndex = Ds.Tables(0)
+            Select_RowIDsFor_RenumberSortIndex = If(Ds.Tables.Count > 0, Ds.Tables(0), New DataTable)
         End Function
 
         Public Function Get_New_SortIndex(ByVal CR_Deal_ID_ As Int64) As Decimal
@@ -589,7 +589,7 @@ Namespace CRM
 
             Dim CR_Task_ID_ As Int64 = Get_CR_Task_ID(RowID_)
             Dim DAL_CR_Task_ As New CR_Task
-            If Not DAL_CR_Task_.CanEdit(CR_Task_ID_, True) Then
+            If Not DAL_CR_Task_.CanEdit(CR_Task_ID_, False) Then
                 GoTo Final
             End If
 
@@ -609,7 +609,7 @@ Final:
 
             Dim CR_Task_ID_ As Int64 = Get_CR_Task_ID(RowID_)
             Dim DAL_CR_Task_ As New CR_Task
-            If Not DAL_CR_Task_.CanDelete(CR_Task_ID_, True) Then
+            If Not DAL_CR_Task_.CanDelete(CR_Task_ID_, False) Then
                 GoTo Final
             End If
 
