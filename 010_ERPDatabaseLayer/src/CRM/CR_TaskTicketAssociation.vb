@@ -280,6 +280,9 @@ Public Class CR_TaskTicketAssociation
             End If
         End Try
 
+        If ds.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds.Tables(0)
 
     End Function
@@ -400,6 +403,9 @@ Public Class CR_TaskTicketAssociation
             End If
         End Try
 
+        If ds.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds.Tables(0)
 
     End Function
@@ -485,6 +491,9 @@ Public Class CR_TaskTicketAssociation
             End If
         End Try
 
+        If ds.Tables.Count = 0 Then
+            Return New DataTable
+        End If
         Return ds.Tables(0)
 
     End Function
@@ -635,7 +644,7 @@ Public Class CR_TaskTicketAssociation
         Else
             Dim CR_Task_ID As Long = Get_CR_Task_ID(RowID_)
             Dim RefTable As New CR_Task
-            If RefTable.CanEdit(CR_Task_ID, True) Then
+            If RefTable.CanEdit(CR_Task_ID, False) Then
                 CanEdit = True
             End If
         End If
@@ -656,7 +665,7 @@ Public Class CR_TaskTicketAssociation
         Else
             Dim CR_Task_ID As Long = Get_CR_Task_ID(RowID_)
             Dim RefTable As New CR_Task
-            If RefTable.CanDelete(CR_Task_ID, True) Then
+            If RefTable.CanDelete(CR_Task_ID, False) Then
                 CanDelete = True
             End If
         End If
