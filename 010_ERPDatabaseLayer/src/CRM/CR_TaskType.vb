@@ -290,6 +290,7 @@ Public Class CR_TaskType
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
 
+        If objData.Tables.Count = 0 Then Return New DataTable
         Return objData.Tables(0)
 
     End Function
@@ -377,6 +378,7 @@ Public Class CR_TaskType
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
 
+        If objData.Tables.Count = 0 Then Return New DataTable
         Return objData.Tables(0)
 
     End Function
@@ -461,6 +463,7 @@ Public Class CR_TaskType
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
 
+        If objData.Tables.Count = 0 Then Return New DataTable
         Return objData.Tables(0)
 
     End Function
