@@ -394,6 +394,7 @@ Public Class CR_Team
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 #End Region
@@ -477,6 +478,7 @@ Public Class CR_Team
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -556,6 +558,7 @@ Public Class CR_Team
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
