@@ -264,6 +264,7 @@ Public Class CR_TeamMembers
          If mSqlConnection.State = ConnectionState.Open Then mSqlConnection.Close()
       End Try
 
+      If mDataSet.Tables.Count = 0 Then Return New DataTable
       Return mDataSet.Tables(0)
    End Function
 
@@ -337,6 +338,7 @@ Public Class CR_TeamMembers
          If mSqlConnection.State = ConnectionState.Open Then mSqlConnection.Close()
       End Try
 
+      If mDataSet.Tables.Count = 0 Then Return New DataTable
       Return mDataSet.Tables(0)
    End Function
 
@@ -407,6 +409,7 @@ Public Class CR_TeamMembers
          If mSqlConnection.State = ConnectionState.Open Then mSqlConnection.Close()
       End Try
 
+      If mDataSet.Tables.Count = 0 Then Return New DataTable
       Return mDataSet.Tables(0)
    End Function
 
