@@ -388,6 +388,9 @@ Public Class CR_TicketContactAssociation
 
         End Try
 
+        If DataSet_.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return DataSet_.Tables(0)
 
     End Function
@@ -1159,7 +1162,7 @@ Public Class CR_TicketContactAssociation
         Else
             Dim CR_Ticket_ID_ As Long = Get_CR_Ticket_ID(RowID_)
             Dim Ticket_ As New CR_Ticket
-            If Ticket_.CanEdit(CR_Ticket_ID_, True) Then
+            If Ticket_.CanEdit(CR_Ticket_ID_, False) Then
                 Result_ = True
 
             End If
@@ -1184,7 +1187,7 @@ Public Class CR_TicketContactAssociation
         Else
             Dim CR_Ticket_ID_ As Long = Get_CR_Ticket_ID(RowID_)
             Dim Ticket_ As New CR_Ticket
-            If Ticket_.CanDelete(CR_Ticket_ID_, True) Then
+            If Ticket_.CanDelete(CR_Ticket_ID_, False) Then
                 Result_ = True
 
             End If
