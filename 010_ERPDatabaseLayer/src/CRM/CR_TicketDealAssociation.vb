@@ -1355,13 +1355,14 @@ Public Class CR_TicketDealAssociation '==============================
         Dim blnReturn As Boolean = False
         PublicVariables.Err_.ClearErr()
 
-        If Select_By_RowID(RowID_).Rows.Count = 0 Then
+        Dim dt_ As DataTable = Select_By_RowID(RowID_)
+        If dt_ Is Nothing OrElse dt_.Rows.Count = 0 Then
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         Else
 
             Dim ticket_ID As Long = Get_CR_Ticket_ID(RowID_)
             Dim clsTicket As New CR_Ticket
-            If clsTicket.CanEdit(ticket_ID, True) Then
+            If clsTicket.CanEdit(ticket_ID, False) Then
                 blnReturn = True
             End If
 
@@ -1381,13 +1382,14 @@ Public Class CR_TicketDealAssociation '==============================
         Dim blnReturn As Boolean = False
         PublicVariables.Err_.ClearErr()
 
-        If Select_By_RowID(RowID_).Rows.Count = 0 Then
+        Dim dt_ As DataTable = Select_By_RowID(RowID_)
+        If dt_ Is Nothing OrElse dt_.Rows.Count = 0 Then
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         Else
 
             Dim ticket_ID As Long = Get_CR_Ticket_ID(RowID_)
             Dim clsTicket As New CR_Ticket
-            If clsTicket.CanDelete(ticket_ID, True) Then
+            If clsTicket.CanDelete(ticket_ID, False) Then
                 blnReturn = True
             End If
 
