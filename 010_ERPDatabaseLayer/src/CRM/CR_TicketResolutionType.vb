@@ -278,6 +278,9 @@ Public Class CR_TicketResolutionType
             End If
         End Try
 
+        If OutputData.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return OutputData.Tables(0)
     End Function
 
@@ -354,6 +357,9 @@ Public Class CR_TicketResolutionType
             End If
         End Try
 
+        If OutputData.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return OutputData.Tables(0)
     End Function
 
@@ -428,6 +434,9 @@ Public Class CR_TicketResolutionType
             End If
         End Try
 
+        If OutputData.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return OutputData.Tables(0)
     End Function
 
