@@ -306,6 +306,7 @@ Public Class CR_TicketSource
             DA_.Dispose()
             If CN_.State = ConnectionState.Open Then CN_.Close()
         End Try
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
     End Function
 
