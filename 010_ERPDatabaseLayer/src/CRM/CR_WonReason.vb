@@ -279,6 +279,7 @@ Public Class CR_WonReason
             If Sqlcn.State = ConnectionState.Open Then Sqlcn.Close()
         End Try
 
+        If Dst.Tables.Count = 0 Then Return New DataTable
         Return Dst.Tables(0)
 
     End Function
@@ -368,6 +369,7 @@ Public Class CR_WonReason
             If Sqlcn.State = ConnectionState.Open Then Sqlcn.Close()
         End Try
 
+        If Dst.Tables.Count = 0 Then Return New DataTable
         Return Dst.Tables(0)
 
     End Function
@@ -446,6 +448,7 @@ Public Class CR_WonReason
             If Sqlcn.State = ConnectionState.Open Then Sqlcn.Close()
         End Try
 
+        If Dst.Tables.Count = 0 Then Return New DataTable
         Return Dst.Tables(0)
 
     End Function
