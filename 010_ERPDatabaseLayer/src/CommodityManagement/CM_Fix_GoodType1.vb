@@ -78,10 +78,12 @@ Namespace CommodityManagement
                 Err_.ErrDesc = exp.Message()
                 Err_.ErrNumber = Err.Number & "/" & exp.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch exp As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -133,11 +135,13 @@ Namespace CommodityManagement
                 Err_.ErrDesc = exp.Message()
                 Err_.ErrNumber = Err.Number & "/" & exp.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch exp As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
