@@ -153,6 +153,7 @@ Public Class CM_GoodCategoryPath
             ' Closes only if Open succeeded.
             If DBConnection.State = ConnectionState.Open Then DBConnection.Close()
         End Try
+        If DataSet.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return DataSet.Tables(0)
     End Function
 #End Region
