@@ -210,6 +210,7 @@ Namespace CommodityManagement
                 If SQLCN.State = ConnectionState.Open Then SQLCN.Close()
             End Try
 
+            If DataSet_.Tables.Count = 0 Then Return New DataTable
             Return DataSet_.Tables(0)
         End Function
 
@@ -272,6 +273,7 @@ Namespace CommodityManagement
                 If SQLCN.State = ConnectionState.Open Then SQLCN.Close()
             End Try
 
+            If DataSet_.Tables.Count = 0 Then Return New DataTable
             Return DataSet_.Tables(0)
         End Function
 
@@ -468,6 +470,7 @@ Namespace CommodityManagement
                 If SQLCN.State = ConnectionState.Open Then SQLCN.Close()
             End Try
 
+            If DataSet_.Tables.Count = 0 Then Return New DataTable
             Return DataSet_.Tables(0)
         End Function
 
