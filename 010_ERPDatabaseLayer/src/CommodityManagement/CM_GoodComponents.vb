@@ -190,6 +190,7 @@ Namespace CommodityManagement
 				adapter_.Dispose()
 				If Local_Cn.State = ConnectionState.Open Then Local_Cn.Close()
 			End Try
+			If local_dataset.Tables.Count = 0 Then Return New DataTable
 			Return local_dataset.Tables(0)
 
 		End Function
@@ -237,12 +238,14 @@ Namespace CommodityManagement
 					.ErrNumber = Err.Number & "/" & sqlex_.ErrorCode
 					.ErrRutine = "ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents.Select_All"
 				End With
+				Throw
 			Catch ex_ As Exception
 				With ERP_Common.PublicVariables.Err_
 					.ErrDesc = Err.Description
 					.ErrNumber = Err.Number
 					.ErrRutine = "ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents.Select_All"
 				End With
+				Throw
 			Finally
 				select_command_.Dispose()
 				adapter_.Dispose()
