@@ -203,7 +203,7 @@ Namespace CommodityManagement
                     cn_.Close()
                 End If
             End Try
-            Return ds_.Tables(0)
+            Return If(ds_.Tables.Count > 0, ds_.Tables(0), New DataTable)
         End Function
 
         '-----------------------------------------------------------------------------------------
@@ -264,7 +264,7 @@ Namespace CommodityManagement
                     cn_.Close()
                 End If
             End Try
-            Return ds_.Tables(0)
+            Return If(ds_.Tables.Count > 0, ds_.Tables(0), New DataTable)
         End Function
 
         '-----------------------------------------------------------------------------------------
