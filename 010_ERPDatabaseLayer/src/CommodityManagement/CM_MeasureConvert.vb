@@ -197,12 +197,14 @@ Namespace CommodityManagement
                 ErrObj.ErrDesc = exp.Message
                 ErrObj.ErrNumber = Microsoft.VisualBasic.Err.Number.ToString & "/" & exp.ErrorCode.ToString
                 ErrObj.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch exp As Exception
                 Dim ErrObj As ERP_Common.AppErrors = PublicVariables.Err_
                 ErrObj.ErrDesc = Microsoft.VisualBasic.Err.Description
                 ErrObj.ErrNumber = Microsoft.VisualBasic.Err.Number.ToString
                 ErrObj.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 cmd.Dispose()
@@ -273,12 +275,14 @@ Namespace CommodityManagement
                 ErrObj.ErrDesc = exp.Message
                 ErrObj.ErrNumber = Microsoft.VisualBasic.Err.Number.ToString & "/" & exp.ErrorCode.ToString
                 ErrObj.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch exp As Exception
                 Dim ErrObj As ERP_Common.AppErrors = PublicVariables.Err_
                 ErrObj.ErrDesc = Microsoft.VisualBasic.Err.Description
                 ErrObj.ErrNumber = Microsoft.VisualBasic.Err.Number.ToString
                 ErrObj.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 cmd.Dispose()
