@@ -200,6 +200,7 @@ Public Class CM_MeasureGroup
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
 
+        If ds_.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return ds_.Tables(0)
     End Function
 
@@ -268,6 +269,7 @@ Public Class CM_MeasureGroup
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
 
+        If ds_.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return ds_.Tables(0)
     End Function
 
