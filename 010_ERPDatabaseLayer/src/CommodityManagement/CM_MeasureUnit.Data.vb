@@ -246,6 +246,7 @@ Partial Public Class CM_MeasureUnit
 
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
 
     End Function
@@ -338,6 +339,7 @@ Partial Public Class CM_MeasureUnit
 
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
 
     End Function
