@@ -283,6 +283,9 @@ Public Class BN_Customer_Photo
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then
+            Return New DataTable()
+        End If
         Return (Ds.Tables(0))
 
     End Function
