@@ -199,6 +199,7 @@ Namespace ERPFileDB
                 myDA_.Dispose()
                 If myConn_.State = ConnectionState.Open Then myConn_.Close()
             End Try
+            If myDS_.Tables.Count = 0 Then Return New DataTable
             Return myDS_.Tables(0)
         End Function
 
