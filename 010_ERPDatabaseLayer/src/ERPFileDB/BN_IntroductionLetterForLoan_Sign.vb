@@ -261,6 +261,9 @@ Public Class BN_IntroductionLetterForLoan_Sign
                 cn.Close()
             End If
         End Try
+        If ds.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return ds.Tables(0)
     End Function
 
