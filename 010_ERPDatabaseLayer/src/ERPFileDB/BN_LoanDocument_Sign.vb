@@ -290,6 +290,9 @@ Public Class BN_LoanDocument_Sign
         End Try
 
         ' When no row matches, the result is an empty table with the table's columns.
+        If S_A_S_DataSet.Tables.Count = 0 Then
+            Return New DataTable(TableName_)
+        End If
         Return S_A_S_DataSet.Tables(0)
 
     End Function
