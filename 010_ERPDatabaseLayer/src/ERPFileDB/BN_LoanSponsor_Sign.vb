@@ -264,6 +264,7 @@ Public Class BN_LoanSponsor_Sign
             da.Dispose()
             If cn_server.State = ConnectionState.Open Then cn_server.Close()
         End Try
+        If st.Tables.Count = 0 Then Return New DataTable
         Return st.Tables(0)
     End Function
 
