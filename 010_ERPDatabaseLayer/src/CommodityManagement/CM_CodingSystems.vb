@@ -324,6 +324,7 @@ Namespace CommodityManagement
                 End If
             End Try
 
+            If myDataSet.Tables.Count = 0 Then Return New DataTable()
             Return myDataSet.Tables(0)
         End Function
 
@@ -399,6 +400,7 @@ Namespace CommodityManagement
                 End If
             End Try
 
+            If myDataSet.Tables.Count = 0 Then Return New DataTable()
             Return myDataSet.Tables(0)
         End Function
 
