@@ -297,10 +297,12 @@ Public Class CM_Good
             Err_.ErrDesc = ex_sqls.Message
             Err_.ErrNumber = Err.Number & "/" & ex_sqls.ErrorCode
             Err_.ErrRutine = ClassFullName_ + "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ + "Select_By_RowID"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -455,7 +457,7 @@ Public Class CM_Good
             End If
         End Try
 
-        Return ds.Tables(0)
+        Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable)
     End Function
 #End Region
 
