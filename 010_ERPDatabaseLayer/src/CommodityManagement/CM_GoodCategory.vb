@@ -297,10 +297,12 @@ Public Class CM_GoodCategory
             Err_.ErrDesc = SqlExcep.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcep.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Excep As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmm.Dispose()
             dp.Dispose()
@@ -393,6 +395,9 @@ Public Class CM_GoodCategory
             End If
         End Try
 
+        If ds.Tables.Count = 0 Then
+            Return New DataTable()
+        End If
         Return ds.Tables(0)
     End Function
 
