@@ -266,11 +266,13 @@ Namespace CommodityManagement
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ThisMethodName
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number)
                 PublicVariables.Err_.ErrRutine = ThisMethodName
+                Throw
 
             Finally
                 MyCommand_.Dispose()
@@ -350,11 +352,13 @@ Namespace CommodityManagement
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ThisMethodName
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number)
                 PublicVariables.Err_.ErrRutine = ThisMethodName
+                Throw
 
             Finally
                 MyCommand_.Dispose()
