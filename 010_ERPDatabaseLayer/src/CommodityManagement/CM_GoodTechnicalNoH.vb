@@ -180,6 +180,7 @@ Namespace CommodityManagement
                 If _Connection.State = ConnectionState.Open Then _Connection.Close()
             End Try
 
+            If _Return.Tables.Count = 0 Then Return New Data.DataTable
             Return _Return.Tables(0)
         End Function
 
@@ -236,6 +237,7 @@ Namespace CommodityManagement
                 If _Connection.State = ConnectionState.Open Then _Connection.Close()
             End Try
 
+            If _Return.Tables.Count = 0 Then Return New Data.DataTable
             Return _Return.Tables(0)
         End Function
 
