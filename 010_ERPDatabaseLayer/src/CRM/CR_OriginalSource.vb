@@ -293,6 +293,7 @@ Namespace CRM
                 If Cnn.State = ConnectionState.Open Then Cnn.Close()
             End Try
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
 
@@ -380,6 +381,7 @@ Namespace CRM
                 If Cnn.State = ConnectionState.Open Then Cnn.Close()
             End Try
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
 
@@ -464,6 +466,7 @@ Namespace CRM
                 If Cnn.State = ConnectionState.Open Then Cnn.Close()
             End Try
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
 
