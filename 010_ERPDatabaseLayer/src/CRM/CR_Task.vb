@@ -462,6 +462,7 @@ Public Class CR_Task
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
 
+        If Dts.Tables.Count = 0 Then Return New DataTable
         Return Dts.Tables(0)
 
     End Function
@@ -916,6 +917,7 @@ Public Class CR_Task
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
 
+        If Dts.Tables.Count = 0 Then Return New DataTable
         Return Dts.Tables(0)
 
     End Function
@@ -996,6 +998,7 @@ Public Class CR_Task
             If Cnn.State = ConnectionState.Open Then Cnn.Close()
         End Try
 
+        If Dts.Tables.Count = 0 Then Return New DataTable
         Return Dts.Tables(0)
 
     End Function
