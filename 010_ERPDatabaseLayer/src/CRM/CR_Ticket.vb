@@ -369,7 +369,7 @@ Public Class CR_Ticket
             DA.Dispose()
             If (cn.State = ConnectionState.Open) Then cn.Close()
         End Try
-        Select_By_RowID = DS.Tables(0)
+        Select_By_RowID = If(DS.Tables.Count > 0, DS.Tables(0), New DataTable)
     End Function
 
     Public Function Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive _
@@ -809,7 +809,7 @@ Public Class CR_Ticket
             DA.Dispose()
             If (cn.State = ConnectionState.Open) Then cn.Close()
         End Try
-        Select_RowIDsFor_RenumberSortIndex = DS.Tables(0)
+        Select_RowIDsFor_RenumberSortIndex = If(DS.Tables.Count > 0, DS.Tables(0), New DataTable)
     End Function
 
     '################################################################################################################################
