@@ -313,6 +313,7 @@ Public Class CR_TicketCategoryType
             End If
         End Try
 
+        If Dataset.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return Dataset.Tables(0)
 
     End Function
@@ -403,6 +404,7 @@ Public Class CR_TicketCategoryType
             End If
         End Try
 
+        If Dataset.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return Dataset.Tables(0)
 
     End Function
@@ -487,6 +489,7 @@ Public Class CR_TicketCategoryType
             End If
         End Try
 
+        If Dataset.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return Dataset.Tables(0)
 
     End Function
