@@ -245,6 +245,7 @@ Public Class CR_TicketStatusType
             da.Dispose()
             If (cn.State = ConnectionState.Open) Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -312,6 +313,7 @@ Public Class CR_TicketStatusType
             da.Dispose()
             If (cn.State = ConnectionState.Open) Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -377,6 +379,7 @@ Public Class CR_TicketStatusType
             da.Dispose()
             If (cn.State = ConnectionState.Open) Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
