@@ -197,6 +197,7 @@ Public Class BN_LegalAccountType
 
             If myConnection.State = ConnectionState.Open Then myConnection.Close()
         End Try
+        If myDataset.Tables.Count = 0 Then Return New DataTable
         Return myDataset.Tables(0)
     End Function
 
@@ -263,6 +264,7 @@ Public Class BN_LegalAccountType
 
             If myConnection.State = ConnectionState.Open Then myConnection.Close()
         End Try
+        If myDataset.Tables.Count = 0 Then Return New DataTable
         Return myDataset.Tables(0)
     End Function
 
