@@ -287,7 +287,7 @@ Public Class BN_LoanFor
             da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
-        Return ds.Tables(0)
+        Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable)
 
     End Function
 
@@ -360,7 +360,7 @@ Public Class BN_LoanFor
             da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
-        Return ds.Tables(0)
+        Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable)
 
     End Function
 
@@ -394,6 +394,7 @@ Public Class BN_LoanFor
             SqlStr_Core_ += ", A.RowID " & vbNewLine
             SqlStr_Core_ += "FROM BN_LoanFor A " & vbNewLine
             SqlStr_Core_ += "WHERE (1=1)" & vbNewLine
+            SqlStr_Core_ += "AND (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
             SqlStr_Core_ += AddItemSql & vbNewLine
 
             Dim SqlStr_ As String = ""
@@ -408,6 +409,7 @@ Public Class BN_LoanFor
             Cmd.Connection = Cn
             Cmd.CommandType = CommandType.Text
             Cmd.CommandText = SqlStr_
+            Cmd.Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
             da.SelectCommand = Cmd
             da.Fill(ds)
 
