@@ -693,6 +693,7 @@ Public Class CR_Contact
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try '================================================================================================ 
 
+        If Ds_.Tables.Count = 0 Then Return New DataTable
         Return Ds_.Tables(0)
     End Function
 
@@ -1100,8 +1101,9 @@ Public Class CR_Contact
             _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@" & CR_Fix_AttractionType_ID, CR_Fix_AttractionType_ID_), "")
             _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@FDate_1", "'" & Replace(FDate_1_, "'", "''") & "'"), "")
             _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@FDate_2", "'" & Replace(FDate_2_, "'", "''") & "'"), "")
-            _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@DocNo_1", DocNo_1_), "")
-            _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@DocNo_2", DocNo_2_), "")
+            _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@DocNo_1", "'" & Replace(DocNo_1_, "'", "''") & "'"), "")
+            _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@DocNo_2", "'" & Replace(DocNo_2_, "'", "''") & "'"), "")
+            _SelectOutPuts.SELECT_ = GetStringValue(_SelectOutPuts.SELECT_.Replace("@PhoneOrEmailOrAdrs", "N'" & Replace(PhoneOrEmailOrAdrs_, "'", "''") & "'"), "")
 
 
             '============================================================================================ 
@@ -1217,6 +1219,7 @@ Public Class CR_Contact
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try '================================================================================================
 
+        If Ds_.Tables.Count = 0 Then Return New DataTable
         Return Ds_.Tables(0)
     End Function
 
@@ -1317,7 +1320,7 @@ Public Class CR_Contact
         Try
             Dim Select_ As String = ""
             Select_ &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            Select_ &= "SELECT ISNULL(MAX(CAST(V." & RowCode & " AS BIGINT)),0) + 1" & vbCrLf
+            Select_ &= "SELECT ISNULL(MAX(CAST(CASE WHEN V." & RowCode & " NOT LIKE '%[^0-9]%' THEN V." & RowCode & " END AS BIGINT)),0) + 1" & vbCrLf
             Select_ &= "FROM" & vbCrLf
             Select_ &= "(" & vbCrLf
             Select_ &= "SELECT A." & RowCode & vbCrLf
@@ -1904,7 +1907,7 @@ Public Class CR_Contact
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         ElseIf General.Functions.IsAccess(98002, False) = False AndAlso Get_SC_UserInfo_ID_ContactOwner(RowID_) <> CurrentUserInfo_.RowID Then
-            Err_.ErrDesc = "مالک این مخاطب کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این مخاطب کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
         Else
             Result_ = True
         End If
@@ -1922,7 +1925,7 @@ Public Class CR_Contact
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         ElseIf General.Functions.IsAccess(98005, False) = False AndAlso Get_SC_UserInfo_ID_ContactOwner(RowID_) <> CurrentUserInfo_.RowID Then
-            Err_.ErrDesc = "مالک این مخاطب کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این مخاطب کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
         Else
             Result_ = True
         End If
