@@ -249,6 +249,7 @@ Public Class CR_LifecycleStage
             End If
         End Try
 
+        If RetVal.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return RetVal.Tables(0)
     End Function
     Public Function Select_All(ByVal IsActive_ As ERP_Common.Enums.IsActive, ByVal Where_ As String, ByVal SortFileds_ As String) As DataTable
@@ -326,6 +327,7 @@ Public Class CR_LifecycleStage
             End If
         End Try
 
+        If RetVal.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return RetVal.Tables(0)
     End Function
     Public Function Select_RowIDsFor_RenumberSortIndex(ByVal IsActive_ As ERP_Common.Enums.IsActive, ByVal Where_ As String, ByVal SortFileds_ As String) As DataTable
@@ -401,6 +403,7 @@ Public Class CR_LifecycleStage
             End If
         End Try
 
+        If RetVal.Tables.Count = 0 Then Return New DataTable(TableName_)
         Return RetVal.Tables(0)
     End Function
     Public Function Get_New_SortIndex() As Decimal
