@@ -331,4 +331,34 @@ Public Class ERPDatabaseLayerTests
         Assert.Equal(False, TestDatabase.Scalar(PublicVariables.CnString, "SELECT ISNULL(IsSettlement,'False') FROM BN_Loan WHERE RowID = " & Ids_(0)))
     End Sub
 
+    ' A loan without fee deduction: Update_ with the values of Insert_ keeps its totals, and its
+    ' instalment, with nothing paid yet, counts in the due total and the due-date alarm.
+    <Fact>
+    Public Sub BN_Loan_UpdateKeepsTheTotalsAndAnUnpaidInstalmentIsDue()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
+        Dim Totals_ = Function(RowID_ As Long) TestDatabase.Scalar(PublicVariables.CnString, "SELECT CAST(PaidTot AS nvarchar(30)) + '|' + CAST(DueTot AS nvarchar(30)) + '|' + CAST(PaymentTot AS nvarchar(30)) FROM BN_Loan WHERE RowID = " & RowID_)
+        Dim Id_ As Long
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Dim Loan_ As New ERP_DatabaseLayer.Banking.BN_Loan(Tr_, c)
+            Assert.True(Loan_.Insert_(-1, 1, 2, 2, -1, 31, 1000000, 10, 4, "1404/01/10", "", Guid_), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+            Id_ = CLng(Functions.Get_RowID_By_UniqueIdentifier(ERP_DatabaseLayer.Banking.BN_Loan.TableName_, Guid_))
+            Dim Inserted_ = Totals_(Id_)
+            Tr_ = c.BeginTransaction()
+            Assert.True(New ERP_DatabaseLayer.Banking.BN_Loan(Tr_, c).Update_(Id_, 1, 2, 2, -1, 1000000, 10, 4, "1404/01/10", ""), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+            Assert.Equal(Inserted_, Totals_(Id_))
+            Using cmd As New SqlCommand("UPDATE BN_Loan SET IsSettlement = 0, IsAlaramOnDueDate = 1 WHERE RowID = " & Id_ & ";" &
+                "INSERT INTO BN_LoanUsance (GN_Company_ID, BN_Loan_ID, LoanUsanceTot, MustPaidTot, LoanUsanceFDate) VALUES (1, " & Id_ & ", 104000, 104000, '1404/02/10')", c)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim Where_ As String = "AND (A.BN_Loan_ID = " & Id_ & ")"
+        Assert.Equal(104000D, New ERP_DatabaseLayer.Banking.BN_Functions().Get_SUM_LoanUsanceTot_By_LoanUsanceFDate("1404/01/01", "1404/12/29", Where_))
+        Assert.Equal(1, New ERP_DatabaseLayer.Banking.BN_Reports().BN_Loan_IsAlaramOnDueDate(True, "1404/01/01", "1404/12/29", "AND (BN_Loan_ID = " & Id_ & ")").Rows.Count)
+    End Sub
+
 End Class
