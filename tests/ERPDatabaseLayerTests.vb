@@ -10,8 +10,9 @@ Imports ERP_DatabaseLayer.General
 ' SK_CertificateHReference, whose date values go under their own column names, and the account
 ' tree of another part (AC_AccountTree_ForOtherPartsDefaultValues.Select_All). The tables come
 ' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables, the
-' coffer balance report, the accounting views of a document's reports, a bank account's default account
-' and a customer's sponsored loans, active or settled, run on a whole database made by the Updater (with its first rows).
+' coffer balance report, the accounting views of a document's reports, a bank account's default account,
+' a customer's sponsored loans, active or settled, a loan's totals and due instalments, and the contact search
+' run on a whole database made by the Updater (with its first rows).
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -359,6 +360,26 @@ Public Class ERPDatabaseLayerTests
         Dim Where_ As String = "AND (A.BN_Loan_ID = " & Id_ & ")"
         Assert.Equal(104000D, New ERP_DatabaseLayer.Banking.BN_Functions().Get_SUM_LoanUsanceTot_By_LoanUsanceFDate("1404/01/01", "1404/12/29", Where_))
         Assert.Equal(1, New ERP_DatabaseLayer.Banking.BN_Reports().BN_Loan_IsAlaramOnDueDate(True, "1404/01/01", "1404/12/29", "AND (BN_Loan_ID = " & Id_ & ")").Rows.Count)
+    End Sub
+
+    ' A contact found by a part of its phone number and by its code: the list and the report text
+    ' that Select_All returns for the report screens both find it.
+    <Fact>
+    Public Sub CR_Contact_Select_All_FindsByPhoneAndCodeInTheListAndTheReport()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO CR_Contact (GN_Company_ID, RowCode) VALUES (1, 'A5');" &
+            "INSERT INTO CR_ContactPhoneNumbers (GN_Company_ID, CR_Contact_ID, PhoneNumber) VALUES (1, SCOPE_IDENTITY(), '09121234567')", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Out_ = New ERP_DatabaseLayer.CRM.CR_Contact().Select_All(Enums.IsActive.All, Enums.SearchDocs.DocNo, "", "", "", "A.RowCode", "A1", "A9", -1, -1, -1, -1, -1, -1, "0912123", "", "RowID")
+        Assert.Equal(1, Out_.dt.Rows.Count)
+        Dim Report_ As New DataTable
+        Using Da_ As New SqlDataAdapter(Out_.SELECT_, PublicVariables.CnString)
+            Da_.Fill(Report_)
+        End Using
+        Assert.Equal(1, Report_.Rows.Count)
     End Sub
 
 End Class
