@@ -1414,7 +1414,7 @@ Public Class CR_Task
             '------------------------------------------------------------------
             Dim SqlTXT As String = ""
             SqlTXT &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbNewLine
-            SqlTXT &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbNewLine
+            SqlTXT &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbNewLine
             SqlTXT &= "FROM" & vbNewLine
             SqlTXT &= "(" & vbNewLine
             SqlTXT &= "SELECT A.RowCode" & vbNewLine

@@ -1190,7 +1190,7 @@ Public Class CR_Ticket
 
             Dim Select_Qurey As String = ""
             Select_Qurey &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbNewLine
-            Select_Qurey &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbNewLine
+            Select_Qurey &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbNewLine
             Select_Qurey &= "FROM" & vbNewLine
             Select_Qurey &= "(" & vbNewLine
             Select_Qurey &= "SELECT A.RowCode" & vbNewLine

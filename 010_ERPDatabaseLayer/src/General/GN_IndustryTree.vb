@@ -704,7 +704,7 @@ Public Class GN_IndustryTree
         Try
             Dim Str_Main As String = ""
             Str_Main += " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            Str_Main += "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbCrLf
+            Str_Main += "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbCrLf
             Str_Main += "FROM" & vbCrLf
             Str_Main += "(" & vbCrLf
             Str_Main += "SELECT A.RowCode" & vbCrLf

@@ -1181,7 +1181,7 @@ Public Class GN_Person
         Try
             Dim SqlText_ As String = ""
             SqlText_ &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            SqlText_ &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbCrLf
+            SqlText_ &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbCrLf
             SqlText_ &= "FROM" & vbCrLf
             SqlText_ &= "(" & vbCrLf
             SqlText_ &= "SELECT A.RowCode" & vbCrLf

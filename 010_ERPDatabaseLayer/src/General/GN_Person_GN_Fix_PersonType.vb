@@ -649,7 +649,7 @@ Public Class GN_Person_GN_Fix_PersonType
             Dim Query_ As String = ""
 
             Query_ &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            Query_ &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbCrLf
+            Query_ &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbCrLf
             Query_ &= "FROM" & vbCrLf
             Query_ &= "(" & vbCrLf
             Query_ &= "SELECT A.RowCode" & vbCrLf

@@ -400,7 +400,7 @@ Public Class AT_Device
 
             Dim SqlStr = ""
             SqlStr &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-            SqlStr &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbCrLf
+            SqlStr &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbCrLf
             SqlStr &= "FROM" & vbCrLf
             SqlStr &= "(" & vbCrLf
             SqlStr &= "SELECT A.RowCode" & vbCrLf

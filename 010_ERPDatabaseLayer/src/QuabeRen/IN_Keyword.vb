@@ -692,7 +692,7 @@ Public Class IN_Keyword
 
             Dim Q As String = ""
             Q &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbNewLine
-            Q &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbNewLine
+            Q &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbNewLine
             Q &= "FROM" & vbNewLine
             Q &= "(" & vbNewLine
             Q &= "SELECT A.RowCode" & vbNewLine

@@ -531,7 +531,7 @@ Public Class IN_Publication
     Try
       Dim Query As String = ""
       Query &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-      Query &= "SELECT ISNULL(MAX(CAST(V." & RowCode & " AS BIGINT)),0) + 1" & vbCrLf
+      Query &= "SELECT ISNULL(MAX(CAST(CASE WHEN V." & RowCode & " NOT LIKE '%[^0-9]%' THEN V." & RowCode & " END AS BIGINT)),0) + 1" & vbCrLf
       Query &= "FROM" & vbCrLf
       Query &= "(" & vbCrLf
       Query &= "SELECT A." & RowCode & vbCrLf

@@ -324,7 +324,7 @@ Namespace QuabeRen
             Try
                 Dim Sql_cmd As String = ""
                 Sql_cmd &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-                Sql_cmd &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbCrLf
+                Sql_cmd &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbCrLf
                 Sql_cmd &= "FROM" & vbCrLf
                 Sql_cmd &= "(" & vbCrLf
                 Sql_cmd &= "SELECT A.RowCode" & vbCrLf

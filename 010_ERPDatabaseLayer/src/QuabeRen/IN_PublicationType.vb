@@ -443,7 +443,7 @@ Namespace QuabeRen
 
                 Dim Qry As String = ""
                 Qry &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbNewLine
-                Qry &= "SELECT ISNULL(MAX(CAST(V.RowCode AS BIGINT)),0) + 1" & vbNewLine
+                Qry &= "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS BIGINT)),0) + 1" & vbNewLine
                 Qry &= "FROM" & vbNewLine
                 Qry &= "(" & vbNewLine
                 Qry &= "SELECT A.RowCode" & vbNewLine
