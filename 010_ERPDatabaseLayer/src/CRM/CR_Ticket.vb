@@ -690,8 +690,8 @@ Public Class CR_Ticket
             Select_All.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Select_All.SELECT_.Replace("@FDate_1", "'" & Replace(FDate_1_, "'", "''") & "'"), "")
             Select_All.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Select_All.SELECT_.Replace("@FDate_2", "'" & Replace(FDate_2_, "'", "''") & "'"), "")
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Select_All.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Select_All.SELECT_.Replace("@DocNo_1", DocNo_1_), "")
-            Select_All.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Select_All.SELECT_.Replace("@DocNo_2", DocNo_2_), "")
+            Select_All.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Select_All.SELECT_.Replace("@DocNo_1", "'" & Replace(DocNo_1_, "'", "''") & "'"), "")
+            Select_All.SELECT_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetStringValue(Select_All.SELECT_.Replace("@DocNo_2", "'" & Replace(DocNo_2_, "'", "''") & "'"), "")
 
             cn.Open()
             cmd.Connection = cn
