@@ -1013,7 +1013,7 @@ Namespace CRM
             If Select_By_RowID(RowID_).Rows.Count = 0 Then
                 Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
             ElseIf (Not General.Functions.IsAccess(98002, False)) AndAlso (Not Get_InsertedBy(RowID_) = CurrentUserInfo_.RowID) Then
-                Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
             Else
                 Rtn_ = True
             End If
@@ -1030,7 +1030,7 @@ Namespace CRM
             If Select_By_RowID(RowID_).Rows.Count = 0 Then
                 Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
             ElseIf (Not General.Functions.IsAccess(98005, False)) AndAlso (Not Get_InsertedBy(RowID_) = CurrentUserInfo_.RowID) Then
-                Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
             Else
                 Rtn_ = True
             End If

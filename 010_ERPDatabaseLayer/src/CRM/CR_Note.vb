@@ -291,7 +291,7 @@ Public Class CR_Note
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         ElseIf ERP_DatabaseLayer.General.Functions.IsAccess(98003, False) = False AndAlso Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID Then
-            Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش یادداشت های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش یادداشت های سایر کاربرها را ندارید"
         Else : Ret = True
         End If
 
@@ -308,7 +308,7 @@ Public Class CR_Note
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         ElseIf ERP_DatabaseLayer.General.Functions.IsAccess(98006, False) = False AndAlso Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID Then
-            Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف یادداشت های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف یادداشت های سایر کاربرها را ندارید"
         Else : Ret = True
         End If
 

@@ -766,7 +766,7 @@ Namespace CRM
 
       If (Not General.Functions.IsAccess(ERP_Common.Enums.eAccessConstants.CRM_Cont_Address_Edit_All, False)) AndAlso _
          (Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID) Then
-        PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+        If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                                        "شما مجوز ویرایش مخاطب های سایر کاربرها را ندارید"
         GoTo Finish
       End If
@@ -789,7 +789,7 @@ Finish:
 
       If (Not General.Functions.IsAccess(ERP_Common.Enums.eAccessConstants.CRM_Cont_Address_Delete_All, False)) AndAlso _
          (Get_InsertedBy(RowID_) <> CurrentUserInfo_.RowID) Then
-        PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
+        If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & _
                                        "شما مجوز حذف مخاطب های سایر کاربرها را ندارید"
         GoTo Finish
       End If

@@ -1460,7 +1460,7 @@ Public Class CR_Task
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         ElseIf Not ERP_DatabaseLayer.General.Functions.IsAccess(98010, False) AndAlso Me.Get_SC_UserInfo_ID_TaskOwner(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-            PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز ویرایش وظایف سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز ویرایش وظایف سایر کاربرها را ندارید"
         Else
             CanEdit = True
         End If
@@ -1477,7 +1477,7 @@ Public Class CR_Task
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         ElseIf Not ERP_DatabaseLayer.General.Functions.IsAccess(98011, False) AndAlso Me.Get_SC_UserInfo_ID_TaskOwner(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-            PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز حذف وظایف سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز حذف وظایف سایر کاربرها را ندارید"
         Else
             CanDelete = True
         End If

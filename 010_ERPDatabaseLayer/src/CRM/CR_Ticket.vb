@@ -1235,7 +1235,7 @@ Public Class CR_Ticket
             ERP_Common.PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
 
         ElseIf Not ERP_DatabaseLayer.General.Functions.IsAccess(ERP_Common.Enums.SC_FormID.Edit_Ticket, False) AndAlso Get_SC_UserInfo_ID_TicketOwner(RowID_) <> ERP_Common.PublicVariables.CurrentUserInfo_.RowID Then
-            ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز ویرایش تیکت های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(ERP_Common.PublicVariables.Err_.ErrDesc) Then ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز ویرایش تیکت های سایر کاربرها را ندارید"
 
         Else
             tmp = True
@@ -1251,7 +1251,7 @@ Public Class CR_Ticket
             ERP_Common.PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
 
         ElseIf Not ERP_DatabaseLayer.General.Functions.IsAccess(ERP_Common.Enums.SC_FormID.Delete_Ticket, False) AndAlso Get_SC_UserInfo_ID_TicketOwner(RowID_) <> ERP_Common.PublicVariables.CurrentUserInfo_.RowID Then
-            ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز حذف تیکت های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(ERP_Common.PublicVariables.Err_.ErrDesc) Then ERP_Common.PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbNewLine & vbNewLine & "شما مجوز حذف تیکت های سایر کاربرها را ندارید"
 
         Else
             tmp = True

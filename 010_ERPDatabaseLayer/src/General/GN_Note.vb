@@ -532,7 +532,7 @@ Public Class GN_Note
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
 
         ElseIf functions.IsAccess(32013, False) = False AndAlso Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-            PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش یادداشت های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز ویرایش یادداشت های سایر کاربرها را ندارید"
 
         Else
             _Result = True
@@ -550,7 +550,7 @@ Public Class GN_Note
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
 
         ElseIf functions.IsAccess(33014, False) = False AndAlso Get_InsertedBy(RowID_) <> PublicVariables.CurrentUserInfo_.RowID Then
-            PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف یادداشت های سایر کاربرها را ندارید"
+            If String.IsNullOrEmpty(PublicVariables.Err_.ErrDesc) Then PublicVariables.Err_.ErrDesc = "مالک این رکورد کاربر دیگری می باشد" & vbCrLf & vbCrLf & "شما مجوز حذف یادداشت های سایر کاربرها را ندارید"
 
         Else
             _Result = True
