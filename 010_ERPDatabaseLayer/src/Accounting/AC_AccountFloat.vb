@@ -365,6 +365,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If DS_.Tables.Count = 0 Then Return New DataTable
             Return DS_.Tables(0)
         End Function
 
@@ -423,6 +424,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If DS_.Tables.Count = 0 Then Return New DataTable
             Return DS_.Tables(0)
         End Function
         Public Function Select_All_Search(ByVal IsActive_ As Enums.IsActive, ByVal SearchValue_ As String _
@@ -536,6 +538,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If DS_.Tables.Count = 0 Then Return New DataTable
             Return DS_.Tables(0)
         End Function
         Public Function ___Select_All_Search(ByVal IsActive_ As Enums.IsActive, ByVal AC_AccountFloatGroup_ID_N_ As String, ByVal RowCode_ As String _
@@ -656,6 +659,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If DS_.Tables.Count = 0 Then Return New DataTable
             Return DS_.Tables(0)
         End Function
         Public Function IsUnique_RowCode(ByVal RowCode_ As String, ByVal RowID_ As Int64) As Boolean
@@ -814,6 +818,7 @@ Namespace Accounting
                 End If
             End Try
 
+            If DS_.Tables.Count = 0 Then Return New DataTable
             Return DS_.Tables(0)
         End Function
 

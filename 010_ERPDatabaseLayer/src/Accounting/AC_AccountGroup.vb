@@ -279,6 +279,7 @@ ByVal RowID_ As Long _
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If dt.Tables.Count = 0 Then Return New DataTable
         Return dt.Tables(0)
     End Function
 
@@ -347,6 +348,7 @@ ByVal IsActive_ As Enums.IsActive, ByVal Where_ As String, ByVal SortFileds_ As 
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If dt.Tables.Count = 0 Then Return New DataTable
         Return dt.Tables(0)
     End Function
 
@@ -400,6 +402,7 @@ ByVal IsActive_ As Enums.IsActive, ByVal GN_Company_ID_ As Integer, ByVal AC_Fin
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If dt.Tables.Count = 0 Then Return New DataTable
         Return dt.Tables(0)
     End Function
     Public Function Get_RowID(ByVal RowCode_ As String, ByVal RowName_ As String) As Long
@@ -591,6 +594,7 @@ ByVal RowName_ As String, ByVal Where_ As String _
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If dt.Tables.Count = 0 Then Return New DataTable
         Return dt.Tables(0)
     End Function
 

@@ -605,6 +605,7 @@ Namespace Accounting
                 Da_.Fill(Ds_)
             Catch SqlExp As SqlException
                 ErrSql(GetFarsiException(SqlExp))
+                Throw
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
@@ -690,6 +691,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -754,6 +756,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -814,6 +817,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -895,6 +899,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
         Public Function ___Select_All_LastNode(ByVal IsActive_ As ERP_Common.Enums.IsActive, _
@@ -994,6 +999,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1110,6 +1116,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
         Public Function Select_All_ForEncryption() As DataTable
@@ -1151,6 +1158,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1203,6 +1211,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1260,6 +1269,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
         Public Function Select_By_RowLevel(ByVal IsActive_ As ERP_Common.Enums.IsActive, _
@@ -1330,6 +1340,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1424,6 +1435,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1496,6 +1508,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
         Public Function Select_By_RowCode_And_AccountLevel(ByVal IsActive_ As ERP_Common.Enums.IsActive, _
@@ -1587,6 +1600,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1649,6 +1663,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 
@@ -1698,6 +1713,7 @@ Namespace Accounting
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
         End Function
 

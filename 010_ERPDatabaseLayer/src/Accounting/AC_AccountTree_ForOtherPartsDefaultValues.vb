@@ -171,10 +171,12 @@ Public Class AC_AccountTree_ForOtherPartsDefaultValues
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             myComm.Dispose()
             myDA.Dispose()
@@ -232,10 +234,12 @@ Public Class AC_AccountTree_ForOtherPartsDefaultValues
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             myComm.Dispose()
             myDA.Dispose()
@@ -378,10 +382,12 @@ Public Class AC_AccountTree_ForOtherPartsDefaultValues
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_For_Copy_To_New_FinancialYear"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_For_Copy_To_New_FinancialYear"
+            Throw
         Finally
             myComm.Dispose()
             myDA.Dispose()

@@ -582,6 +582,7 @@ Public Class AC_DocD
             End If
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
     Public Function Get_New_SortInDocH(ByVal AC_DocH_ID_ As Long) As Long
@@ -753,12 +754,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()
@@ -826,12 +829,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()
@@ -881,12 +886,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()
@@ -938,12 +945,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()
@@ -998,12 +1007,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()
@@ -1077,12 +1088,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_FDate_DISTINCT"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_FDate_DISTINCT"
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()
@@ -1663,12 +1676,14 @@ Public Class AC_DocD
                 .ErrNumber = Information.Err.Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Information.Err.Description
                 .ErrNumber = Information.Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             CM.Dispose()
             DA.Dispose()

@@ -340,6 +340,7 @@ Public Class AC_DocDForAutoDoc
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -440,12 +441,14 @@ Public Class AC_DocDForAutoDoc
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_AutoDoc_Articles"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_AutoDoc_Articles"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

@@ -865,10 +865,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -930,10 +932,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -1186,10 +1190,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_All_For_Convert"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_All_For_Convert"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -1238,10 +1244,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_All_For_Update_MDate"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_All_For_Update_MDate"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -1296,10 +1304,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_All_For_Update_ReferenceNo"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_All_For_Update_ReferenceNo"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -1353,10 +1363,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_FDate_DISTINCT"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_FDate_DISTINCT"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -1983,10 +1995,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -2042,10 +2056,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_For_Renumbering_DocNo"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_For_Renumbering_DocNo"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -2102,10 +2118,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_For_Fixed"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_For_Fixed"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()
@@ -2162,10 +2180,12 @@ Namespace Accounting
                 Err_.ErrDesc = Exp.Message
                 Err_.ErrNumber = Err.Number & "/" & Exp.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_For_Fixed_Cancel"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Select_For_Fixed_Cancel"
+                Throw
             Finally
                 CMD.Dispose()
                 DA.Dispose()

@@ -255,6 +255,7 @@ Public Class AC_ExpenseCenter
 
         Catch e As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(e))
+            Throw
         Finally
             Cmd.Dispose()
             DA.Dispose()
@@ -337,6 +338,7 @@ Public Class AC_ExpenseCenter
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -433,6 +435,7 @@ Public Class AC_ExpenseCenter
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -492,6 +495,7 @@ Public Class AC_ExpenseCenter
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -534,6 +538,7 @@ Public Class AC_ExpenseCenter
             DA.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 

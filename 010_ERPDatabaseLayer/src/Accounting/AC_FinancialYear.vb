@@ -239,6 +239,7 @@ Namespace Accounting
             End Try
 
 
+            If Ds.Tables.Count = 0 Then Return New DataTable
             Return Ds.Tables(0)
         End Function
         '--------------------------------------------------------------------------

@@ -393,6 +393,7 @@ Public Class AC_Project
             If ServerConnection_.State = ConnectionState.Open Then ServerConnection_.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -482,6 +483,7 @@ Public Class AC_Project
             If ServerConnection_.State = ConnectionState.Open Then ServerConnection_.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -583,6 +585,7 @@ Public Class AC_Project
             If ServerConnection_.State = ConnectionState.Open Then ServerConnection_.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
 
     End Function
@@ -647,6 +650,7 @@ Public Class AC_Project
             If ServerConnection_.State = ConnectionState.Open Then ServerConnection_.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 
@@ -695,6 +699,7 @@ Public Class AC_Project
             If ServerConnection_.State = ConnectionState.Open Then ServerConnection_.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return DS.Tables(0)
     End Function
 

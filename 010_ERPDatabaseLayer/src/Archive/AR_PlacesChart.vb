@@ -347,12 +347,14 @@ Public Class AR_PlacesChart
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             com.Dispose()
             da.Dispose()
@@ -424,12 +426,14 @@ Public Class AR_PlacesChart
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_"
             End With
+            Throw
         Finally
             com.Dispose()
             da.Dispose()
@@ -613,12 +617,14 @@ Public Class AR_PlacesChart
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
             End With
+            Throw
         Finally
             com.Dispose()
             da.Dispose()

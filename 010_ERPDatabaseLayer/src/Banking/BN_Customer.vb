@@ -175,10 +175,12 @@ Public Class BN_Customer
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = CStr(Err.Number)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Finally
             cmd.Dispose()
             Adapter_v.Dispose()
@@ -325,10 +327,12 @@ Public Class BN_Customer
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = CStr(Err.Number)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Finally
             cmd.Dispose()
             Adapter_v.Dispose()
@@ -411,10 +415,12 @@ Public Class BN_Customer
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = CStr(Err.Number)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Finally
             cmd.Dispose()
             Adapter_v.Dispose()
@@ -477,10 +483,12 @@ Public Class BN_Customer
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = CStr(Err.Number)
             PublicVariables.Err_.ErrRutine = rutine_v
+            Throw
         Finally
             cmd.Dispose()
             Adapter_v.Dispose()

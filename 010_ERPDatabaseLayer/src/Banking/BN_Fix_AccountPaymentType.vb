@@ -130,11 +130,13 @@ Namespace Banking
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_Fix_AccountPaymentType.Select_All"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_Fix_AccountPaymentType.Select_All"
+                Throw
 
             Finally
                 cmd.Dispose()

@@ -77,11 +77,13 @@ Namespace Banking
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_Fix_AccountTransactionType.Select_By_RowID"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Banking.BN_Fix_AccountTransactionType.Select_By_RowID"
+                Throw
 
             Finally
                 cmd.Dispose()

@@ -130,10 +130,12 @@ Public Class BN_Fix_LegalAccountType
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()

@@ -395,6 +395,7 @@ Namespace Banking
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_All"
                 End With
+                Throw
 
             Catch ex As Exception
                 With PublicVariables.Err_
@@ -402,6 +403,7 @@ Namespace Banking
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Loan.Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 Sql_DataAdapter.Dispose()

@@ -100,12 +100,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_DaftarMoein_2"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_DaftarMoein_2"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 dta.Dispose()
@@ -216,12 +218,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_DaftarMoein_2"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_DaftarMoein_2"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 dta.Dispose()
@@ -291,12 +295,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_RowIDs_By_BN_LoanRequestD_ID"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_RowIDs_By_BN_LoanRequestD_ID"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 dta.Dispose()
@@ -362,12 +368,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_Loan_Full_Info"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_Loan_Full_Info"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 dta.Dispose()
@@ -460,12 +468,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 dta.Dispose()
@@ -543,12 +553,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 dta.Dispose()

@@ -419,12 +419,14 @@ Public Class BN_LoanFor
                 .ErrNumber = Err.Number() & "/" & SqlExp.ErrorCode()
                 .ErrRutine = ClassFullName_ & "Select_With_RowNumber"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description()
                 .ErrNumber = Err.Number()
                 .ErrRutine = ClassFullName_ & "Select_With_RowNumber"
             End With
+            Throw
         Finally
             Cmd.Dispose()
             da.Dispose()

@@ -1048,12 +1048,14 @@ Public Class BN_LoanRequestH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_For_Answer"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_For_Answer"
             End With
+            Throw
         Finally
             cmd.Dispose()
             apt.Dispose()
@@ -1120,12 +1122,14 @@ Public Class BN_LoanRequestH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_BN_Fix_LoanRequestDType_ID_ForOne_BN_Account"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_BN_Fix_LoanRequestDType_ID_ForOne_BN_Account"
             End With
+            Throw
         Finally
             cmd.Dispose()
             apt.Dispose()

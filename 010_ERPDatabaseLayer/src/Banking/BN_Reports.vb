@@ -509,12 +509,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Reports.DailyOperationInDetail"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Reports.DailyOperationInDetail"
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -607,12 +609,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Reports.BN_Loan_IsAlaramOnDueDate"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Reports.BN_Loan_IsAlaramOnDueDate"
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -701,12 +705,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Reports.BN_Loan_Summary"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_Reports.BN_Loan_Summary"
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -799,12 +805,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -888,12 +896,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -1010,12 +1020,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -1157,12 +1169,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -1260,12 +1274,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()
@@ -1335,12 +1351,14 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_
                 End With
+                Throw
             Finally
                 SQLCommand.Dispose()
                 adptr.Dispose()

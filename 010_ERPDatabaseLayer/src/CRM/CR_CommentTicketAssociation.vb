@@ -350,12 +350,14 @@ Public Class CR_CommentTicketAssociation
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName_
             End With
+            Throw
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName_
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -428,12 +430,14 @@ Public Class CR_CommentTicketAssociation
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName_
             End With
+            Throw
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName_
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

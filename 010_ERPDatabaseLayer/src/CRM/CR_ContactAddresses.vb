@@ -483,12 +483,14 @@ Namespace CRM
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(Sql_Ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 Adp_.Dispose()
@@ -575,12 +577,14 @@ Namespace CRM
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(Sql_Ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_Contact_Primary_Record"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_Contact_Primary_Record"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 Adp_.Dispose()
@@ -660,12 +664,14 @@ Namespace CRM
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(Sql_Ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 Adp_.Dispose()

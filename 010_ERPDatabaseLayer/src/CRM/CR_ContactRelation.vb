@@ -367,10 +367,12 @@ Public Class CR_ContactRelation
             Err_.ErrDesc = ERP.Message
             Err_.ErrNumber = Err.Number & "/" & ERP.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_Contact_Primary_Record"
+            Throw
         Catch SqlErr As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_Contact_Primary_Record"
+            Throw
         Finally
             SQLC.Dispose()
             MyDataAdapter.Dispose()
@@ -430,10 +432,12 @@ Public Class CR_ContactRelation
             Err_.ErrDesc = ERP.Message
             Err_.ErrNumber = Err.Number & "/" & ERP.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Catch SqlErr As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Finally
             SQLC.Dispose()
             MyDataAdapter.Dispose()

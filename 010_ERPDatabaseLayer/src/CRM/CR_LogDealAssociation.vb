@@ -447,12 +447,14 @@ Public Class CR_LogDealAssociation
                 .ErrNumber = Err.Number & "/" & SqlExp_.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_RowIDs"
             End With
+            Throw
         Catch Exp_ As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_RowIDs"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()

@@ -504,12 +504,14 @@ Namespace CRM
           .ErrNumber = (Err.Number.ToString & "/" & sqlExp.ErrorCode.ToString)
           .ErrRutine = ClassFullName_ & "Select_Contact_Primary_Record"
         End With
+        Throw
       Catch Exp As Exception
         With PublicVariables.Err_
           .ErrDesc = Err.Description
           .ErrNumber = Err.Number.ToString
           .ErrRutine = ClassFullName_ & "Select_Contact_Primary_Record"
         End With
+        Throw
       Finally
         cmd.Dispose()
         da.Dispose()
@@ -577,12 +579,14 @@ Namespace CRM
           .ErrNumber = (Err.Number.ToString & "/" & sqlExp.ErrorCode.ToString)
           .ErrRutine = ClassFullName_ & "Select_RowIDs"
         End With
+        Throw
       Catch Exp As Exception
         With PublicVariables.Err_
           .ErrDesc = Err.Description
           .ErrNumber = Err.Number.ToString
           .ErrRutine = ClassFullName_ & "Select_RowIDs"
         End With
+        Throw
       Finally
         cmd.Dispose()
         da.Dispose()

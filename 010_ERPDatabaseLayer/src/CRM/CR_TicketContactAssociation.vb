@@ -498,11 +498,13 @@ Public Class CR_TicketContactAssociation
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
 
         Finally
             SqlCmd.Dispose()
@@ -604,11 +606,13 @@ Public Class CR_TicketContactAssociation
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
 
         Finally
             SqlCmd.Dispose()
@@ -690,11 +694,13 @@ Public Class CR_TicketContactAssociation
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
 
         Finally
             SqlCmd.Dispose()
@@ -776,11 +782,13 @@ Public Class CR_TicketContactAssociation
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
 
         Finally
             SqlCmd.Dispose()

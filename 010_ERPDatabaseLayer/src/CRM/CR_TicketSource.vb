@@ -363,10 +363,12 @@ Public Class CR_TicketSource
             Err_.ErrDesc = SqlExc_.Message
             Err_.ErrNumber = CStr(Err.Number) & "/" & SqlExc_.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Exc_ As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = CStr(Err.Number)
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             SQLC_.Dispose()
             DA_.Dispose()
@@ -426,10 +428,12 @@ Public Class CR_TicketSource
             Err_.ErrDesc = SqlExc_.Message
             Err_.ErrNumber = CStr(Err.Number) & "/" & SqlExc_.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Catch Exc_ As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = CStr(Err.Number)
             Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Finally
             SQLC_.Dispose()
             DA_.Dispose()

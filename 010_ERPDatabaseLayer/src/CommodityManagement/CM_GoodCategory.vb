@@ -591,10 +591,12 @@ Public Class CM_GoodCategory
             Err_.ErrDesc = SqlExcep.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcep.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+            Throw
         Catch Excep As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+            Throw
         Finally
             cmm.Dispose()
             dp.Dispose()

@@ -65,10 +65,12 @@ Namespace FakeData
                 Err_.ErrDesc = sqlExcp.Message
                 Err_.ErrNumber = Err.Number & "/" & CStr(sqlExcp.ErrorCode)
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch excp As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 myCommand.Dispose()
                 myDA_.Dispose()
@@ -121,10 +123,12 @@ Namespace FakeData
                 Err_.ErrDesc = sqlExcp.Message
                 Err_.ErrNumber = Err.Number & "/" & CStr(sqlExcp.ErrorCode)
                 Err_.ErrRutine = ClassFullName_ & "Select_With_RowNumber"
+                Throw
             Catch excp As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_With_RowNumber"
+                Throw
             Finally
                 myCommand.Dispose()
                 myDA_.Dispose()

@@ -223,11 +223,13 @@ Namespace FixedAssets
 				MyErr.ErrDesc = ex.Message
 				MyErr.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				MyErr.ErrRutine = ClassFullName_ & "Select_By_RowID"
+				Throw
 			Catch ex As Exception
 				Dim MyErr As AppErrors = PublicVariables.Err_
 				MyErr.ErrDesc = Err.Description
 				MyErr.ErrNumber = CStr(Err.Number)
 				MyErr.ErrRutine = ClassFullName_ & "Select_By_RowID"
+				Throw
 			Finally
 				Command_Select.Dispose()
 				MyDataAdapter.Dispose()
@@ -292,11 +294,13 @@ Namespace FixedAssets
 				MyErr.ErrDesc = ex.Message
 				MyErr.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				MyErr.ErrRutine = ClassFullName_ & "Select_All"
+				Throw
 			Catch ex As Exception
 				Dim MyErr As AppErrors = PublicVariables.Err_
 				MyErr.ErrDesc = Err.Description
 				MyErr.ErrNumber = CStr(Err.Number)
 				MyErr.ErrRutine = ClassFullName_ & "Select_All"
+				Throw
 			Finally
 				Command_Select.Dispose()
 				MyDataAdapter.Dispose()

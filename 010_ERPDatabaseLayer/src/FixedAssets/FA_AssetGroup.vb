@@ -300,10 +300,12 @@ Public Class FA_AssetGroup
             Err_.ErrDesc = db_ex.Message
             Err_.ErrNumber = Err.Number & "/" & db_ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Com_Search.Dispose()
             Da_Search.Dispose()
@@ -394,10 +396,12 @@ Public Class FA_AssetGroup
             Err_.ErrDesc = db_ex.Message
             Err_.ErrNumber = Err.Number & "/" & db_ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
         Finally
             Com_Search.Dispose()
             Da_Search.Dispose()
@@ -619,10 +623,12 @@ Public Class FA_AssetGroup
             Err_.ErrDesc = db_ex.Message
             Err_.ErrNumber = Err.Number & "/" & db_ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+            Throw
         Finally
             Com_Search.Dispose()
             Da_Search.Dispose()

@@ -649,11 +649,13 @@ Namespace FixedAssets
                 Err_.ErrDesc = objException_.Message
                 Err_.ErrNumber = Err.Number & "/" & objException_.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch objException_ As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 objDbCommand_.Dispose()
@@ -865,11 +867,13 @@ Namespace FixedAssets
                 Err_.ErrDesc = objException_.Message
                 Err_.ErrNumber = Err.Number & "/" & objException_.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch objException_ As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 objDbCommand_.Dispose()
@@ -1154,11 +1158,13 @@ Namespace FixedAssets
                 Err_.ErrDesc = objException_.Message
                 Err_.ErrNumber = Err.Number & "/" & objException_.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Report_1"
+                Throw
 
             Catch objException_ As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Report_1"
+                Throw
 
             Finally
                 objDbCommand_.Dispose()

@@ -307,10 +307,12 @@ Namespace FixedAssets
                 Err_.ErrDesc = SqlEx.Message
                 Err_.ErrNumber = Err.Number & "/" & SqlEx.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch Ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Cmd_.Dispose()
                 Da_.Dispose()
@@ -399,10 +401,12 @@ Namespace FixedAssets
                 Err_.ErrDesc = SqlEx.Message
                 Err_.ErrNumber = Err.Number & "/" & SqlEx.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All_"
+                Throw
             Catch Ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All_"
+                Throw
             Finally
                 Cmd_.Dispose()
                 Da_.Dispose()
@@ -618,10 +622,12 @@ Namespace FixedAssets
                 Err_.ErrDesc = SqlEx.Message
                 Err_.ErrNumber = Err.Number & "/" & SqlEx.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+                Throw
             Catch Ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+                Throw
             Finally
                 Cmd_.Dispose()
                 Da_.Dispose()

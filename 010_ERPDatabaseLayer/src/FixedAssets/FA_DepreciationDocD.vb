@@ -299,12 +299,14 @@ Public Class FA_DepreciationDocD
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Cm.Dispose()
             Da.Dispose()
@@ -379,10 +381,12 @@ Public Class FA_DepreciationDocD
             ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
             ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
             ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
             ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cm.Dispose()
             Da.Dispose()

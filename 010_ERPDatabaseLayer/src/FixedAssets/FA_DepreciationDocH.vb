@@ -230,6 +230,7 @@ Public Class FA_DepreciationDocH
                 .ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
 
             With PublicVariables.Err_
@@ -237,6 +238,7 @@ Public Class FA_DepreciationDocH
                 .ErrNumber = Err.Number.ToString
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -305,6 +307,7 @@ Public Class FA_DepreciationDocH
                 .ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
 
             With PublicVariables.Err_
@@ -312,6 +315,7 @@ Public Class FA_DepreciationDocH
                 .ErrNumber = Err.Number.ToString
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

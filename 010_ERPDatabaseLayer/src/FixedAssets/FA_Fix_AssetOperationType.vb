@@ -78,12 +78,14 @@ Namespace FixedAssets
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 returnedCommand.Dispose()
                 returnedDataAdapter.Dispose()
@@ -126,12 +128,14 @@ Namespace FixedAssets
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 returnedCommand.Dispose()
                 returnedDataAdapter.Dispose()

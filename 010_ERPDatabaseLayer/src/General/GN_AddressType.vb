@@ -304,11 +304,13 @@ Public Class GN_AddressType
             Err_.ErrDesc = Sql_Exception.Message
             Err_.ErrNumber = Err.Number & "/" & Sql_Exception.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Catch Exception As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Finally
             Sql_Command.Dispose()
@@ -377,10 +379,12 @@ Public Class GN_AddressType
             Err_.ErrDesc = Sql_Exception.Message
             Err_.ErrNumber = Err.Number & "/" & Sql_Exception.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Exception As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Sql_Command.Dispose()
             Da.Dispose()
@@ -444,10 +448,12 @@ Public Class GN_AddressType
             Err_.ErrDesc = Sql_Exception.Message
             Err_.ErrNumber = Err.Number & "/" & Sql_Exception.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Catch Exception As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Finally
             Sql_Command.Dispose()
             Da.Dispose()

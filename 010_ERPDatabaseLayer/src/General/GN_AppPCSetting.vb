@@ -164,10 +164,12 @@ Public Class GN_AppPCSetting
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Finally
             cmd.Dispose()
@@ -194,10 +196,12 @@ Public Class GN_AppPCSetting
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_ComputerName"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_ComputerName"
+            Throw
 
         Finally
             cmd.Dispose()

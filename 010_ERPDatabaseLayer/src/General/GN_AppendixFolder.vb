@@ -211,12 +211,14 @@ Public Class GN_AppendixFolder
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch exc As Exception
             With (ERP_Common.PublicVariables.Err_)
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             SqlComm_.Dispose()
             da_.Dispose()
@@ -299,12 +301,14 @@ Public Class GN_AppendixFolder
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch exc As Exception
             With (ERP_Common.PublicVariables.Err_)
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             SqlComm_.Dispose()
             da_.Dispose()

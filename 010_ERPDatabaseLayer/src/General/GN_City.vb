@@ -248,12 +248,14 @@ Namespace General
                     .ErrNumber = Err().Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err().Description
                     .ErrNumber = Err().Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -325,12 +327,14 @@ Namespace General
                     .ErrNumber = Err().Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err().Description
                     .ErrNumber = Err().Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()

@@ -230,12 +230,14 @@ Public Class GN_Company
                 .ErrNumber = Err.Number & "/" & SqEx.ErrorCode
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Catch Ex As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Finally
             Cm.Dispose()
             Da.Dispose()
@@ -279,6 +281,7 @@ Public Class GN_Company
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 
@@ -303,6 +306,7 @@ Public Class GN_Company
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
 
+        If Ds.Tables.Count = 0 Then Return New DataTable
         Return Ds.Tables(0)
     End Function
 

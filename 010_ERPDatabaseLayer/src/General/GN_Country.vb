@@ -226,10 +226,12 @@ Namespace General
                 Err_.ErrDesc = SqlExp.Message
                 Err_.ErrNumber = CType(Err.Number, String) & "/" & CType(SqlExp.ErrorCode, String)
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = CType(Err.Number, String)
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 cms.Dispose()
                 da.Dispose()
@@ -297,10 +299,12 @@ Namespace General
                 Err_.ErrDesc = SqlExp.Message
                 Err_.ErrNumber = CType(Err.Number, String) & "/" & CType(SqlExp.ErrorCode, String)
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = CType(Err.Number, String)
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 cms.Dispose()
                 da.Dispose()
@@ -364,10 +368,12 @@ Namespace General
                 Err_.ErrDesc = SqlExp.Message
                 Err_.ErrNumber = CType(Err.Number, String) & "/" & CType(SqlExp.ErrorCode, String)
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = CType(Err.Number, String)
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Finally
                 cms.Dispose()
                 da.Dispose()

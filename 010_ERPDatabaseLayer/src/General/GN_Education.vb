@@ -197,12 +197,14 @@ Public Class GN_Education
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd_.Dispose()
             da_.Dispose()
@@ -259,12 +261,14 @@ Public Class GN_Education
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             cmd_.Dispose()
             da_.Dispose()

@@ -59,11 +59,13 @@ Namespace General
                 Err_.ErrDesc = ex2.Message
                 Err_.ErrNumber = Err.Number & "/" & ex2.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 Cmd.Dispose()
@@ -108,11 +110,13 @@ Namespace General
                 Err_.ErrDesc = ex2.Message
                 Err_.ErrNumber = Err.Number & "/" & ex2.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 Cmd.Dispose()

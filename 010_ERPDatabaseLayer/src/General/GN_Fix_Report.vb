@@ -124,6 +124,7 @@ Public Class GN_Fix_Report
             Da_Temp.Dispose()
             If Cn_Temp.State = ConnectionState.Open Then Cn_Temp.Close()
         End Try
+        If Ds_Temp.Tables.Count = 0 Then Return New DataTable
         Return Ds_Temp.Tables(0)
     End Function
 

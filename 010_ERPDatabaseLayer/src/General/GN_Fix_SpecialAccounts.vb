@@ -65,12 +65,14 @@ Public Class GN_Fix_SpecialAccounts
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Cm_Tmp.Dispose()
             Da_Temp.Dispose()
@@ -111,12 +113,14 @@ Public Class GN_Fix_SpecialAccounts
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Cm_Tmp.Dispose()
             Da_Temp.Dispose()

@@ -65,12 +65,14 @@ Public Const UniqueIdentifierValue = "UniqueIdentifierValue"
      .ErrNumber = Err.Number & "/" & Ex.ErrorCode
      .ErrRutine = ClassFullName_ & "Select_By_RowID"
     End With
+    Throw
    Catch Ex As Exception
     With PublicVariables.Err_
      .ErrDesc = Err.Description
      .ErrNumber = Err.Number
      .ErrRutine = ClassFullName_ & "Select_By_RowID"
     End With
+    Throw
    Finally
     Com.Dispose()
     MyAdp.Dispose()
@@ -108,12 +110,14 @@ Public Const UniqueIdentifierValue = "UniqueIdentifierValue"
     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
     .ErrRutine = ClassFullName_ & "Select_All"
    End With
+   Throw
   Catch Ex As Exception
    With PublicVariables.Err_
     .ErrDesc = Err.Description
     .ErrNumber = Err.Number
     .ErrRutine = ClassFullName_ & "Select_All"
    End With
+   Throw
   Finally
    Com.Dispose()
    MyAdp.Dispose()

@@ -222,10 +222,12 @@ Public Class GN_ImmediateReport
             Err_.ErrDesc = Ex1.Message
             Err_.ErrNumber = Err.Number & "/" & Ex1.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -280,10 +282,12 @@ Public Class GN_ImmediateReport
             Err_.ErrDesc = Ex1.Message
             Err_.ErrNumber = Err.Number & "/" & Ex1.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()

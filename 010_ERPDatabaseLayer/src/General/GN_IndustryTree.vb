@@ -293,12 +293,14 @@ Public Class GN_IndustryTree
                 .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -392,12 +394,14 @@ Public Class GN_IndustryTree
                 .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -600,12 +604,14 @@ Public Class GN_IndustryTree
                 .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()

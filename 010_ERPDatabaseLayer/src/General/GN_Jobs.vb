@@ -217,11 +217,13 @@ Public Class GN_Jobs
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Finally
             cmd.Dispose()
@@ -279,11 +281,13 @@ Public Class GN_Jobs
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
 
         Finally
             cmd.Dispose()

@@ -200,11 +200,13 @@ Public Class GN_KeyValueSettings
             Err_.ErrDesc = sqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             SqlComm.Dispose()
             DA.Dispose()

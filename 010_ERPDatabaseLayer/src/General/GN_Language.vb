@@ -279,12 +279,14 @@ Namespace General
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -348,12 +350,14 @@ Namespace General
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -415,12 +419,14 @@ Namespace General
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Catch
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()

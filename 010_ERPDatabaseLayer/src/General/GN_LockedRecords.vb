@@ -251,6 +251,7 @@ Public Class GN_LockedRecords
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
@@ -258,6 +259,7 @@ Public Class GN_LockedRecords
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -340,6 +342,7 @@ Public Class GN_LockedRecords
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
@@ -347,6 +350,7 @@ Public Class GN_LockedRecords
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

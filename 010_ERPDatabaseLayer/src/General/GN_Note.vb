@@ -348,12 +348,14 @@ Public Class GN_Note
                 .ErrNumber = Err.Number & "/" & sqlexp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Command.Dispose()
             DA.Dispose()

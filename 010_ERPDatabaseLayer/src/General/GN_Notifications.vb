@@ -257,10 +257,12 @@ Public Class GN_Notifications
 			ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
 			ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 			ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+			Throw
         Catch ex As Exception
 			ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
 			ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
 			ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+			Throw
         Finally
             Cmd_SelectRec.Dispose()
             adapter_SelectRec.Dispose()
@@ -366,10 +368,12 @@ Public Class GN_Notifications
 			ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
 			ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 			ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+			Throw
         Catch ex As Exception
 			ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
 			ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
 			ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+			Throw
         Finally
             Cmd_SelectRec.Dispose()
             adapter_SelectRec.Dispose()
@@ -453,10 +457,12 @@ Public Class GN_Notifications
             ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
             ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
             ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
             ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd_SelectRec.Dispose()
             adapter_SelectRec.Dispose()
@@ -527,10 +533,12 @@ Public Class GN_Notifications
             ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
             ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Catch ex As Exception
             ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
             ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
             ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+            Throw
         Finally
             Cmd_SelectRec.Dispose()
             adapter_SelectRec.Dispose()

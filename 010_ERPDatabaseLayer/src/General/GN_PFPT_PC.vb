@@ -188,10 +188,12 @@ ByVal UniqueIdentifierValue_ As String) As Boolean
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = CStr(Err.Number)
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
 
             CMD.Dispose()

@@ -853,10 +853,12 @@ Public Class GN_Person
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err().Description
             Err_.ErrNumber = Err().Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd_.Dispose()
             Da_.Dispose()
@@ -932,10 +934,12 @@ Public Class GN_Person
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err().Description
             Err_.ErrNumber = Err().Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd_.Dispose()
             Da_.Dispose()

@@ -137,11 +137,13 @@ Public Class GN_PersonCategoryPath
             Errors_.ErrDesc = ex.Message
             Errors_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Errors_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Dim Errors_ As ERP_Common.AppErrors = ERP_Common.PublicVariables.Err_
             Errors_.ErrDesc = Err.Description
             Errors_.ErrNumber = Err.Number
             Errors_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmd.Dispose()
             adp.Dispose()

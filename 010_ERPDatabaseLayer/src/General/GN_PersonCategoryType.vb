@@ -217,12 +217,14 @@ Public Class GN_PersonCategoryType
                 .ErrNumber = Err.Number & "/" & sql_ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Sql_Command.Dispose()
             DA.Dispose()
@@ -291,12 +293,14 @@ Public Class GN_PersonCategoryType
                 .ErrNumber = Err.Number & "/" & sql_ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Sql_Command.Dispose()
             DA.Dispose()
@@ -543,12 +547,14 @@ Public Class GN_PersonCategoryType
                 .ErrNumber = Err.Number & "/" & sql_ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_For_GN_PFPT_PC"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_For_GN_PFPT_PC"
             End With
+            Throw
         Finally
             Sql_Command.Dispose()
             DA.Dispose()

@@ -217,12 +217,14 @@ Public Class GN_PersonNote
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Exp As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             mycommand.Dispose()
             myAdapter.Dispose()
@@ -306,12 +308,14 @@ Public Class GN_PersonNote
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Exp As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             mycommand.Dispose()
             myAdapter.Dispose()

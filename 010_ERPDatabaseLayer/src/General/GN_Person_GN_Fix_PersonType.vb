@@ -296,10 +296,12 @@ Public Class GN_Person_GN_Fix_PersonType
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -436,10 +438,12 @@ Public Class GN_Person_GN_Fix_PersonType
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

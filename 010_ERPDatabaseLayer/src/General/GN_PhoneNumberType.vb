@@ -234,11 +234,13 @@ Namespace General
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 MySqlCommand.Dispose()
@@ -300,11 +302,13 @@ Namespace General
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 MySqlCommand.Dispose()
@@ -365,11 +369,13 @@ Namespace General
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
 
             Finally
                 MySqlCommand.Dispose()

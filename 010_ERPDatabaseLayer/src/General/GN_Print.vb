@@ -86,10 +86,12 @@ Namespace General
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "GN_Person_GN_Fix_PersonType"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "GN_Person_GN_Fix_PersonType"
+                Throw
             Finally
                 Cm_RepData.Dispose()
                 Da_RepData.Dispose()
@@ -133,10 +135,12 @@ Namespace General
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "GN_Company"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "GN_Company"
+                Throw
             Finally
                 Cm_RepData.Dispose()
                 Da_RepData.Dispose()

@@ -216,12 +216,14 @@ Namespace General
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Sql_Command.Dispose()
                 Sql_DataAdapter.Dispose()
@@ -287,12 +289,14 @@ Namespace General
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Sql_Command.Dispose()
                 Sql_DataAdapter.Dispose()

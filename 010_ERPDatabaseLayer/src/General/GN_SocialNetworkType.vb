@@ -227,10 +227,12 @@ Namespace General
                 PublicVariables.Err_.ErrDesc = SqlExp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch Exp As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 CMD_.Dispose()
                 SqlDA_.Dispose()
@@ -298,10 +300,12 @@ Namespace General
                 PublicVariables.Err_.ErrDesc = SqlExp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch Exp As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 CMD_.Dispose()
                 SqlDA_.Dispose()
@@ -370,10 +374,12 @@ Namespace General
                 PublicVariables.Err_.ErrDesc = SqlExp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Catch Exp As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Finally
                 CMD_.Dispose()
                 SqlDA_.Dispose()

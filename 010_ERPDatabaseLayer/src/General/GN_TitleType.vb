@@ -246,11 +246,13 @@ Namespace General
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number.ToString
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 Command_.Dispose()
@@ -317,11 +319,13 @@ Namespace General
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number.ToString
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 Command_.Dispose()
@@ -386,11 +390,13 @@ Namespace General
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
 
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number.ToString
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
 
             Finally
                 Command_.Dispose()

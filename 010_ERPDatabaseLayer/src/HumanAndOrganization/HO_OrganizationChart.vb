@@ -246,8 +246,10 @@ Namespace HumanAndOrganization
                 da.Fill(ds_)
             Catch SQLExc As SqlClient.SqlException
                 PublicVariables.Err_.ErrDesc = SQLExc.Message : PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode : PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description : PublicVariables.Err_.ErrNumber = Err.Number : PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Comm_.Dispose()
                 da.Dispose()
@@ -317,8 +319,10 @@ Namespace HumanAndOrganization
 
             Catch SQLExc As SqlClient.SqlException
                 PublicVariables.Err_.ErrDesc = SQLExc.Message : PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode : PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description : PublicVariables.Err_.ErrNumber = Err.Number : PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_"
+                Throw
             Finally
                 Comm_.Dispose()
                 da.Dispose()
@@ -484,8 +488,10 @@ Namespace HumanAndOrganization
                 da.Fill(ds_)
             Catch SQLExc As SqlClient.SqlException
                 PublicVariables.Err_.ErrDesc = SQLExc.Message : PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode : PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description : PublicVariables.Err_.ErrNumber = Err.Number : PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_AccountAndSubAccountsForUpdateFullRowCode"
+                Throw
             Finally
                 Comm_.Dispose()
                 da.Dispose()

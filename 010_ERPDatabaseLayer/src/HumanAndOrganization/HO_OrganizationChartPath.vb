@@ -194,12 +194,14 @@ Namespace HumanAndOrganization
                 Err_.ErrDesc = Ex_Sql.Message
                 Err_.ErrNumber = Err().Number & "/" & Ex_Sql.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex_ As Exception
 
                 Err_.ErrDesc = Err().Description
                 Err_.ErrNumber = Err().Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 myCommand.Dispose()

@@ -249,12 +249,14 @@ Namespace HumanAndOrganization
                 Err_.ErrDesc = Ex_Sql.Message
                 Err_.ErrNumber = Err().Number & "/" & Ex_Sql.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex_ As Exception
 
                 Err_.ErrDesc = Err().Description
                 Err_.ErrNumber = Err().Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 myCommand.Dispose()
@@ -339,12 +341,14 @@ Namespace HumanAndOrganization
                 Err_.ErrDesc = Ex_Sql.Message
                 Err_.ErrNumber = Err().Number & "/" & Ex_Sql.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All_"
+                Throw
 
             Catch ex_ As Exception
 
                 Err_.ErrDesc = Err().Description
                 Err_.ErrNumber = Err().Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All_"
+                Throw
 
             Finally
                 myCommand.Dispose()

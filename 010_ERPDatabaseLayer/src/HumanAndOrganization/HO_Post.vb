@@ -198,10 +198,12 @@ Public Class HO_Post
             Err_.ErrDesc = sqlExp.Message
             Err_.ErrNumber = CStr(Err.Number) + "/" + CStr(sqlExp.ErrorCode())
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Com_.Dispose()
             DA_.Dispose()
@@ -274,10 +276,12 @@ Public Class HO_Post
             Err_.ErrDesc = sqlExp.Message
             Err_.ErrNumber = CStr(Err.Number) + "/" + CStr(sqlExp.ErrorCode())
             Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
         Finally
             Com_.Dispose()
             DA_.Dispose()

@@ -276,12 +276,14 @@ Namespace PRIVABEX
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ + "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ + "Select_By_RowID"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -398,12 +400,14 @@ Namespace PRIVABEX
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ + "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ + "Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()

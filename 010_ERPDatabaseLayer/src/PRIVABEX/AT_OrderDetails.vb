@@ -220,12 +220,14 @@ Namespace PRIVABEX
                     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -302,12 +304,14 @@ Namespace PRIVABEX
                     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()

@@ -187,10 +187,12 @@ Namespace PRIVABEX
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.PRIVABEX.AT_OrderOptionType.Select_By_RowID"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.PRIVABEX.AT_OrderOptionType.Select_By_RowID"
+                Throw
             Finally
                 Command_.Dispose()
                 Command_ = Nothing
@@ -255,10 +257,12 @@ Namespace PRIVABEX
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.PRIVABEX.AT_OrderOptionType.Select_All"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.PRIVABEX.AT_OrderOptionType.Select_All"
+                Throw
             Finally
                 Command_.Dispose()
                 Command_ = Nothing
@@ -339,10 +343,12 @@ Namespace PRIVABEX
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.PRIVABEX.AT_OrderOptionType.Select_All"
+                Throw
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.PRIVABEX.AT_OrderOptionType.Select_All"
+                Throw
             Finally
                 Command_.Dispose()
                 Command_ = Nothing

@@ -180,10 +180,12 @@ Public Class AT_OrderOptions
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Sql_.Dispose()
             DA_.Dispose()
@@ -255,10 +257,12 @@ Public Class AT_OrderOptions
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Sql_.Dispose()
             DA_.Dispose()

@@ -85,10 +85,12 @@ Namespace Payroll
                 PublicVariables.Err_.ErrDesc = SqEx.Message
                 PublicVariables.Err_.ErrNumber = String.Concat(Err.Number, "/", SqEx.ErrorCode)
                 PublicVariables.Err_.ErrRutine = String.Concat(ClassFullName_, "Select_By_RowID")
+                Throw
             Catch E As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = String.Concat(ClassFullName_, "Select_By_RowID")
+                Throw
             Finally
                 Cmd.Dispose() : Adp_.Dispose() : If Connection.State = ConnectionState.Open Then Connection.Close()
             End Try
@@ -147,10 +149,12 @@ Namespace Payroll
                 PublicVariables.Err_.ErrDesc = SqEx.Message
                 PublicVariables.Err_.ErrNumber = String.Concat(Err.Number, "/", SqEx.ErrorCode)
                 PublicVariables.Err_.ErrRutine = String.Concat(ClassFullName_, "Select_For_Print_01")
+                Throw
             Catch E As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = String.Concat(ClassFullName_, "Select_For_Print_01")
+                Throw
             Finally
                 Cmd.Dispose() : Adp_.Dispose() : If Connection.State = ConnectionState.Open Then Connection.Close()
             End Try
@@ -208,10 +212,12 @@ Namespace Payroll
                 PublicVariables.Err_.ErrDesc = SqEx.Message
                 PublicVariables.Err_.ErrNumber = String.Concat(Err.Number, "/", SqEx.ErrorCode)
                 PublicVariables.Err_.ErrRutine = String.Concat(ClassFullName_, "Select_For_Copy")
+                Throw
             Catch E As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = String.Concat(ClassFullName_, "Select_For_Copy")
+                Throw
             Finally
                 Cmd.Dispose() : Adp_.Dispose() : If Connection.State = ConnectionState.Open Then Connection.Close()
             End Try

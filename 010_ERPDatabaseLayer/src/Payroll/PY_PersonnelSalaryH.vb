@@ -346,12 +346,14 @@ Namespace Payroll
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Command.Dispose()
                 DA.Dispose()
@@ -488,12 +490,14 @@ Namespace Payroll
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Finally
                 Command.Dispose()
                 DA.Dispose()
@@ -609,12 +613,14 @@ Namespace Payroll
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_For_DisketBimeh"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_For_DisketBimeh"
                 End With
+                Throw
             Finally
                 Command.Dispose()
                 DA.Dispose()
@@ -683,12 +689,14 @@ Namespace Payroll
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_For_Copy"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_For_Copy"
                 End With
+                Throw
             Finally
                 Command.Dispose()
                 DA.Dispose()

@@ -143,10 +143,12 @@ Public Class PY_PersonnelTimeSheet
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmdTmp.Dispose() : da.Dispose()
             If cnLocal.State = ConnectionState.Open Then cnLocal.Close()
@@ -211,10 +213,12 @@ Public Class PY_PersonnelTimeSheet
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmdTmp.Dispose() : da.Dispose()
             If cnLocal.State = ConnectionState.Open Then cnLocal.Close()
@@ -277,10 +281,12 @@ Public Class PY_PersonnelTimeSheet
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
         Finally
             cmdTmp.Dispose() : da.Dispose()
             If cnLocal.State = ConnectionState.Open Then cnLocal.Close()
@@ -339,10 +345,12 @@ Public Class PY_PersonnelTimeSheet
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_For_Copy"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_For_Copy"
+            Throw
         Finally
             cmdTmp.Dispose() : da.Dispose()
             If cnLocal.State = ConnectionState.Open Then cnLocal.Close()

@@ -155,10 +155,12 @@ Public Class PY_TaxTableRights
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -217,10 +219,12 @@ Public Class PY_TaxTableRights
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

@@ -220,10 +220,12 @@ Namespace Payroll
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 CM_.Dispose()
                 DA_.Dispose()
@@ -290,10 +292,12 @@ Namespace Payroll
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 CM_.Dispose()
                 DA_.Dispose()

@@ -379,10 +379,12 @@ Public Class PY_V2_Contract
             PublicVariables.Err_.ErrDesc = sqlExc.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch exc As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             sqlCom.Dispose()
             DA.Dispose()
@@ -459,10 +461,12 @@ Public Class PY_V2_Contract
             PublicVariables.Err_.ErrDesc = sqlExc.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch exc As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             sqlCom.Dispose()
             DA.Dispose()

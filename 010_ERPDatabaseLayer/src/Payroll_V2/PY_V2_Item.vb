@@ -346,10 +346,12 @@ Namespace Payroll_V2
                 PublicVariables.Err_.ErrDesc = SQL_Exp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQL_Exp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch Exp As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -446,10 +448,12 @@ Namespace Payroll_V2
                 PublicVariables.Err_.ErrDesc = SQL_Exp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQL_Exp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch Exp As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -711,10 +715,12 @@ Namespace Payroll_V2
                 PublicVariables.Err_.ErrDesc = SQL_Exp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQL_Exp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Catch Exp As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()

@@ -275,10 +275,12 @@ Public Class PY_V2_ItemD
             PublicVariables.Err_.ErrDesc = SqlExcp.Message
             PublicVariables.Err_.ErrNumber = Err.Number.ToString & "/" & SqlExcp.ErrorCode.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch excp As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -350,10 +352,12 @@ Public Class PY_V2_ItemD
             PublicVariables.Err_.ErrDesc = SqlExcp.Message
             PublicVariables.Err_.ErrNumber = Err.Number.ToString & "/" & SqlExcp.ErrorCode.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch excp As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -427,10 +431,12 @@ Public Class PY_V2_ItemD
             PublicVariables.Err_.ErrDesc = SqlExcp.Message
             PublicVariables.Err_.ErrNumber = Err.Number.ToString & "/" & SqlExcp.ErrorCode.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch excp As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -500,10 +506,12 @@ Public Class PY_V2_ItemD
             PublicVariables.Err_.ErrDesc = SqlExcp.Message
             PublicVariables.Err_.ErrNumber = Err.Number.ToString & "/" & SqlExcp.ErrorCode.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_
+            Throw
         Catch excp As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -573,10 +581,12 @@ Public Class PY_V2_ItemD
             PublicVariables.Err_.ErrDesc = SqlExcp.Message
             PublicVariables.Err_.ErrNumber = Err.Number.ToString & "/" & SqlExcp.ErrorCode.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_
+            Throw
         Catch excp As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number.ToString
             PublicVariables.Err_.ErrRutine = ClassFullName_
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()

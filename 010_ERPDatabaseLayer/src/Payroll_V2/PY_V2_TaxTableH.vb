@@ -274,10 +274,12 @@ Namespace Payroll_V2
                 PublicVariables.Err_.ErrDesc = Ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch Ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Comm.Dispose()
                 Adapt.Dispose()
@@ -339,10 +341,12 @@ Namespace Payroll_V2
                 PublicVariables.Err_.ErrDesc = Ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch Ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 Comm.Dispose()
                 Adapt.Dispose()

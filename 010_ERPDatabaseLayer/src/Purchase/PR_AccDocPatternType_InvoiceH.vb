@@ -170,10 +170,12 @@ Public Class PR_AccDocPatternType_InvoiceH
             PublicVariables.Err_.ErrDesc = ex_SqlClient.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex_SqlClient.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Sql_Command_.Dispose()
             Sql_Adapter_.Dispose()
@@ -227,10 +229,12 @@ Public Class PR_AccDocPatternType_InvoiceH
             PublicVariables.Err_.ErrDesc = ex_SqlClient.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex_SqlClient.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Sql_Command_.Dispose()
             Sql_Adapter_.Dispose()

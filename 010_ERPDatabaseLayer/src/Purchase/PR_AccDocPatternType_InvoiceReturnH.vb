@@ -233,12 +233,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & SqlExec.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -299,12 +301,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & SqlExec.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()

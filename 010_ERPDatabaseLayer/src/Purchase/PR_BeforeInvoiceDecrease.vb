@@ -207,10 +207,12 @@ ExitProc:
             Err_.ErrDesc = SqlExcp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             CMD.Dispose()
             DA.Dispose()
@@ -269,10 +271,12 @@ ExitProc:
             Err_.ErrDesc = SqlExcp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             CMD.Dispose()
             da.Dispose()

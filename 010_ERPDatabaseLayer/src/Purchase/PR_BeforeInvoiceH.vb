@@ -431,12 +431,14 @@ Namespace Purchase
 					.ErrNumber = Err.Number & "/" & Ex_.ErrorCode
 					.ErrRutine = ClassFullName_ & "Select_By_RowID"
 				End With
+				Throw
 			Catch Ex_ As Exception
 				With PublicVariables.Err_
 					.ErrDesc = Err.Description
 					.ErrNumber = Err.Number
 					.ErrRutine = ClassFullName_ & "Select_By_RowID"
 				End With
+				Throw
 			Finally
 				Comm.Dispose()
 				DA.Dispose()
@@ -520,12 +522,14 @@ Namespace Purchase
 					.ErrNumber = Err.Number & "/" & Ex_.ErrorCode
 					.ErrRutine = ClassFullName_ & "Select_All"
 				End With
+				Throw
 			Catch Ex_ As Exception
 				With PublicVariables.Err_
 					.ErrDesc = Err.Description
 					.ErrNumber = Err.Number
 					.ErrRutine = ClassFullName_ & "Select_All"
 				End With
+				Throw
 			Finally
 				Comm.Dispose()
 				DA.Dispose()
@@ -868,12 +872,14 @@ Namespace Purchase
 					.ErrNumber = Err.Number & "/" & Ex_.ErrorCode
 					.ErrRutine = ClassFullName_ & "Select_All"
 				End With
+				Throw
 			Catch Ex_ As Exception
 				With PublicVariables.Err_
 					.ErrDesc = Err.Description
 					.ErrNumber = Err.Number
 					.ErrRutine = ClassFullName_ & "Select_All"
 				End With
+				Throw
 			Finally
 				Comm.Dispose()
 				DA.Dispose()

@@ -159,10 +159,12 @@ Public Class PR_BeforeInvoiceIncrease
             Err_.ErrDesc = exp.Message
             Err_.ErrNumber = Err.Number & "/" & exp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Comm_.Dispose()
             Da_.Dispose()
@@ -216,10 +218,12 @@ Public Class PR_BeforeInvoiceIncrease
             Err_.ErrDesc = exp.Message
             Err_.ErrNumber = Err.Number & "/" & exp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Comm_.Dispose()
             Da_.Dispose()

@@ -105,12 +105,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Command_.Dispose()
                 DataAdapter_.Dispose()
@@ -150,12 +152,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Command_.Dispose()
                 DataAdapter_.Dispose()

@@ -889,12 +889,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Temp_Cm.Dispose()
                 Temp_Da.Dispose()
@@ -979,12 +981,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Temp_Cm.Dispose()
                 Temp_Da.Dispose()
@@ -1068,12 +1072,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Finally
                 Temp_Cm.Dispose()
                 Temp_Da.Dispose()

@@ -192,10 +192,12 @@ ByVal RowDesc_ As String,
             PublicVariables.Err_.ErrDesc = e.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & e.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch e As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number 
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Mycomm.Dispose()
             Da.Dispose()
@@ -255,10 +257,12 @@ ByVal RowDesc_ As String,
             PublicVariables.Err_.ErrDesc = e.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & e.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch e As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Mycomm.Dispose()
             Da.Dispose()

@@ -537,11 +537,13 @@ Namespace Purchase
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 Cmd.Dispose()
@@ -634,11 +636,13 @@ Namespace Purchase
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 Cmd.Dispose()
@@ -1026,11 +1030,13 @@ Namespace Purchase
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_PR_InvoiceReturnH"
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_PR_InvoiceReturnH"
+                Throw
 
             Finally
                 Cmd.Dispose()
@@ -1118,11 +1124,13 @@ Namespace Purchase
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_WH_InputDocH"
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_WH_InputDocH"
+                Throw
 
             Finally
                 Cmd.Dispose()
@@ -1193,11 +1201,13 @@ Namespace Purchase
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+                Throw
 
             Catch ex As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+                Throw
 
             Finally
                 Cmd.Dispose()

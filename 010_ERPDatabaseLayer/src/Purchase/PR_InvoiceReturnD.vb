@@ -762,10 +762,12 @@ Public Class PR_InvoiceReturnD
       Err_.ErrDesc = ex.Message
       Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
       Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+      Throw
     Catch ex As Exception
       Err_.ErrDesc = Err.Description
       Err_.ErrNumber = Err.Number
       Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+      Throw
     Finally
       SQL_Command.Dispose()
       DA_.Dispose()
@@ -838,10 +840,12 @@ Public Class PR_InvoiceReturnD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             SQL_Command.Dispose()
             DA_.Dispose()
@@ -913,10 +917,12 @@ Public Class PR_InvoiceReturnD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
         Finally
             SQL_Command.Dispose()
             DA_.Dispose()

@@ -226,10 +226,12 @@ Namespace Purchase
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Purchase.PR_InvoiceReturnIncrease.Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Purchase.PR_InvoiceReturnIncrease.Select_By_RowID"
+                Throw
             Finally
                 DBCmd.Dispose()
                 DBDA.Dispose()
@@ -291,10 +293,12 @@ Namespace Purchase
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = "ERP_DatabaseLayer.Purchase.PR_InvoiceReturnIncrease.Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Purchase.PR_InvoiceReturnIncrease.Select_All"
+                Throw
             Finally
                 DBCmd.Dispose()
                 DBDA.Dispose()

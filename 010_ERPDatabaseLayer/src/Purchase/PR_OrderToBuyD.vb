@@ -411,12 +411,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 SqlDataAdapter_.Dispose()
@@ -488,12 +490,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 SqlDataAdapter_.Dispose()
@@ -561,12 +565,14 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Finally
                 Cmd_.Dispose()
                 SqlDataAdapter_.Dispose()

@@ -336,10 +336,12 @@ Public Class PR_OrderToBuyH
             PublicVariables.Err_.ErrDesc = SqlExcep.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExcep.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Excep As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Command_.Dispose()
             DA_.Dispose()
@@ -421,10 +423,12 @@ Public Class PR_OrderToBuyH
             PublicVariables.Err_.ErrDesc = SqlExcep.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExcep.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ + "Select_All"
+            Throw
         Catch Excep As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ + "Select_All"
+            Throw
         Finally
             Command_.Dispose()
             DA_.Dispose()
@@ -715,10 +719,12 @@ Public Class PR_OrderToBuyH
             PublicVariables.Err_.ErrDesc = SqlExcep.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExcep.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ + "Select_All"
+            Throw
         Catch Excep As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ + "Select_All"
+            Throw
         Finally
             Command_.Dispose()
             DA_.Dispose()

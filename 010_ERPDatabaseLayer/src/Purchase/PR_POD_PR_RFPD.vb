@@ -125,10 +125,12 @@ Public Class PR_POD_PR_RFPD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -230,10 +232,12 @@ Public Class PR_POD_PR_RFPD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()

@@ -84,6 +84,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_InvoiceH"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -91,6 +92,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_InvoiceH"
                 End With
+                Throw
 
             Finally
 
@@ -186,6 +188,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_InvoiceD"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -193,6 +196,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_InvoiceD"
                 End With
+                Throw
 
             Finally
 
@@ -302,6 +306,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_BeforeInvoiceH"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -309,6 +314,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_BeforeInvoiceH"
                 End With
+                Throw
 
             Finally
 
@@ -404,6 +410,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_BeforeInvoiceD"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -411,6 +418,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_BeforeInvoiceD"
                 End With
+                Throw
 
             Finally
 
@@ -500,6 +508,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_RequestForPurchaseH"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -507,6 +516,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_RequestForPurchaseH"
                 End With
+                Throw
 
             Finally
 
@@ -601,6 +611,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_RequestForPurchaseD"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -608,6 +619,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_RequestForPurchaseD"
                 End With
+                Throw
 
             Finally
 
@@ -697,6 +709,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_PurchaseOrderH"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -704,6 +717,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_PurchaseOrderH"
                 End With
+                Throw
 
             Finally
 
@@ -793,6 +807,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_PurchaseOrderD"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -800,6 +815,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_PurchaseOrderD"
                 End With
+                Throw
 
             Finally
 
@@ -890,6 +906,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_OrderToBuyH"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -897,6 +914,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_OrderToBuyH"
                 End With
+                Throw
 
             Finally
 
@@ -987,6 +1005,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_OrderToBuyD"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -994,6 +1013,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_OrderToBuyD"
                 End With
+                Throw
 
             Finally
 
@@ -1086,6 +1106,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_InvoiceReturnH"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -1093,6 +1114,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_InvoiceReturnH"
                 End With
+                Throw
 
             Finally
 
@@ -1188,6 +1210,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number & "/" & Ex_.ErrorCode
                     .ErrRutine = ClassFullName_ & "PR_InvoiceReturnD"
                 End With
+                Throw
             Catch Ex_ As Exception
 
                 With Err_
@@ -1195,6 +1218,7 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "PR_InvoiceReturnD"
                 End With
+                Throw
 
             Finally
 

@@ -375,12 +375,14 @@ Public Class PR_PurchaseOrderD
                 .ErrNumber = Err.Number & "/" & sqlEX_.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Sql_.Dispose()
             DataAdapter_.Dispose()
@@ -448,12 +450,14 @@ Public Class PR_PurchaseOrderD
                 .ErrNumber = Err.Number & "/" & sqlEX_.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Sql_.Dispose()
             DataAdapter_.Dispose()
@@ -520,12 +524,14 @@ Public Class PR_PurchaseOrderD
                 .ErrNumber = Err.Number & "/" & sqlEX_.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Catch Ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Finally
             Sql_.Dispose()
             DataAdapter_.Dispose()

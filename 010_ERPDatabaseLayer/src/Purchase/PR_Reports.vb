@@ -165,10 +165,12 @@ Public Class PR_Reports
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "PR_RequestForPurchaseD"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "PR_RequestForPurchaseD"
+            Throw
         Finally
             Cm_.Dispose()
             DA_.Dispose()
@@ -319,10 +321,12 @@ Public Class PR_Reports
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "PR_PurchaseOrderD"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "PR_PurchaseOrderD"
+            Throw
         Finally
             Cm_.Dispose()
             DA_.Dispose()
@@ -479,10 +483,12 @@ Public Class PR_Reports
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "PR_BeforeInvoiceD"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "PR_BeforeInvoiceD"
+            Throw
         Finally
             Cm_.Dispose()
             DA_.Dispose()
@@ -625,10 +631,12 @@ Public Class PR_Reports
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "PR_OrderToBuyD"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "PR_OrderToBuyD"
+            Throw
         Finally
             Cm_.Dispose()
             DA_.Dispose()
@@ -785,10 +793,12 @@ Public Class PR_Reports
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "PR_InvoiceD"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "PR_InvoiceD"
+            Throw
         Finally
             Cm_.Dispose()
             DA_.Dispose()
@@ -945,10 +955,12 @@ Public Class PR_Reports
             Err_.ErrDesc = SqlExp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "PR_InvoiceReturnD"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "PR_InvoiceReturnD"
+            Throw
         Finally
             Cm_.Dispose()
             DA_.Dispose()

@@ -298,6 +298,7 @@ Public Class PR_RequestForPurchaseH
                 .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch Exc As Exception
 
@@ -306,6 +307,7 @@ Public Class PR_RequestForPurchaseH
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
 
@@ -422,6 +424,7 @@ Public Class PR_RequestForPurchaseH
                 .ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch Exc As Exception
 
@@ -430,6 +433,7 @@ Public Class PR_RequestForPurchaseH
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
 

@@ -545,12 +545,14 @@ Public Class IN_Article
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             SQLC.Dispose()
             Adapter.Dispose()
@@ -633,12 +635,14 @@ Public Class IN_Article
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             SQLC.Dispose()
             Adapter.Dispose()

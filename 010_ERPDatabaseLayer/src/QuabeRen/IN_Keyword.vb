@@ -337,6 +337,7 @@ Public Class IN_Keyword
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
 
@@ -345,6 +346,7 @@ Public Class IN_Keyword
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
 
@@ -423,6 +425,7 @@ Public Class IN_Keyword
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ex As Exception
 
@@ -431,6 +434,7 @@ Public Class IN_Keyword
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
 
@@ -570,6 +574,7 @@ Public Class IN_Keyword
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Search_1"
             End With
+            Throw
 
         Catch ex As Exception
 
@@ -578,6 +583,7 @@ Public Class IN_Keyword
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Search_1"
             End With
+            Throw
 
         Finally
 

@@ -199,10 +199,12 @@ Namespace QuabeRen
                 Err_.ErrDesc = SqlExp.Message
                 Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Cm.Dispose()
                 Da_Comman.Dispose()
@@ -259,10 +261,12 @@ Namespace QuabeRen
                 Err_.ErrDesc = SqlExp.Message
                 Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 Cm.Dispose()
                 Da_Comman.Dispose()

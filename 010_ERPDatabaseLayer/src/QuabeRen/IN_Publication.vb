@@ -296,12 +296,14 @@ Public Class IN_Publication
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Catch ex As Exception
       With Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Finally
       CMD.Dispose()
       DA.Dispose()
@@ -362,12 +364,14 @@ Public Class IN_Publication
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Catch ex As Exception
       With Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Finally
       CMD.Dispose()
       DA.Dispose()
@@ -473,12 +477,14 @@ Public Class IN_Publication
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Search_1"
       End With
+      Throw
     Catch ex As Exception
       With Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Search_1"
       End With
+      Throw
     Finally
       cmd.Dispose()
       DA.Dispose()

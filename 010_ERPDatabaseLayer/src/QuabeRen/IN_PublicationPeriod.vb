@@ -224,12 +224,14 @@ Namespace QuabeRen
                     .ErrNumber = Err().Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err().Description
                     .ErrNumber = Err().Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Sql.Dispose()
                 Da.Dispose()
@@ -300,12 +302,14 @@ Namespace QuabeRen
                     .ErrNumber = Err().Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err().Description
                     .ErrNumber = Err().Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Sql.Dispose()
                 Da.Dispose()

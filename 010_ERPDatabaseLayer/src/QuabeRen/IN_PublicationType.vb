@@ -329,6 +329,7 @@ Namespace QuabeRen
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(sql_ex.ErrorCode)
                 PublicVariables.Err_.ErrRutine = _
                     ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch ex As Exception
 
@@ -336,6 +337,7 @@ Namespace QuabeRen
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number)
                 PublicVariables.Err_.ErrRutine = _
                     ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
                 cmd_Select.Dispose()
@@ -413,6 +415,7 @@ Namespace QuabeRen
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(sql_ex.ErrorCode)
                 PublicVariables.Err_.ErrRutine = _
                     ClassFullName_ & "Select_All"
+                Throw
 
             Catch ex As Exception
 
@@ -420,6 +423,7 @@ Namespace QuabeRen
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number)
                 PublicVariables.Err_.ErrRutine = _
                     ClassFullName_ & "Select_All"
+                Throw
 
             Finally
                 cmd_Select.Dispose()

@@ -265,12 +265,14 @@ Public Class SK_Act
                 .ErrNumber = Err().Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Command_.Dispose()
             da.Dispose()
@@ -374,12 +376,14 @@ Public Class SK_Act
                 .ErrNumber = Err().Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Command_.Dispose()
             da.Dispose()

@@ -537,10 +537,12 @@ Public Class SK_CertificateH
             Err_.ErrDesc = SQLExp.Message
             Err_.ErrNumber = Err.Number & "/" & SQLExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
 
             Cmd.Dispose()
@@ -798,10 +800,12 @@ Public Class SK_CertificateH
             Err_.ErrDesc = SQLExp.Message
             Err_.ErrNumber = Err.Number & "/" & SQLExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -886,10 +890,12 @@ Public Class SK_CertificateH
             Err_.ErrDesc = SQLExp.Message
             Err_.ErrNumber = Err.Number & "/" & SQLExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_Reference"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_Reference"
+            Throw
         Finally
 
             Cmd.Dispose()
@@ -983,10 +989,12 @@ Public Class SK_CertificateH
             Err_.ErrDesc = SQLExp.Message
             Err_.ErrNumber = Err.Number & "/" & SQLExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_For_SaleInvoiceD"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_For_SaleInvoiceD"
+            Throw
         Finally
 
             Cmd.Dispose()
@@ -1069,10 +1077,12 @@ Public Class SK_CertificateH
             Err_.ErrDesc = SQLExp.Message
             Err_.ErrNumber = Err.Number & "/" & SQLExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_Method"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_Method"
+            Throw
         Finally
 
             Cmd.Dispose()
@@ -1149,10 +1159,12 @@ Public Class SK_CertificateH
             Err_.ErrDesc = SQLExp.Message
             Err_.ErrNumber = Err.Number & "/" & SQLExp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_IsWaitingForCustomerFeedback"
+            Throw
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_IsWaitingForCustomerFeedback"
+            Throw
         Finally
 
             Cmd.Dispose()

@@ -206,10 +206,12 @@ Public Class SK_CertificateHReference
             Err_.ErrDesc = sqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cms_.Dispose()
             Adp_.Dispose()
@@ -271,10 +273,12 @@ Public Class SK_CertificateHReference
             Err_.ErrDesc = sqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cms_.Dispose()
             Adp_.Dispose()

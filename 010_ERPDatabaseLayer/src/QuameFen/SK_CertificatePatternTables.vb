@@ -196,12 +196,14 @@ Public Class SK_CertificatePatternTables
                 .ErrNumber = CStr(Err.Number) & "/" & SqlExcept.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Command_.Dispose()
             SqlDataAdapter_.Dispose()
@@ -271,12 +273,14 @@ Public Class SK_CertificatePatternTables
                 .ErrNumber = CStr(Err.Number) & "/" & SqlExcept.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Command_.Dispose()
             SqlDataAdapter_.Dispose()

@@ -355,6 +355,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ + "Select_By_RowID"
             End With
+            Throw
         Catch Exc As Exception
             '--------------------------------------------------------------------------------------------------Error Found
             With PublicVariables.Err_
@@ -362,6 +363,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ + "Select_By_RowID"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -436,6 +438,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Catch Exc As Exception
             '--------------------------------------------------------------------------------------------------Error Found
             With PublicVariables.Err_
@@ -443,6 +446,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -509,6 +513,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Catch Exc As Exception
             '--------------------------------------------------------------------------------------------------Error Found
             With PublicVariables.Err_
@@ -516,6 +521,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -580,6 +586,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ + "Select_LeafNodes"
             End With
+            Throw
         Catch Exc As Exception
             '--------------------------------------------------------------------------------------------------Error Found
             With PublicVariables.Err_
@@ -587,6 +594,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ + "Select_LeafNodes"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -653,6 +661,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ + "Select_LeafNodes_2"
             End With
+            Throw
         Catch Exc As Exception
             '--------------------------------------------------------------------------------------------------Error Found
             With PublicVariables.Err_
@@ -660,6 +669,7 @@ Public Class SK_CertificatePatternTablesColumns
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ + "Select_LeafNodes_2"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()

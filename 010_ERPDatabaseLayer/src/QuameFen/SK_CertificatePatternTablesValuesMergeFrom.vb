@@ -212,10 +212,12 @@ Namespace QuameFen
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
          Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
          Finally
             Com.Dispose()
             Adapt.Dispose()
@@ -267,10 +269,12 @@ Namespace QuameFen
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
          Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
          Finally
             Com.Dispose()
             Adapt.Dispose()
@@ -326,10 +330,12 @@ Namespace QuameFen
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All_By_SK_CertificatePatternTables_ID"
+            Throw
          Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All_By_SK_CertificatePatternTables_ID"
+            Throw
          Finally
             Com.Dispose()
             Adapt.Dispose()

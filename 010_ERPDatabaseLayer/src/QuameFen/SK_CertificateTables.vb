@@ -170,10 +170,12 @@ Public Class SK_CertificateTables
       Err_.ErrDesc = SqlExp.Message
       Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
       Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+      Throw
     Catch exp As Exception
       Err_.ErrDesc = Err.Description
       Err_.ErrNumber = Err.Number
       Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+      Throw
     Finally
       Cmd.Dispose()
       Da.Dispose()
@@ -237,10 +239,12 @@ Public Class SK_CertificateTables
       Err_.ErrDesc = SqlExp.Message
       Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
       Err_.ErrRutine = ClassFullName_ & "Select_All"
+      Throw
     Catch exp As Exception
       Err_.ErrDesc = Err.Description
       Err_.ErrNumber = Err.Number
       Err_.ErrRutine = ClassFullName_ & "Select_All"
+      Throw
     Finally
       Cmd.Dispose()
       Da.Dispose()

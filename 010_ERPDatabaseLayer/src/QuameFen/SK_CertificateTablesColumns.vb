@@ -308,12 +308,14 @@ Public Class SK_CertificateTablesColumns
                 .ErrNumber = Err().Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SQLC.Dispose()
             SQLDA.Dispose()
@@ -388,12 +390,14 @@ Public Class SK_CertificateTablesColumns
                 .ErrNumber = Err().Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SQLC.Dispose()
             SQLDA.Dispose()
@@ -466,12 +470,14 @@ Public Class SK_CertificateTablesColumns
                 .ErrNumber = Err().Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SQLC.Dispose()
             SQLDA.Dispose()
@@ -541,12 +547,14 @@ Public Class SK_CertificateTablesColumns
                 .ErrNumber = Err().Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SQLC.Dispose()
             SQLDA.Dispose()
@@ -616,12 +624,14 @@ Public Class SK_CertificateTablesColumns
                 .ErrNumber = Err().Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SQLC.Dispose()
             SQLDA.Dispose()

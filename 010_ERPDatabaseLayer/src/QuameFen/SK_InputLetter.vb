@@ -201,10 +201,12 @@ Public Class SK_InputLetter
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Comm_.Dispose()
             DA.Dispose()
@@ -316,10 +318,12 @@ Public Class SK_InputLetter
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Comm_.Dispose()
             DA.Dispose()

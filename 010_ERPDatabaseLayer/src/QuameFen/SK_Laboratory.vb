@@ -212,10 +212,12 @@ Namespace QuameFen
                 ERP_Common.PublicVariables.Err_.ErrDesc = SqlExp.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch Exp As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 cm_.Dispose()
                 da.Dispose()
@@ -272,10 +274,12 @@ Namespace QuameFen
                 ERP_Common.PublicVariables.Err_.ErrDesc = SqlExp.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch Exp As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 cm_.Dispose()
                 da.Dispose()

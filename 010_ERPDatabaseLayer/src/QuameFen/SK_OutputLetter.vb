@@ -289,6 +289,7 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
@@ -296,6 +297,7 @@ Namespace QuameFen
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 
             Finally
                 Command_.Dispose()
@@ -421,6 +423,7 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
@@ -428,6 +431,7 @@ Namespace QuameFen
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 
             Finally
                 Command_.Dispose()

@@ -323,12 +323,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Sql_Exp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_ReceiptD_1"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_ReceiptD_1"
                 End With
+                Throw
             Finally
                 Cm_Data.Dispose()
                 Da_Data.Dispose()
@@ -668,12 +670,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Sql_Exp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_ReceiptD_2"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_ReceiptD_2"
                 End With
+                Throw
             Finally
                 Cm_Data.Dispose()
                 Da_Data.Dispose()
@@ -749,12 +753,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Sql_Exp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_SaleInvoiceH"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_SaleInvoiceH"
                 End With
+                Throw
             Finally
                 Cm_Data.Dispose()
                 Da_Data.Dispose()
@@ -829,12 +835,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Sql_Exp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_SaleInvoiceD"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_SaleInvoiceD"
                 End With
+                Throw
             Finally
                 Cm_Data.Dispose()
                 Da_Data.Dispose()
@@ -910,12 +918,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Sql_Exp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_SaleBeforeInvoiceH"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_SaleBeforeInvoiceH"
                 End With
+                Throw
             Finally
                 Cm_Data.Dispose()
                 Da_Data.Dispose()
@@ -989,12 +999,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & Sql_Exp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_SaleBeforeInvoiceD"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_SaleBeforeInvoiceD"
                 End With
+                Throw
             Finally
                 Cm_Data.Dispose()
                 Da_Data.Dispose()

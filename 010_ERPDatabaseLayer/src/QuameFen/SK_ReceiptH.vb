@@ -313,12 +313,14 @@ Public Class SK_ReceiptH
                 .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Cmd.Dispose()
             DataAdapter_.Dispose()
@@ -446,12 +448,14 @@ Public Class SK_ReceiptH
                 .ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Cmd.Dispose()
             DataAdapter_.Dispose()

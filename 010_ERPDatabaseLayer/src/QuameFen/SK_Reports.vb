@@ -76,12 +76,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Specialist_Report_1"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Specialist_Report_1"
                 End With
+                Throw
             Finally
                 sqlCmd.Dispose()
                 da.Dispose()
@@ -167,12 +169,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SK_ReceiptD_Alarm_1"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SK_ReceiptD_Alarm_1"
                 End With
+                Throw
             Finally
                 sqlCmd.Dispose()
                 da.Dispose()

@@ -419,6 +419,7 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -426,6 +427,7 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 
             Finally
                 Cmd.Dispose()
@@ -497,6 +499,7 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -504,6 +507,7 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 
             Finally
                 cmd.Dispose()

@@ -293,10 +293,12 @@ Namespace QuameFen
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = CStr(Err.Number)
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 objComm.Dispose()
                 objDA.Dispose()
@@ -406,10 +408,12 @@ Namespace QuameFen
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = CStr(Err.Number)
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 objComm.Dispose()
                 objDA.Dispose()

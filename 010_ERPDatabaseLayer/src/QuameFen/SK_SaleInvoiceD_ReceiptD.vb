@@ -271,12 +271,14 @@ Public Class SK_SaleInvoiceD_ReceiptD
 				.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				.ErrRutine = ClassFullName_ & "Select_By_RowID"
 			End With
+			Throw
 		Catch ex As Exception
 			With PublicVariables.Err_
 				.ErrDesc = Err.Description
 				.ErrNumber = Err.Number
 				.ErrRutine = ClassFullName_ & "Select_By_RowID"
 			End With
+			Throw
 		Finally
 			SqlCmd_.Dispose()
 			myDataAdapter.Dispose()
@@ -360,12 +362,14 @@ Public Class SK_SaleInvoiceD_ReceiptD
 				.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				.ErrRutine = ClassFullName_ & "Select_All"
 			End With
+			Throw
 		Catch ex As Exception
 			With PublicVariables.Err_
 				.ErrDesc = Err.Description
 				.ErrNumber = Err.Number
 				.ErrRutine = ClassFullName_ & "Select_All"
 			End With
+			Throw
 		Finally
 			SqlCmd_.Dispose()
 			myDataAdapter.Dispose()
@@ -573,12 +577,14 @@ Public Class SK_SaleInvoiceD_ReceiptD
 				.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				.ErrRutine = ClassFullName_ & "Select_Report"
 			End With
+			Throw
 		Catch ex As Exception
 			With PublicVariables.Err_
 				.ErrDesc = Err.Description
 				.ErrNumber = Err.Number
 				.ErrRutine = ClassFullName_ & "Select_Report"
 			End With
+			Throw
 		Finally
 			SqlCmd_.Dispose()
 			myDataAdapter.Dispose()

@@ -449,12 +449,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number.ToString
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 DataAdapter.Dispose()
@@ -597,12 +599,14 @@ Namespace QuameFen
                     .ErrNumber = Err.Number.ToString & "/" & ex.ErrorCode.ToString
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number.ToString
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 DataAdapter.Dispose()

@@ -187,10 +187,12 @@ Public Class SK_Specialist
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd.Dispose()
             Adapter.Dispose()
@@ -260,10 +262,12 @@ Public Class SK_Specialist
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd.Dispose()
             Adapter.Dispose()

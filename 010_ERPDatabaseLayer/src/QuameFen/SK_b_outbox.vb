@@ -57,12 +57,14 @@ Public Class SK_b_outbox
                 .ErrNumber = Err().Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Command_.Dispose()
             da.Dispose()
@@ -106,12 +108,14 @@ Public Class SK_b_outbox
                 .ErrNumber = Err().Number & "/" & Ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Command_.Dispose()
             da.Dispose()

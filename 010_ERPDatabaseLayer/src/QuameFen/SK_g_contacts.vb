@@ -170,6 +170,7 @@ Public Class SK_g_contacts
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
             With PublicVariables.Err_
@@ -177,6 +178,7 @@ Public Class SK_g_contacts
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             sqlCom.Dispose()
             sqlDA.Dispose()
@@ -224,6 +226,7 @@ Public Class SK_g_contacts
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ex As Exception
             With PublicVariables.Err_
@@ -231,6 +234,7 @@ Public Class SK_g_contacts
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             sqlCom.Dispose()
             sqlDA.Dispose()

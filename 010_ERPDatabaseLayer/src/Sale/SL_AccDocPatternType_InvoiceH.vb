@@ -81,10 +81,12 @@ Namespace Sale
         ERP_Common.PublicVariables.Err_.ErrDesc = SqlExp_.Message
         ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp_.ErrorCode
         ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+        Throw
       Catch Exp_ As Exception
         ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
         ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
         ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+        Throw
       Finally
         Command_.Dispose()
         Adapter_.Dispose()
@@ -141,10 +143,12 @@ Namespace Sale
         ERP_Common.PublicVariables.Err_.ErrDesc = SqlExp_.Message
         ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp_.ErrorCode
         ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+        Throw
       Catch Exp_ As Exception
         ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
         ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
         ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+        Throw
       Finally
         Command_.Dispose()
         Adapter_.Dispose()

@@ -224,12 +224,14 @@ Namespace Sale
                     .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch exc As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 CMD_.Dispose()
                 DA_.Dispose()
@@ -300,12 +302,14 @@ Namespace Sale
                     .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch exc As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 CMD_.Dispose()
                 DA_.Dispose()

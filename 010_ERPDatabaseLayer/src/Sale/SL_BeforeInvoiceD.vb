@@ -757,12 +757,14 @@ Public Class SL_BeforeInvoiceD
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch
             With Err_
                 .ErrDesc = Err.Description()
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             SqlC.Dispose()
             SqlDA.Dispose()
@@ -850,12 +852,14 @@ Public Class SL_BeforeInvoiceD
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch
             With Err_
                 .ErrDesc = Err.Description()
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             SqlC.Dispose()
             SqlDA.Dispose()
@@ -942,12 +946,14 @@ Public Class SL_BeforeInvoiceD
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Catch
             With Err_
                 .ErrDesc = Err.Description()
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Finally
             SqlC.Dispose()
             SqlDA.Dispose()

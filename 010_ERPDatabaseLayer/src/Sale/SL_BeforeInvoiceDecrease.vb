@@ -168,12 +168,14 @@ Public Class SL_BeforeInvoiceDecrease
                 .ErrNumber = Err.Number.ToString + "/" + s.ErrorCode.ToString
                 .ErrRutine = ClassFullName_ + "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number.ToString
                 .ErrRutine = ClassFullName_ + "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -232,12 +234,14 @@ Public Class SL_BeforeInvoiceDecrease
                 .ErrNumber = Err.Number.ToString + "/" + s.ErrorCode.ToString
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number.ToString
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

@@ -465,10 +465,12 @@ Public Class SL_BeforeInvoiceH
             Err_.ErrDesc = SqlExcp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Excp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -559,10 +561,12 @@ Public Class SL_BeforeInvoiceH
             Err_.ErrDesc = SqlExcp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Excp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -842,10 +846,12 @@ Public Class SL_BeforeInvoiceH
             Err_.ErrDesc = SqlExcp.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Excp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

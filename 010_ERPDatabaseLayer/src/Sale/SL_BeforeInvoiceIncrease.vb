@@ -186,12 +186,14 @@ Public Class SL_BeforeInvoiceIncrease
                 .ErrNumber = Err.Number.ToString & "/" & SQL_Exp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch exc As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number.ToString
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Cm_.Dispose()
             Da_.Dispose()
@@ -248,12 +250,14 @@ Public Class SL_BeforeInvoiceIncrease
                 .ErrNumber = Err.Number.ToString & "/" & SQL_Exp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch exc As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number.ToString
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Cm_.Dispose()
             Da_.Dispose()

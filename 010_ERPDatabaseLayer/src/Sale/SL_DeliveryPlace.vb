@@ -220,11 +220,13 @@ Public Class SL_DeliveryPlace
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode()
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
             '----------------------------
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
             '----------------------------
         Finally
             cmd.Dispose()
@@ -286,11 +288,13 @@ Public Class SL_DeliveryPlace
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode()
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
             '----------------------------
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
             '----------------------------
         Finally
             cmd.Dispose()

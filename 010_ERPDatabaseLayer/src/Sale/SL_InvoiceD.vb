@@ -816,12 +816,14 @@ Public Class SL_InvoiceD
                 .ErrNumber = Err.Number & "/" & ex_SQL.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -903,12 +905,14 @@ Public Class SL_InvoiceD
                 .ErrNumber = Err.Number & "/" & ex_SQL.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()
@@ -987,12 +991,14 @@ Public Class SL_InvoiceD
                 .ErrNumber = Err.Number & "/" & ex_SQL.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_2"
             End With
+            Throw
         Finally
             Cmd.Dispose()
             Da.Dispose()

@@ -246,12 +246,14 @@ Public Class SL_InvoiceDecreaseType
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = "ERP_DatabaseLayer.Sale.SL_InvoiceDecreaseType.Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = "ERP_DatabaseLayer.Sale.SL_InvoiceDecreaseType.Select_By_RowID"
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             dataApt.Dispose()
@@ -315,12 +317,14 @@ Public Class SL_InvoiceDecreaseType
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = "ERP_DatabaseLayer.Sale.SL_InvoiceDecreaseType.Select_All"
             End With
+            Throw
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = "ERP_DatabaseLayer.Sale.SL_InvoiceDecreaseType.Select_All"
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             dataApt.Dispose()

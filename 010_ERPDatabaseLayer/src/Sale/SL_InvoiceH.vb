@@ -552,12 +552,14 @@ Public Class SL_InvoiceH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA.Dispose()
@@ -676,12 +678,14 @@ Public Class SL_InvoiceH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA.Dispose()
@@ -1185,12 +1189,14 @@ Public Class SL_InvoiceH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA.Dispose()
@@ -1266,12 +1272,14 @@ Public Class SL_InvoiceH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA.Dispose()
@@ -1444,12 +1452,14 @@ Exit_Function:
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA.Dispose()

@@ -274,6 +274,7 @@ Public Class SL_InvoiceIncreaseType
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
             With Err_
@@ -281,6 +282,7 @@ Public Class SL_InvoiceIncreaseType
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             dataAdapter_.Dispose()
@@ -352,6 +354,7 @@ Public Class SL_InvoiceIncreaseType
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ex As Exception
             With Err_
@@ -359,6 +362,7 @@ Public Class SL_InvoiceIncreaseType
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             cmd.Dispose()
             dataAdapter_.Dispose()

@@ -561,6 +561,7 @@ Public Class SL_InvoiceReturnH
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
             ErrNumber = Err.Number
@@ -569,6 +570,7 @@ Public Class SL_InvoiceReturnH
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
 
             cmdSQL_.Dispose()
@@ -711,6 +713,7 @@ Public Class SL_InvoiceReturnH
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ex As Exception
             ErrNumber = Err.Number
@@ -719,6 +722,7 @@ Public Class SL_InvoiceReturnH
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
 
             cmdSQL_.Dispose()
@@ -1395,6 +1399,7 @@ Public Class SL_InvoiceReturnH
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ex As Exception
             ErrNumber = Err.Number
@@ -1403,6 +1408,7 @@ Public Class SL_InvoiceReturnH
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
 
             cmdSQL_.Dispose()
@@ -1615,6 +1621,7 @@ ExitPart:
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_For_WH_InputDocH"
             End With
+            Throw
 
         Catch ex As Exception
             ErrNumber = Err.Number
@@ -1623,6 +1630,7 @@ ExitPart:
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_For_WH_InputDocH"
             End With
+            Throw
         Finally
 
             cmdSQL_.Dispose()

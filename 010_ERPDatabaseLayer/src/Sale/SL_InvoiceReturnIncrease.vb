@@ -223,10 +223,12 @@ ExitProc:
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Sql_cmd.Dispose() : Sql_DA.Dispose()
             If Con_.State = ConnectionState.Open Then Con_.Close()
@@ -281,10 +283,12 @@ ExitProc:
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Sql_cmd.Dispose() : Sql_DA.Dispose()
             If Con_.State = ConnectionState.Open Then Con_.Close()

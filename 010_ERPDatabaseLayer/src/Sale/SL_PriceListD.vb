@@ -241,10 +241,12 @@ ExitHandler:
                 Err_.ErrDesc = ex.Message()
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode()
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Command.Dispose()
                 DataAdapter.Dispose()
@@ -330,10 +332,12 @@ ExitHandler:
                 Err_.ErrDesc = ex.Message()
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode()
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 Command.Dispose()
                 DataAdapter.Dispose()

@@ -251,6 +251,7 @@ ExitFunc:
                 .ErrNumber = Err.Number & "/" & sql_ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex As Exception
             With PublicVariables.Err_
@@ -258,6 +259,7 @@ ExitFunc:
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             Sql_Command.Dispose()
@@ -356,12 +358,14 @@ ExitFunc:
                 .ErrNumber = Err.Number & "/" & sql_ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All_"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All_"
             End With
+            Throw
 
         Finally
             Sql_Command.Dispose()

@@ -84,12 +84,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceH")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceH")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -164,12 +166,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceD")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceD")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -237,12 +241,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_PriceListH")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_PriceListH")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -309,12 +315,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_PriceListD")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_PriceListD")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -409,12 +417,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_BeforeInvoiceH")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_BeforeInvoiceH")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -488,12 +498,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_BeforeInvoiceD")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_BeforeInvoiceD")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -569,12 +581,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceReturnH")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceReturnH")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()
@@ -648,12 +662,14 @@ Public Class SL_Print
                 .ErrNumber = CStr(Err.Number) & "/" & SqlEx.ErrorCode
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceReturnD")
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = (ClassFullName_ & "SL_InvoiceReturnD")
             End With
+            Throw
         Finally
             iSqlCmdSelect.Dispose()
             iDataAdapter.Dispose()

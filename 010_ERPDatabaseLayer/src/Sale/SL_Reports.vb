@@ -157,6 +157,7 @@ Namespace Sale
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SL_PriceListD"
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -164,6 +165,7 @@ Namespace Sale
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SL_PriceListD"
                 End With
+                Throw
             Finally
                 CMD_.Dispose()
                 DA_.Dispose()
@@ -347,6 +349,7 @@ Namespace Sale
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SL_BeforeInvoiceD"
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -354,6 +357,7 @@ Namespace Sale
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SL_BeforeInvoiceD"
                 End With
+                Throw
             Finally
                 CMD_.Dispose()
                 DA_.Dispose()
@@ -535,6 +539,7 @@ Namespace Sale
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SL_InvoiceD"
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -542,6 +547,7 @@ Namespace Sale
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SL_InvoiceD"
                 End With
+                Throw
             Finally
                 CMD_.Dispose()
                 DA_.Dispose()
@@ -723,6 +729,7 @@ Namespace Sale
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "SL_InvoiceReturnD"
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -730,6 +737,7 @@ Namespace Sale
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "SL_InvoiceReturnD"
                 End With
+                Throw
             Finally
                 CMD_.Dispose()
                 DA_.Dispose()

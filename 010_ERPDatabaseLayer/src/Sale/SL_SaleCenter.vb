@@ -289,12 +289,14 @@ Public Class SL_SaleCenter
             PublicVariables.Err_.ErrDesc = Ex_SqlException.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & Ex_SqlException.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Catch ex As Exception
 
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Finally
             SQEL_Sentence.Dispose()
@@ -364,12 +366,14 @@ Public Class SL_SaleCenter
             PublicVariables.Err_.ErrDesc = Ex_SqlException.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & Ex_SqlException.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
 
         Catch ex As Exception
 
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_"
+            Throw
 
         Finally
             SQEL_Sentence.Dispose()

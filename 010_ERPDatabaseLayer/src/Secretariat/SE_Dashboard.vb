@@ -312,6 +312,7 @@ Public Class SE_Dashboard
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
 
             With Err_
@@ -319,6 +320,7 @@ Public Class SE_Dashboard
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             myCmd.Dispose()
@@ -441,6 +443,7 @@ Public Class SE_Dashboard
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
 
             With Err_
@@ -448,6 +451,7 @@ Public Class SE_Dashboard
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
             myCmd.Dispose()

@@ -257,12 +257,14 @@ Public Class SE_InputLetter
                 .ErrNumber = Err().Number & "/" & sqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Exp As Exception
             With Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Sql_Command.Dispose()
             Sql_DataAdapter.Dispose()
@@ -383,12 +385,14 @@ Public Class SE_InputLetter
                 .ErrNumber = Err().Number & "/" & sqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Exp As Exception
             With Err_
                 .ErrDesc = Err().Description
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Sql_Command.Dispose()
             Sql_DataAdapter.Dispose()

@@ -281,6 +281,7 @@ Public Class SE_LetterRelation
                 .ErrNumber = Err.Number & "/" & Sqlex_.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ex_ As Exception
             With PublicVariables.Err_
@@ -288,6 +289,7 @@ Public Class SE_LetterRelation
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             Command_.Dispose()
@@ -447,6 +449,7 @@ Public Class SE_LetterRelation
                 .ErrNumber = Err.Number & "/" & Sqlex_.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ex_ As Exception
             With PublicVariables.Err_
@@ -454,6 +457,7 @@ Public Class SE_LetterRelation
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
             Command_.Dispose()

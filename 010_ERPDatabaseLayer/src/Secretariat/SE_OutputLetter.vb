@@ -445,12 +445,14 @@ Namespace Secretariat
                 PublicVariables.Err_.ErrDesc = SqlExcp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Catch Excp As Exception
 
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
 
             Finally
 
@@ -634,12 +636,14 @@ Namespace Secretariat
                 PublicVariables.Err_.ErrDesc = SqlExcp.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExcp.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Catch Excp As Exception
 
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
 
             Finally
 

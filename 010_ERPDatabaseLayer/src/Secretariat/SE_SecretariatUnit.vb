@@ -242,6 +242,7 @@ Namespace Secretariat
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
@@ -249,6 +250,7 @@ Namespace Secretariat
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 
             Finally
                 cmd.Dispose()
@@ -306,6 +308,7 @@ Namespace Secretariat
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
@@ -313,6 +316,7 @@ Namespace Secretariat
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 
             Finally
                 cmd.Dispose()

@@ -124,10 +124,12 @@ Namespace Security
                 ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Com_.Dispose()
                 Da_.Dispose()
@@ -157,10 +159,12 @@ Namespace Security
                 ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 Com_.Dispose()
                 Da_.Dispose()

@@ -139,10 +139,12 @@ Public Class SC_FieldValueChangeHistoryD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = CStr(Err.Number)
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd_.Dispose()
             DaTaAdap_.Dispose()
@@ -210,10 +212,12 @@ Public Class SC_FieldValueChangeHistoryD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = CStr(Err.Number)
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd_.Dispose()
             DaTaAdap_.Dispose()

@@ -215,6 +215,7 @@ Namespace Security
                 End If
             End Try
 
+            If MyDs.Tables.Count = 0 Then Return New DataTable
             Return MyDs.Tables(0)
         End Function
 

@@ -154,10 +154,12 @@ Public Class SC_UserInfoRestrictedAccountTree
             PublicVariables.Err_.ErrDesc = ex_.Message
             PublicVariables.Err_.ErrNumber = CStr(Err.Number) & "/" & CStr(ex_.ErrorCode)
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = CStr(Err.Number)
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             SQL_.Dispose()
             DataAdapter.Dispose()

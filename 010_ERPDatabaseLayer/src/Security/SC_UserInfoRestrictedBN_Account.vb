@@ -154,10 +154,12 @@ Public Class SC_UserInfoRestrictedBN_Account
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err().Description
             Err_.ErrNumber = Err().Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cm.Dispose()
             da.Dispose()

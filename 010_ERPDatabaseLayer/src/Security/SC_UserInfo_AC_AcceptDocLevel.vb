@@ -160,10 +160,12 @@ Namespace Security
                 ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Com_.Dispose()
                 Da_.Dispose()

@@ -263,12 +263,14 @@ Public Class TX_Car
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(SqlException_.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Exception_ As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             SqlCommand_.Dispose()
             SqlDataAdapter_.Dispose()
@@ -355,12 +357,14 @@ Public Class TX_Car
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(SqlException_.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Exception_ As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             SqlCommand_.Dispose()
             SqlDataAdapter_.Dispose()

@@ -353,12 +353,14 @@ Public Class TX_CarDriverAuxiliary
                 .ErrNumber = CStr(Err.Number) + "/" + CStr(SqlExp.ErrorCode)
                 .ErrRutine = ClassFullName_ + "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ + "Select_By_RowID"
             End With
+            Throw
         Finally
             Comm_.Dispose()
             DA_.Dispose()
@@ -448,12 +450,14 @@ Public Class TX_CarDriverAuxiliary
                 .ErrNumber = CStr(Err.Number) + "/" + CStr(SqlExp.ErrorCode)
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ + "Select_All"
             End With
+            Throw
         Finally
             Comm_.Dispose()
             DA_.Dispose()

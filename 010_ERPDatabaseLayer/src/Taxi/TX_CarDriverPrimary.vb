@@ -420,12 +420,14 @@ Namespace Taxi
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(Ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
 			Finally
 				Obj_Command.Dispose()
 				Obj_DataAdapter.Dispose()
@@ -522,12 +524,14 @@ Namespace Taxi
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(Ex.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
 			Finally
 				Obj_Command.Dispose()
 				Obj_DataAdapter.Dispose()

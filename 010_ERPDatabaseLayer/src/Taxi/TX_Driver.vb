@@ -256,6 +256,7 @@ Public Class TX_Driver
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName_
             End With
+            Throw
 
         Catch ex As Exception
             With ERP_Common.PublicVariables.Err_
@@ -263,6 +264,7 @@ Public Class TX_Driver
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName_
             End With
+            Throw
         Finally
             Cmd.Dispose()
             sda.Dispose()
@@ -389,6 +391,7 @@ Public Class TX_Driver
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = MethodName_
             End With
+            Throw
         Catch ex As Exception
 
             With ERP_Common.PublicVariables.Err_
@@ -396,6 +399,7 @@ Public Class TX_Driver
                 .ErrNumber = Err.Number
                 .ErrRutine = MethodName_
             End With
+            Throw
         Finally
             Cmd.Dispose()
             sda.Dispose()

@@ -176,10 +176,12 @@ Public Class TR_Draft
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Comm_.Dispose()
             If Cn_.State = ConnectionState.Open Then
@@ -248,10 +250,12 @@ Public Class TR_Draft
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Comm_.Dispose()
             Da_.Dispose()
@@ -312,10 +316,12 @@ Public Class TR_Draft
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+            Throw
         Finally
             Comm_.Dispose()
             Da_.Dispose()

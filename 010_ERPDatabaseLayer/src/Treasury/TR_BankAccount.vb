@@ -256,6 +256,7 @@ Public Class TR_BankAccount
             End If
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function
@@ -323,6 +324,7 @@ Public Class TR_BankAccount
             End If
         End Try
 
+        If DS_.Tables.Count = 0 Then Return New DataTable
         Return DS_.Tables(0)
 
     End Function

@@ -235,6 +235,7 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Exp As Exception
                 ' **** Error.
                 With PublicVariables.Err_
@@ -242,6 +243,7 @@ Namespace Treasury
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 oCmd.Dispose()
                 oDa.Dispose()
@@ -313,6 +315,7 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch Exp As Exception
                 ' **** Error.
                 With PublicVariables.Err_
@@ -320,6 +323,7 @@ Namespace Treasury
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 oCmd.Dispose()
                 oDa.Dispose()

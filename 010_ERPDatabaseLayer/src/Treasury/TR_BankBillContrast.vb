@@ -185,12 +185,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & SQL_Exception_.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch General_Exception_
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 DA1.Dispose()
@@ -283,12 +285,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & SQL_Exception_.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All_1"
                 End With
+                Throw
             Catch General_Exception_
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All_1"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 DA1.Dispose()
@@ -411,12 +415,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & SQL_Exception_.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Catch General_Exception_
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All_2"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 DA1.Dispose()

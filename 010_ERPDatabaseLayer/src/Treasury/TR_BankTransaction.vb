@@ -281,11 +281,13 @@ Public Class TR_BankTransaction
             Err_.ErrDesc = [SqlExp].Message
             Err_.ErrNumber = Err.Number & "/" & [SqlExp].ErrorCode
             Err_.ErrRutine = ClassFullName_ & ThisMethodName
+            Throw
 
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & ThisMethodName
+            Throw
 
         Finally
             sqlcmd.Dispose()
@@ -401,11 +403,13 @@ Public Class TR_BankTransaction
             Err_.ErrDesc = [SqlExp].Message
             Err_.ErrNumber = Err.Number & "/" & [SqlExp].ErrorCode
             Err_.ErrRutine = ClassFullName_ & ThisMethodName
+            Throw
 
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & ThisMethodName
+            Throw
 
         Finally
             sqlcmd.Dispose()
@@ -499,11 +503,13 @@ Public Class TR_BankTransaction
             Err_.ErrDesc = [SqlExp].Message
             Err_.ErrNumber = Err.Number & "/" & [SqlExp].ErrorCode
             Err_.ErrRutine = ClassFullName_ & ThisMethodName
+            Throw
 
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & ThisMethodName
+            Throw
 
         Finally
             sqlcmd.Dispose()

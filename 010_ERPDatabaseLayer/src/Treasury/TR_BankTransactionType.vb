@@ -238,12 +238,14 @@ Public Class TR_BankTransactionType
                 .ErrNumber = CStr(Err.Number & "/" & ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Command.Dispose()
             Adapter.Dispose()
@@ -304,12 +306,14 @@ Public Class TR_BankTransactionType
                 .ErrNumber = CStr(Err.Number & "/" & ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Command.Dispose()
             Adapter.Dispose()

@@ -235,12 +235,14 @@ Public Class TR_BankTransaction_2
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             Temp_Sql_Command.Dispose()
             Temp_Sql_DataAdapter.Dispose()
@@ -317,12 +319,14 @@ Public Class TR_BankTransaction_2
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Temp_Sql_Command.Dispose()
             Temp_Sql_DataAdapter.Dispose()
@@ -394,12 +398,14 @@ Public Class TR_BankTransaction_2
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
             End With
+            Throw
         Finally
             Temp_Sql_Command.Dispose()
             Temp_Sql_DataAdapter.Dispose()

@@ -251,12 +251,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & CStr(SqlExc.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Exc As Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Com_.Dispose()
                 Adp_.Dispose()
@@ -342,12 +344,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & CStr(SqlExc.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch Exc As Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Com_.Dispose()
                 Adp_.Dispose()
@@ -422,12 +426,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & CStr(SqlExc.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
                 End With
+                Throw
             Catch Exc As Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
                 End With
+                Throw
             Finally
                 Com_.Dispose()
                 Adp_.Dispose()

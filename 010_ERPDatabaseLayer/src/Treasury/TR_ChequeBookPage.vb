@@ -235,6 +235,7 @@ Namespace Treasury
                     Connection_.Close()
                 End If
             End Try
+            If Data_Set_.Tables.Count = 0 Then Return New DataTable
             Return Data_Set_.Tables(0)
         End Function
 
@@ -300,6 +301,7 @@ Namespace Treasury
                     Connection_.Close()
                 End If
             End Try
+            If Data_Set_.Tables.Count = 0 Then Return New DataTable
             Return Data_Set_.Tables(0)
         End Function
 
@@ -362,6 +364,7 @@ Namespace Treasury
                     Connection_.Close()
                 End If
             End Try
+            If Data_Set_.Tables.Count = 0 Then Return New DataTable
             Return Data_Set_.Tables(0)
         End Function
 

@@ -399,6 +399,7 @@ Public Class TR_ChequePayD
 
         Catch ex As SqlClient.SqlException
             Msg.ErrSql(Msg.GetFarsiException(ex))
+            Throw
         Finally
             MyCm.Dispose()
             MyDa.Dispose()
@@ -511,6 +512,7 @@ Public Class TR_ChequePayD
             End If
         End Try
 
+        If MyDs.Tables.Count = 0 Then Return New DataTable
         Return MyDs.Tables(0)
 
     End Function

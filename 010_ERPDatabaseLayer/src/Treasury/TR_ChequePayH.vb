@@ -426,12 +426,14 @@ Public Class TR_ChequePayH
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch Exp As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA_.Dispose()
@@ -527,12 +529,14 @@ Public Class TR_ChequePayH
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch Exp As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA_.Dispose()
@@ -659,12 +663,14 @@ Public Class TR_ChequePayH
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_NotPassed"
             End With
+            Throw
         Catch Exp As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_NotPassed"
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA_.Dispose()
@@ -739,12 +745,14 @@ Public Class TR_ChequePayH
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
             End With
+            Throw
         Catch Exp As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
             End With
+            Throw
         Finally
             SqlCmd.Dispose()
             DA_.Dispose()

@@ -255,10 +255,12 @@ Namespace Treasury
                 PublicVariables.Err_.ErrDesc = PublicException.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & PublicException.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As System.Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 myCommand.Dispose()
                 DtAdp_.Dispose()
@@ -321,10 +323,12 @@ Namespace Treasury
                 PublicVariables.Err_.ErrDesc = PublicException.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & PublicException.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As System.Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 myCommand.Dispose()
                 DtAdp_.Dispose()

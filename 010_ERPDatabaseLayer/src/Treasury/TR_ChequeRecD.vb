@@ -448,6 +448,7 @@ Namespace Treasury
 
             Catch exp_Sql As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(exp_Sql))
+                Throw
             Finally
                 Cmd_Select_.Dispose()
                 Da_.Dispose()
@@ -636,6 +637,7 @@ Namespace Treasury
                 If Cn_.State = ConnectionState.Open Then Cn_.Close()
             End Try
 
+            If Ds_.Tables.Count = 0 Then Return New DataTable
             Return Ds_.Tables(0)
 
         End Function

@@ -470,10 +470,12 @@ Public Class TR_ChequeRecH
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err().Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Sqlcmd.Dispose()
             DA.Dispose()
@@ -572,10 +574,12 @@ Public Class TR_ChequeRecH
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err().Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Sqlcmd.Dispose()
             DA.Dispose()
@@ -649,10 +653,12 @@ Public Class TR_ChequeRecH
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_Operation"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err().Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_Operation"
+            Throw
         Finally
             Sqlcmd.Dispose()
             DA.Dispose()
@@ -730,10 +736,12 @@ Public Class TR_ChequeRecH
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err().Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+            Throw
         Finally
             Sqlcmd.Dispose()
             DA.Dispose()
@@ -791,10 +799,12 @@ Public Class TR_ChequeRecH
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_With_BN_Loan_ID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err().Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_With_BN_Loan_ID"
+            Throw
         Finally
             Sqlcmd.Dispose()
             DA.Dispose()

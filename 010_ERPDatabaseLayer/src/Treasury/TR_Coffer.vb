@@ -212,10 +212,12 @@ Public Class TR_Coffer
             PublicVariables.Err_.ErrDesc = sq_exp.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & sq_exp.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmd_.Dispose()
             DA_.Dispose()
@@ -276,10 +278,12 @@ Public Class TR_Coffer
             PublicVariables.Err_.ErrDesc = sq_exp.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & sq_exp.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmd_.Dispose()
             DA_.Dispose()

@@ -220,10 +220,12 @@ Namespace Treasury
 				Err_.ErrDesc = ex.Message
 				Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+				Throw
 			Catch ex As Exception
 				Err_.ErrDesc = Err.Description
 				Err_.ErrNumber = Err.Number
 				Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+				Throw
 			Finally
 				Cm_.Dispose()
 				Da_.Dispose()
@@ -305,10 +307,12 @@ Namespace Treasury
 				Err_.ErrDesc = ex.Message
 				Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				Err_.ErrRutine = ClassFullName_ & "Select_All"
+				Throw
 			Catch ex As Exception
 				Err_.ErrDesc = Err.Description
 				Err_.ErrNumber = Err.Number
 				Err_.ErrRutine = ClassFullName_ & "Select_All"
+				Throw
 			Finally
 				Cm_.Dispose()
 				Da_.Dispose()
@@ -375,10 +379,12 @@ Namespace Treasury
 				Err_.ErrDesc = ex.Message
 				Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 				Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+				Throw
 			Catch ex As Exception
 				Err_.ErrDesc = Err.Description
 				Err_.ErrNumber = Err.Number
 				Err_.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+				Throw
 			Finally
 				Cm_.Dispose()
 				Da_.Dispose()

@@ -76,6 +76,7 @@ Public Class TR_Fix_ChequeRecAction
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
 
         Catch Exp As Exception
@@ -84,6 +85,7 @@ Public Class TR_Fix_ChequeRecAction
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             cmd_.Dispose()

@@ -74,6 +74,7 @@ Public Class TR_Fix_GuarantyTypeCategory
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
 
         Catch Exp As Exception
@@ -82,6 +83,7 @@ Public Class TR_Fix_GuarantyTypeCategory
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             cmd_.Dispose()
@@ -125,6 +127,7 @@ Public Class TR_Fix_GuarantyTypeCategory
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
 
         Catch Exp As Exception
@@ -133,6 +136,7 @@ Public Class TR_Fix_GuarantyTypeCategory
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
             cmd_.Dispose()

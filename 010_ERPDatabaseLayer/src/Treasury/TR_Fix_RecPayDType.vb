@@ -76,6 +76,7 @@ Public Class TR_Fix_RecPayDType
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
 
         Catch Exp As Exception
@@ -84,6 +85,7 @@ Public Class TR_Fix_RecPayDType
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             cmd_.Dispose()
@@ -129,6 +131,7 @@ Public Class TR_Fix_RecPayDType
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
 
         Catch Exp As Exception
@@ -137,6 +140,7 @@ Public Class TR_Fix_RecPayDType
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
             cmd_.Dispose()

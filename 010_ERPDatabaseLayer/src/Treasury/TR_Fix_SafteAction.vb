@@ -63,10 +63,12 @@ Public Class TR_Fix_SafteAction
             PublicVariables.Err_.ErrDesc = SqlExp.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Exp As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd_.Dispose()
             Result_DA.Dispose()

@@ -335,12 +335,14 @@ Public Class TR_RecPayH
             Err.ErrDesc = ex.Message
             Err.ErrNumber = CStr(Microsoft.VisualBasic.Err.Number) & "/" & CStr(ex.ErrorCode)
             Err.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Dim Err As AppErrors
             Err = PublicVariables.Err_
             Err.ErrDesc = Microsoft.VisualBasic.Err.Description
             Err.ErrNumber = CStr(Microsoft.VisualBasic.Err.Number)
             Err.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Com.Dispose()
             Da.Dispose()
@@ -441,12 +443,14 @@ Public Class TR_RecPayH
             Err.ErrDesc = ex.Message
             Err.ErrNumber = CStr(Microsoft.VisualBasic.Err.Number) & "/" & CStr(ex.ErrorCode)
             Err.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Dim Err As AppErrors
             Err = PublicVariables.Err_
             Err.ErrDesc = Microsoft.VisualBasic.Err.Description
             Err.ErrNumber = CStr(Microsoft.VisualBasic.Err.Number)
             Err.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Com.Dispose()
             Da.Dispose()
@@ -525,12 +529,14 @@ Public Class TR_RecPayH
             Err.ErrDesc = ex.Message
             Err.ErrNumber = CStr(Microsoft.VisualBasic.Err.Number) & "/" & CStr(ex.ErrorCode)
             Err.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+            Throw
         Catch ex As Exception
             Dim Err As AppErrors
             Err = PublicVariables.Err_
             Err.ErrDesc = Microsoft.VisualBasic.Err.Description
             Err.ErrNumber = CStr(Microsoft.VisualBasic.Err.Number)
             Err.ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
+            Throw
         Finally
             Com.Dispose()
             Da.Dispose()

@@ -283,6 +283,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number & "/" & Sql_Ext.ErrorCode
                 .ErrRutine = ClassFullName_ & "AghlamBaz_Khazane_For_One_BankAccount"
             End With
+            Throw
 
         Catch ex As Exception
             With Err_
@@ -290,6 +291,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "AghlamBaz_Khazane_For_One_BankAccount"
             End With
+            Throw
 
 
         Finally
@@ -362,6 +364,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number & "/" & Sql_Ext.ErrorCode
                 .ErrRutine = ClassFullName_ & "AghlamBaz_BankBill_For_One_BankAccount"
             End With
+            Throw
 
         Catch ex As Exception
             With Err_
@@ -369,6 +372,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "AghlamBaz_BankBill_For_One_BankAccount"
             End With
+            Throw
 
 
         Finally
@@ -654,6 +658,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number & "/" & Sql_Ext.ErrorCode
                 .ErrRutine = ClassFullName_ & "AghlamKhazane_In_BankBillContrast"
             End With
+            Throw
 
         Catch ex As Exception
             With Err_
@@ -661,6 +666,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "AghlamKhazane_In_BankBillContrast"
             End With
+            Throw
 
 
         Finally
@@ -733,6 +739,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number & "/" & Sql_Ext.ErrorCode
                 .ErrRutine = ClassFullName_ & "AghlamBankBill_In_BankBillContrast"
             End With
+            Throw
 
         Catch ex As Exception
             With Err_
@@ -740,6 +747,7 @@ Public Class TR_Reports
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "AghlamBankBill_In_BankBillContrast"
             End With
+            Throw
 
 
         Finally

@@ -240,12 +240,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 cmd.Dispose()
                 Da.Dispose()
@@ -339,12 +341,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()

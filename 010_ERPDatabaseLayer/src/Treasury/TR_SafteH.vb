@@ -263,12 +263,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & EX.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch EX As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Com.Dispose()
                 DA.Dispose()
@@ -355,12 +357,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & EX.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch EX As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Com.Dispose()
                 DA.Dispose()
@@ -428,12 +432,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & EX.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_For_Operation"
                 End With
+                Throw
             Catch EX As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_For_Operation"
                 End With
+                Throw
             Finally
                 Com.Dispose()
                 DA.Dispose()
@@ -524,12 +530,14 @@ Namespace Treasury
                     .ErrNumber = Err.Number & "/" & EX.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
                 End With
+                Throw
             Catch EX As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_For_AutoDoc"
                 End With
+                Throw
             Finally
                 Com.Dispose()
                 DA.Dispose()

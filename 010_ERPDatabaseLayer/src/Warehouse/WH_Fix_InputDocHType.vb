@@ -90,12 +90,14 @@ Public Class WH_Fix_InputDocHType
                 .ErrNumber = Err.Number & "/" & SQL_EXP.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch EXP As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             DataAdap.Dispose()
@@ -138,12 +140,14 @@ Public Class WH_Fix_InputDocHType
                 .ErrNumber = Err.Number & "/" & SQL_EXP.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch EXP As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             cmd.Dispose()
             DataAdap.Dispose()

@@ -509,8 +509,10 @@ Exit_Try:
 			adapter.Fill(dataset)
 		Catch ex As SqlException
 			Err_.ErrDesc = ex.Message : Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode : Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description : Err_.ErrNumber = Err.Number : Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+			Throw
 		Finally
 			cmd.Dispose()
 			adapter.Dispose()
@@ -582,8 +584,10 @@ Exit_Try:
 			adapter.Fill(dataset)
 		Catch ex As SqlException
 			Err_.ErrDesc = ex.Message : Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode : Err_.ErrRutine = ClassFullName_ & "Select_All"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description : Err_.ErrNumber = Err.Number : Err_.ErrRutine = ClassFullName_ & "Select_All"
+			Throw
 		Finally
 			cmd.Dispose()
 			adapter.Dispose()
@@ -655,8 +659,10 @@ Exit_Try:
 			adapter.Fill(dataset)
 		Catch ex As SqlException
 			Err_.ErrDesc = ex.Message : Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode : Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description : Err_.ErrNumber = Err.Number : Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+			Throw
 		Finally
 			cmd.Dispose()
 			adapter.Dispose()
@@ -728,8 +734,10 @@ Exit_Try:
 			adapter.Fill(dataset)
 		Catch ex As SqlException
 			Err_.ErrDesc = ex.Message : Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode : Err_.ErrRutine = ClassFullName_ & "Select_All_For_AutoDoc"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description : Err_.ErrNumber = Err.Number : Err_.ErrRutine = ClassFullName_ & "Select_All_For_AutoDoc"
+			Throw
 		Finally
 			cmd.Dispose()
 			adapter.Dispose()

@@ -452,6 +452,7 @@ Public Class WH_InputDocH
                 .ErrNumber = Err.Number & "/" & ExceptionObj.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Catch ExceptionObj As Exception
 
@@ -460,6 +461,7 @@ Public Class WH_InputDocH
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
 
         Finally
             Command_.Dispose()
@@ -630,6 +632,7 @@ Public Class WH_InputDocH
                 .ErrNumber = Err.Number & "/" & ExceptionObj.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Catch ExceptionObj As Exception
 
@@ -638,6 +641,7 @@ Public Class WH_InputDocH
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
 
         Finally
             Command_.Dispose()

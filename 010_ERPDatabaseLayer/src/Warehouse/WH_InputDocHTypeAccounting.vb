@@ -239,12 +239,14 @@ Public Class WH_InputDocHTypeAccounting
                 .ErrNumber = Err.Number & "/" & SQL_EXP.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch EXP As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             DataAdap.Dispose()
@@ -303,12 +305,14 @@ Public Class WH_InputDocHTypeAccounting
                 .ErrNumber = Err.Number & "/" & SQL_EXP.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch EXP As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             cmd.Dispose()
             DataAdap.Dispose()

@@ -675,10 +675,12 @@ Namespace Warehouse
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -757,10 +759,12 @@ Namespace Warehouse
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All"
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -834,10 +838,12 @@ Namespace Warehouse
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -916,10 +922,12 @@ Namespace Warehouse
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_All_For_AutoDoc"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_All_For_AutoDoc"
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()
@@ -1287,10 +1295,12 @@ Namespace Warehouse
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_By_WH_RequestFromWarehouseD_ID"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_By_WH_RequestFromWarehouseD_ID"
+                Throw
             Finally
                 Cmd.Dispose()
                 Da.Dispose()

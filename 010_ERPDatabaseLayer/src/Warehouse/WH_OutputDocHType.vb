@@ -231,10 +231,12 @@ Public Class WH_OutputDocHType
             Err_.ErrDesc = ex0.Message
             Err_.ErrNumber = CStr(Err().Number) & "/" & ex0.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err().Description
             Err_.ErrNumber = Err().Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -298,10 +300,12 @@ Public Class WH_OutputDocHType
             Err_.ErrDesc = ex0.Message
             Err_.ErrNumber = CStr(Err().Number) & "/" & ex0.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err().Description
             Err_.ErrNumber = Err().Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

@@ -171,10 +171,12 @@ Public Class WH_OutputDocHTypeAccounting
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd_.Dispose()
             DataAdp_.Dispose()
@@ -235,10 +237,12 @@ Public Class WH_OutputDocHTypeAccounting
             Err_.ErrDesc = SqlExc.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd_.Dispose()
             DataAdp_.Dispose()

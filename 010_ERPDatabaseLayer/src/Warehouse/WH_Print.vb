@@ -260,10 +260,12 @@ Namespace Warehouse
                 PublicVariables.Err_.ErrDesc = SQLExc.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocH"
+                Throw
             Catch Exc As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocH"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()
@@ -332,10 +334,12 @@ Namespace Warehouse
                 PublicVariables.Err_.ErrDesc = SQLExc.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocD"
+                Throw
             Catch Exc As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocD"
+                Throw
             Finally
                 cmd.Dispose()
                 da.Dispose()

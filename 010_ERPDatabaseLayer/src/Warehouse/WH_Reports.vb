@@ -89,6 +89,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "Stock"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -96,6 +97,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "Stock"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -293,6 +295,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "KardexKala"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -300,6 +303,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "KardexKala"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -469,6 +473,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "WH_InputDocD"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -476,6 +481,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "WH_InputDocD"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -666,6 +672,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "WH_OutputDocD"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -673,6 +680,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "WH_OutputDocD"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -833,6 +841,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "WH_RequestFromWarehouseD"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -840,6 +849,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "WH_RequestFromWarehouseD"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -972,6 +982,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "CM_Good_IDs"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -979,6 +990,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "CM_Good_IDs"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -1030,6 +1042,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "CM_Good_IDs_From_WH_Stock"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -1037,6 +1050,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "CM_Good_IDs_From_WH_Stock"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -1151,6 +1165,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "FIFO_Table"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -1158,6 +1173,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "FIFO_Table"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -1351,6 +1367,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "LIFO_Table"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -1358,6 +1375,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "LIFO_Table"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()
@@ -1543,6 +1561,7 @@ Namespace Warehouse
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ + "AVCO_Table"
                 End With
+                Throw
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
@@ -1550,6 +1569,7 @@ Namespace Warehouse
                     .ErrRutine = ClassFullName_ + "AVCO_Table"
 
                 End With
+                Throw
             Finally
                 cmd_Select.Dispose()
                 da.Dispose()

@@ -417,10 +417,12 @@ Public Class WH_RequestFromWarehouseD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Com_.Dispose()
             _DataAdapterDbase.Dispose()
@@ -489,10 +491,12 @@ Public Class WH_RequestFromWarehouseD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Com_.Dispose()
             _DataAdapterDbase.Dispose()
@@ -558,10 +562,12 @@ Public Class WH_RequestFromWarehouseD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
         Catch
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
         Finally
             Com_.Dispose()
             _DataAdapterDbase.Dispose()
@@ -768,10 +774,12 @@ Public Class WH_RequestFromWarehouseD
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_For_Response"
+            Throw
         Catch
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_For_Response"
+            Throw
         Finally
             Com_.Dispose()
             _DataAdapterDbase.Dispose()

@@ -216,12 +216,14 @@ Public Class WH_RequestFromWarehouseH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_" & RowID
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_" & RowID
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()
@@ -330,12 +332,14 @@ Public Class WH_RequestFromWarehouseH
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             Command_.Dispose()
             DataAdapter_.Dispose()

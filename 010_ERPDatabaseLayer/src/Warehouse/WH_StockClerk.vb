@@ -217,10 +217,12 @@ Public Class WH_StockClerk
 			Err_.ErrDesc = ex.Message
 			Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 			Err_.ErrRutine = ClassFullName_ + "Select_By_RowID"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description
 			Err_.ErrNumber = Err.Number
 			Err_.ErrRutine = ClassFullName_ + "Select_By_RowID"
+			Throw
 		Finally
 			Cmd.Dispose()
 			Da.Dispose()
@@ -298,10 +300,12 @@ Public Class WH_StockClerk
 			Err_.ErrDesc = ex.Message
 			Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 			Err_.ErrRutine = ClassFullName_ + "Select_All"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description
 			Err_.ErrNumber = Err.Number
 			Err_.ErrRutine = ClassFullName_ + "Select_All"
+			Throw
 		Finally
 			Cmd.Dispose()
 			Da.Dispose()
@@ -360,10 +364,12 @@ Public Class WH_StockClerk
 			Err_.ErrDesc = ex.Message
 			Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
 			Err_.ErrRutine = ClassFullName_ + "Select_All"
+			Throw
 		Catch ex As Exception
 			Err_.ErrDesc = Err.Description
 			Err_.ErrNumber = Err.Number
 			Err_.ErrRutine = ClassFullName_ + "Select_All"
+			Throw
 		Finally
 			Cmd.Dispose()
 			Da.Dispose()

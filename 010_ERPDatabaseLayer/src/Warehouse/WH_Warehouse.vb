@@ -221,10 +221,12 @@ Public Class WH_Warehouse
             Err_.ErrDesc = SqlExcept.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcept.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Except As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd_.Dispose()
             da_.Dispose()
@@ -297,10 +299,12 @@ Public Class WH_Warehouse
             Err_.ErrDesc = SqlExcept.Message
             Err_.ErrNumber = Err.Number & "/" & SqlExcept.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Except As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd_.Dispose()
             da_.Dispose()

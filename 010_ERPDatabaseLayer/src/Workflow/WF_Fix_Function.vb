@@ -80,10 +80,12 @@ Public Class WF_Fix_Function
             Err_.ErrDesc = ex.Message()
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description()
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()

@@ -182,12 +182,14 @@ Public Class WF_NewProcessStep
         .ErrNumber = Err.Number & "/" & SqlErr_.ErrorCode
         .ErrRutine = ClassFullName_
       End With
+      Throw
     Catch ex As Exception
       With ERP_Common.PublicVariables.Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_
       End With
+      Throw
     Finally
       Comm_.Dispose()
       Da_.Dispose()

@@ -297,11 +297,13 @@ Public Class WF_ProcessStep
             Err_.ErrDesc = servExc.Message
             Err_.ErrNumber = Err.Number & "/" & servExc.ErrorCode
             Err_.ErrRutine = ClassFullName_
+            Throw
 
         Catch Exc As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_
+            Throw
 
         Finally
             Fcommand.Dispose()
@@ -424,11 +426,13 @@ Public Class WF_ProcessStep
             Err_.ErrDesc = servExc.Message
             Err_.ErrNumber = Err.Number & "/" & servExc.ErrorCode
             Err_.ErrRutine = ClassFullName_
+            Throw
 
         Catch Exc As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_
+            Throw
 
         Finally
             Fcommand.Dispose()

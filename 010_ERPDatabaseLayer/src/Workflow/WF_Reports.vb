@@ -153,12 +153,14 @@ Public Class WF_Reports
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "WF_ProcessStep_01"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "WF_ProcessStep_01"
             End With
+            Throw
         Finally
             cmd.Dispose()
             DataAdapter_.Dispose()

@@ -196,11 +196,13 @@ Public Class WF_WorkflowFix_Function
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
 
         Finally
             Comm.Dispose()
@@ -260,11 +262,13 @@ Public Class WF_WorkflowFix_Function
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.Workflow.WF_WorkflowFix_Function.Select_All"
+            Throw
 
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.Workflow.WF_WorkflowFix_Function.Select_All"
+            Throw
 
         Finally
             Comm.Dispose()

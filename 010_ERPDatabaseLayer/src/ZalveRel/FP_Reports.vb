@@ -91,12 +91,14 @@ Namespace ZalveRel
                     .ErrNumber = Err.Number & "/" & sql_err.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_Personnel"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_Personnel"
                 End With
+                Throw
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
