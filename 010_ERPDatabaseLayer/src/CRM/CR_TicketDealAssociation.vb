@@ -430,6 +430,7 @@ Public Class CR_TicketDealAssociation '==============================
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
 
         End Try
+        Return New DataTable
 
     End Function
 
@@ -1355,8 +1356,7 @@ Public Class CR_TicketDealAssociation '==============================
         Dim blnReturn As Boolean = False
         PublicVariables.Err_.ClearErr()
 
-        Dim dt_ As DataTable = Select_By_RowID(RowID_)
-        If dt_ Is Nothing OrElse dt_.Rows.Count = 0 Then
+        If Select_By_RowID(RowID_).Rows.Count = 0 Then
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         Else
 
@@ -1382,8 +1382,7 @@ Public Class CR_TicketDealAssociation '==============================
         Dim blnReturn As Boolean = False
         PublicVariables.Err_.ClearErr()
 
-        Dim dt_ As DataTable = Select_By_RowID(RowID_)
-        If dt_ Is Nothing OrElse dt_.Rows.Count = 0 Then
+        If Select_By_RowID(RowID_).Rows.Count = 0 Then
             PublicVariables.Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         Else
 
