@@ -67,12 +67,14 @@ Public Class FD_NationalCodeCity
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             _Command.Dispose()
             _DataAdapter.Dispose()
@@ -124,12 +126,14 @@ Public Class FD_NationalCodeCity
                 .ErrNumber = Err.Number & "/" & ex.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_With_RowNumber"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_With_RowNumber"
             End With
+            Throw
         Finally
             _Command.Dispose()
             _DataAdapter.Dispose()
