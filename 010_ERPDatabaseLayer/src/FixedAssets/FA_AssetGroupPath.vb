@@ -145,17 +145,19 @@ Public Class FA_AssetGroupPath
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd.Dispose()
             da.Dispose()
             If Cn.State = ConnectionState.Open Then Cn.Close()
         End Try
-        ' No matching row gives an empty table; if the query failed before Fill, there is no table
-        ' and this line throws.
+        ' No matching row gives an empty table; if the query failed, the original exception is
+        ' rethrown above after Err_ is set.
         Return ds.Tables(0)
     End Function
 End Class
