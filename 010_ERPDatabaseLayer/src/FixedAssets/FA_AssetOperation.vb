@@ -709,9 +709,9 @@ Namespace FixedAssets
                 Sql_Select &= ",FAS.Caption AS FA_Fix_AssetStatus_ID_N" & vbCrLf
                 'FA_AssetClerk_ID--------------------------------------
                 Sql_Select &= ",PFPT_AC.RowCode AS FA_AssetClerk_ID_C" & vbCrLf
-                Sql_Select &= ",P_AC.RowCode AS FA_AssetClerk_ID_N" & vbCrLf
+                Sql_Select &= ",P_AC.RowName AS FA_AssetClerk_ID_N" & vbCrLf
                 Sql_Select &= ",PFPT.RowCode AS GN_Person_GN_Fix_PersonType_ID_C" & vbCrLf
-                Sql_Select &= ",P.RowCode AS GN_Person_GN_Fix_PersonType_ID_N" & vbCrLf
+                Sql_Select &= ",P.RowName AS GN_Person_GN_Fix_PersonType_ID_N" & vbCrLf
 
                 'AC_DocH_ID
                 '--------------------------
