@@ -139,11 +139,13 @@ Public Class FA_AssetPlacePath
             Err_.ErrDesc = Ex.Message
             Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Ex As Exception
             Err_ = New AppErrors
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Com_.Dispose()
             Da_.Dispose
