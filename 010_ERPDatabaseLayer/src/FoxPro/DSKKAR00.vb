@@ -57,9 +57,9 @@ Namespace FoxPro
                 Sql_ += ",DSK_NAME Character(100) NOT NULL" & vbCrLf
                 Sql_ += ",DSK_FARM Character(100) NOT NULL" & vbCrLf
                 Sql_ += ",DSK_ADRS Character(100) NOT NULL" & vbCrLf
-                Sql_ += ",DSK_KIND Numeric(0,0) NOT NULL" & vbCrLf
-                Sql_ += ",DSK_YY Numeric(1,0) NOT NULL" & vbCrLf
-                Sql_ += ",DSK_MM Numeric(1,0) NOT NULL" & vbCrLf
+                Sql_ += ",DSK_KIND Numeric(1,0) NOT NULL" & vbCrLf
+                Sql_ += ",DSK_YY Numeric(2,0) NOT NULL" & vbCrLf
+                Sql_ += ",DSK_MM Numeric(2,0) NOT NULL" & vbCrLf
                 Sql_ += ",DSK_LISTNO Character(12) NOT NULL" & vbCrLf
                 Sql_ += ",DSK_DISC Character(100) NOT NULL" & vbCrLf
                 ' DSK_NUM, DSK_TDD and the DSK_T columns are stored as whole numbers with scale 0.
