@@ -52,8 +52,8 @@ Namespace FoxPro
                 ' Every column is NOT NULL, so every insert must give each column a value. Insert_
                 ' fills the two columns its callers do not supply with fixed values.
                 Sql_ += "DSW_ID Character(10) NOT NULL" & vbCrLf
-                Sql_ += ",DSW_YY  Numeric(1,0) NOT NULL" & vbCrLf
-                Sql_ += ",DSW_MM Numeric(1,0) NOT NULL" & vbCrLf
+                Sql_ += ",DSW_YY  Numeric(2,0) NOT NULL" & vbCrLf
+                Sql_ += ",DSW_MM Numeric(2,0) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_LISTNO  Character(12) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_ID1 Character(10) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_FNAME Character(100) NOT NULL" & vbCrLf
@@ -68,7 +68,7 @@ Namespace FoxPro
                 Sql_ += ",DSW_OCP Character(100) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_SDATE Character(8) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_EDATE Character(8) NOT NULL" & vbCrLf
-                Sql_ += ",DSW_DD  Numeric(1,0) NOT NULL" & vbCrLf
+                Sql_ += ",DSW_DD  Numeric(2,0) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_ROOZ  Numeric(11,0) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_MAH  Numeric(11,0) NOT NULL" & vbCrLf
                 Sql_ += ",DSW_MAZ  Numeric(11,0) NOT NULL" & vbCrLf
