@@ -37,11 +37,12 @@ Namespace General
                 cmd_ = Nothing
                 If cn_.State = ConnectionState.Open Then cn_.Close()
             End Try
+            Return System.Guid.NewGuid()
         End Function
         Public Shared Function Get_RowID_By_UniqueIdentifier(ByVal TableName_ As String, ByVal UniqueIdentifierValue_ As String) As Double
             Dim cn_ As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim cmd_ As New SqlClient.SqlCommand
-            Get_RowID_By_UniqueIdentifier = 1
+            Get_RowID_By_UniqueIdentifier = -1
             Try
                 Dim SqlStr_ As String = ""
                 SqlStr_ &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
@@ -81,7 +82,7 @@ Namespace General
                                                              ByVal cn_ As SqlClient.SqlConnection, _
                                                              ByVal tran_ As SqlClient.SqlTransaction) As Double
             Dim cmd_ As New SqlClient.SqlCommand
-            Dim Result_ As Double = 1
+            Dim Result_ As Double = -1
             Try
                 Dim SqlStr_ As String = ""
                 SqlStr_ &= "SELECT A.RowID " & vbCrLf
@@ -155,12 +156,14 @@ Namespace General
                     .ErrNumber = Err.Number & "/" & exSQL.ErrorCode
                     .ErrRutine = ClassFullName_ & "IsLocked"
                 End With
+                Result_ = True
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "IsLocked"
                 End With
+                Result_ = True
             Finally
                 cmd_ = Nothing
                 If cn_.State = ConnectionState.Open Then cn_.Close()
@@ -352,12 +355,14 @@ Namespace General
                     .ErrNumber = Err.Number & "/" & exSQL.ErrorCode
                     .ErrRutine = ClassFullName_ & "IsRestricted"
                 End With
+                IsRestricted = True
             Catch ex As Exception
                 With PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "IsRestricted"
                 End With
+                IsRestricted = True
             Finally
                 cmd_.Dispose()
                 If cn_.State = ConnectionState.Open Then cn_.Close()
@@ -430,8 +435,9 @@ Namespace General
             Get_ServerFDate = ""
             Try
                 Dim ServerDate_ As String = Get_ServerDate_MMDDYYYY()
-                If IsDate(ServerDate_) Then
-                    Get_ServerFDate = FarsiDate.Fa_Date(CDate(ServerDate_))
+                Dim ParsedDate_ As Date
+                If Date.TryParseExact(ServerDate_, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, ParsedDate_) Then
+                    Get_ServerFDate = FarsiDate.Fa_Date(ParsedDate_)
                 End If
             Catch ex As Exception
                 With PublicVariables.Err_
