@@ -98,20 +98,22 @@ Partial Public Class GN_AppSetting
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(SQLex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             ComSelect.Dispose()
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
-        ' If the fill fails, the error is only recorded in Err_ and ds holds no table, so
-        ' ds.Tables(0) raises an exception here, outside the Try. A query that matches nothing
+        ' If the fill fails, the error is recorded in Err_ and then raised again from the Catch,
+        ' so this line is not reached. A query that matches nothing
         ' still yields an empty table.
         Select_By_RowID = ds.Tables(0)
     End Function
@@ -130,9 +132,8 @@ Partial Public Class GN_AppSetting
             ComSelect.Connection = cn
             ComSelect.CommandTimeout = 2000
 
-            ' Rows are filtered by CurrentCompanyInfo_.RowID, so the result always follows the
-            ' company currently selected in the program.
-            ComSelect.Parameters.AddWithValue("@GN_Company_ID", CurrentCompanyInfo_.RowID)
+            ' Rows are filtered by GN_Company_ID_, the company passed by the caller.
+            ComSelect.Parameters.AddWithValue("@GN_Company_ID", GN_Company_ID_)
 
             da.SelectCommand = ComSelect
             da.Fill(ds)
@@ -143,20 +144,22 @@ Partial Public Class GN_AppSetting
                 .ErrNumber = CStr(Err.Number) & "/" & CStr(SQLex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Select_By_GN_Company_ID"
             End With
+            Throw
         Catch ex As Exception
             With Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Select_By_GN_Company_ID"
             End With
+            Throw
         Finally
             ComSelect.Dispose()
             da.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
-        ' Same as Select_By_RowID: a failed fill leaves ds empty, and this line then raises to the
-        ' caller.
+        ' A failed fill is recorded in Err_ and then raised again from the Catch, so this line
+        ' is not reached.
         Select_By_GN_Company_ID = ds.Tables(0)
     End Function
 #End Region
