@@ -388,6 +388,7 @@ Leave_Function:
             If SQLConnection.State = ConnectionState.Open Then SQLConnection.Close()
         End Try
 Leave_Function:
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
     Public Function Select_All(ByVal GN_Fix_AppendixType_ID_ As ERP_Common.Enums.GN_Fix_AppendixType, ByVal DocumentID_ As Long, ByVal Where_ As String) As DataTable
@@ -436,6 +437,7 @@ Leave_Function:
             If SQLConnection.State = ConnectionState.Open Then SQLConnection.Close()
         End Try
 Leave_Function:
+        If ds.Tables.Count = 0 Then Return New DataTable
         Return ds.Tables(0)
     End Function
 
@@ -450,8 +452,10 @@ Leave_Function:
             SqlDa.SelectCommand.Parameters.AddWithValue("@RowID", RowID_)
             Dim Ds As New DataSet
             SqlDa.Fill(Ds)
-            Dim Bytes() As Byte = Ds.Tables(0).Rows(0).Item(BinaryData)
-            ImageMemoryStream = New System.IO.MemoryStream(Bytes)
+            If Ds.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(Ds.Tables(0).Rows(0).Item(BinaryData)) Then
+                Dim Bytes() As Byte = Ds.Tables(0).Rows(0).Item(BinaryData)
+                ImageMemoryStream = New System.IO.MemoryStream(Bytes)
+            End If
             sqlcon.Close()
             ''****
         Catch SQL_Exception As SqlClient.SqlException
