@@ -341,6 +341,7 @@ Public Class GN_Currencies
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
         '-----------------------------------------------------------
+        If ds_.Tables.Count = 0 Then Return New DataTable
         Return ds_.Tables(0)
     End Function ' Select_By_RowID
 
@@ -412,6 +413,7 @@ Public Class GN_Currencies
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
         '-----------------------------------------------------------
+        If ds_.Tables.Count = 0 Then Return New DataTable
         Return ds_.Tables(0)
     End Function ' Select_All
 
@@ -481,6 +483,7 @@ Public Class GN_Currencies
             If Cn_.State = ConnectionState.Open Then Cn_.Close()
         End Try
         '-----------------------------------------------------------
+        If ds_.Tables.Count = 0 Then Return New DataTable
         Return ds_.Tables(0)
     End Function ' Select_RowIDsFor_RenumberSortIndex
 
@@ -645,7 +648,7 @@ Public Class GN_Currencies
         ' -------------------------------------------------
         Err_.ClearErr()
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
-            Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         Else
             CanEdit = True
         End If
@@ -659,7 +662,7 @@ Public Class GN_Currencies
         ' -------------------------------------------------
         Err_.ClearErr()
         If Select_By_RowID(RowID_).Rows.Count = 0 Then
-            Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
+            If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         Else
             CanDelete = True
         End If
