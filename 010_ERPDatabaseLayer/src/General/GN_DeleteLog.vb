@@ -304,7 +304,7 @@ Namespace General
 
             Err_.ClearErr()
             If Select_By_RowID(RowID_).Rows.Count = 0 Then
-                Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
             Else
                 RetVal_ = True
             End If
@@ -322,7 +322,7 @@ Namespace General
 
             Err_.ClearErr()
             If Select_By_RowID(RowID_).Rows.Count = 0 Then
-                Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
+                If String.IsNullOrEmpty(Err_.ErrDesc) Then Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
             Else
                 RetVal_ = True
             End If
