@@ -275,6 +275,7 @@ Public Class GN_Note
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
 
+        If DS.Tables.Count = 0 Then Return New DataTable
         Return (DS.Tables(0))
     End Function
 
