@@ -600,7 +600,7 @@ Public Class GN_Notifications
 
 
     Public Function Get_CountNewNotification(ByVal SC_UserInfo_ID_ As Int64) As Decimal
-        Dim NewSortIndex As Int64 = 1
+        Dim NewSortIndex As Int64 = 0
 
         Dim Cn As New SqlClient.SqlConnection(ERP_Common.PublicVariables.CnString)
         Dim Cmd_Select As New SqlClient.SqlCommand
