@@ -540,6 +540,7 @@ Namespace PRIVABEX
                 Dim Prefix As String = "AT"
                 Dim CurrentYear As String = FarsiDate.strFarsiDate.Substring(2, 2)
                 Dim CurrentCounter As String = Get_CountOrders_For_New_OrderNumber(GN_Person_GN_Fix_PersonType_ID_, AT_Device_ID_)
+                If CurrentCounter.Length = 0 Then Return Result
                 Dim Sufix As String = "AB"
 
                 Result = Prefix & CurrentYear & CutomerRowCode_.PadLeft(4, "0"c) & DeviceRowCode.PadLeft(4, "0"c) & CurrentCounter.PadLeft(2, "0"c) & Sufix
