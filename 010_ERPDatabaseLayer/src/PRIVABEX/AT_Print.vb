@@ -72,12 +72,14 @@ Namespace PRIVABEX
                     .ErrNumber = Err.Number & "/" & sql_err.ErrorCode
                     .ErrRutine = ClassFullName_ & "AT_Order"
                 End With
+                Return Dt_
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "AT_Order"
                 End With
+                Return Dt_
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
@@ -157,12 +159,14 @@ Namespace PRIVABEX
                     .ErrNumber = Err.Number & "/" & sql_err.ErrorCode
                     .ErrRutine = ClassFullName_ & "AT_OrderDetails"
                 End With
+                Return Dt_
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "AT_OrderDetails"
                 End With
+                Return Dt_
             Finally
                 Cm_.Dispose()
                 Da_.Dispose()
