@@ -92,6 +92,7 @@ Namespace Payroll
                     Cn_.Close()
                 End If
             End Try
+            If Table_.Columns.Count = 0 Then Return Table_
 
             With Table_.Columns
                 .Item("RowID").Caption = "کد سیستمی"
@@ -192,6 +193,7 @@ Namespace Payroll
                     Cn_.Close()
                 End If
             End Try
+            If Table_.Columns.Count = 0 Then Return Table_
 
             With Table_.Columns
                 .Item("RowID").Caption = "کد سیستمی"
@@ -389,6 +391,7 @@ Namespace Payroll
                     Cn_.Close()
                 End If
             End Try
+            If Table_.Columns.Count = 0 Then Return Table_
 
             With Table_.Columns
                 .Item("RowID").Caption = "کد سیستمی"
