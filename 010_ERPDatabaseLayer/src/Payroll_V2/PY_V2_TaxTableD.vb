@@ -284,6 +284,7 @@ Public Class PY_V2_TaxTableD
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then Ds.Tables.Add(New DataTable)
         Select_By_RowID = Ds.Tables(0)
 
     End Function
@@ -372,6 +373,7 @@ Public Class PY_V2_TaxTableD
             End If
         End Try
 
+        If Ds.Tables.Count = 0 Then Ds.Tables.Add(New DataTable)
         Select_All = Ds.Tables(0)
 
     End Function
