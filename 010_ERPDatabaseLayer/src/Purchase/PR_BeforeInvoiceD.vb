@@ -255,11 +255,7 @@ Err1:
                 If FGood.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = ERP_Common.Enums.CM_Fix_GoodType1.KalayeDastejat Then
                     Dim PR_BeforeInvoiceD_ID As Int64 = RowID_
 
-                    Dim PR_BeforeInvoiceH_ID As Int64 = -1
-                    Dim oDataTableH As DataTable = Select_By_RowID(RowID_)
-                    If oDataTableH.Rows.Count > 0 Then
-                        PR_BeforeInvoiceH_ID = Validating.GetNumericValue(oDataTableH.Rows(0).Item(PR_BeforeInvoiceD.PR_BeforeInvoiceH_ID), -1)
-                    End If
+                    Dim PR_BeforeInvoiceH_ID As Int64 = Get_PR_BeforeInvoiceH_ID(RowID_)
 
                     Dim FGoodComponent As New ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents
                     Dim oDataTable As DataTable = FGoodComponent.Select_All(CM_Good_ID_, "")
@@ -682,12 +678,14 @@ Err1:
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ + "Select_By_RowID"
                 End With
+                Throw
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ + "Select_By_RowID"
                 End With
+                Throw
             Finally
                 SQL_Builder_.Dispose()
                 SQL_Adapter.Dispose()
@@ -759,12 +757,14 @@ Err1:
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ + "Select_All"
                 End With
+                Throw
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ + "Select_All"
                 End With
+                Throw
             Finally
                 SQL_Builder_.Dispose()
                 SQL_Adapter.Dispose()
@@ -835,12 +835,14 @@ Err1:
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(ex.ErrorCode)
                     .ErrRutine = ClassFullName_ + "Select_All_2"
                 End With
+                Throw
             Catch ex As Exception
                 With ERP_Common.PublicVariables.Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ + "Select_All_2"
                 End With
+                Throw
             Finally
                 SQL_Builder_.Dispose()
                 SQL_Adapter.Dispose()
