@@ -245,6 +245,7 @@ Namespace Purchase
                 End If
             End Try
 
+            If ds_.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return DirectCast(ds_.Tables(0), DataTable)
 
         End Function
@@ -313,6 +314,7 @@ Namespace Purchase
                 End If
             End Try
 
+            If ds_.Tables.Count = 0 Then Return New DataTable(TableName_)
             Return DirectCast(ds_.Tables(0), DataTable)
 
         End Function
