@@ -172,6 +172,9 @@ Public Class PR_InvoiceReturnDecrease
             cmd.CommandTimeout = 300
 
             Dim PR_InvoiceReturnH_ID_ As Int64 = Get_PR_InvoiceReturnH_ID(RowID_)
+            If PR_InvoiceReturnH_ID_ = -1 Then
+                Exit Try
+            End If
             cmd.ExecuteNonQuery()
             Dim PR_InvoiceReturnD_ As New ERP_DatabaseLayer.Purchase.PR_InvoiceReturnD(Transaction_, Connection_)
             If PR_InvoiceReturnD_.Update_SummurizeInHeader(PR_InvoiceReturnH_ID_) = False Then
@@ -228,12 +231,14 @@ Public Class PR_InvoiceReturnDecrease
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_By_RowID"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
@@ -295,12 +300,14 @@ Public Class PR_InvoiceReturnDecrease
                 .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Select_All"
             End With
+            Throw
         Finally
             cmd.Dispose()
             da.Dispose()
