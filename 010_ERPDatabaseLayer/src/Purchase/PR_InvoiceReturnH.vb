@@ -684,6 +684,7 @@ Public Class PR_InvoiceReturnH
 
         End Try
 
+        If DataSet_.Tables.Count = 0 Then DataSet_.Tables.Add()
         Select_By_RowID = DataSet_.Tables(0)
 
     End Function
@@ -815,6 +816,7 @@ Public Class PR_InvoiceReturnH
             End If
         End Try
 
+        If DataSet_.Tables.Count = 0 Then DataSet_.Tables.Add()
         Select_All = DataSet_.Tables(0)
 
     End Function
@@ -1506,6 +1508,7 @@ Public Class PR_InvoiceReturnH
             End If
         End Try
 
+        If DataSet_.Tables.Count = 0 Then DataSet_.Tables.Add()
         Select_For_AutoDoc = DataSet_.Tables(0)
 
     End Function
@@ -1784,6 +1787,7 @@ Line_End:
             End If
         End Try
 
+        If DataSet_.Tables.Count = 0 Then DataSet_.Tables.Add()
         Select_For_WH_OutputDocH = DataSet_.Tables(0)
 
     End Function
