@@ -149,11 +149,7 @@ Namespace Purchase
                 If CM_Good_.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = 2 Then 'Formula
                     Dim PR_OrderToBuyD_ID_Component As Int64 = RowID_
 
-                    Dim PR_OrderToBuyH_ID_Component As Int64 = -1
-                    Dim TableH_ As DataTable = Select_By_RowID(RowID_)
-                    If TableH_.Rows.Count > 0 Then
-                        PR_OrderToBuyH_ID_Component = Validating.GetNumericValue(TableH_.Rows(0)(PR_OrderToBuyH_ID), -1)
-                    End If
+                    Dim PR_OrderToBuyH_ID_Component As Int64 = Get_PR_OrderToBuyH_ID(RowID_)
 
                     Dim CM_GoodComponents_ As New CommodityManagement.CM_GoodComponents
                     Dim TableD_ As DataTable = CM_GoodComponents_.Select_All(CM_Good_ID_, "")
