@@ -80,6 +80,7 @@ Public Class TR_Print
                 .ErrNumber = Err.Number & "/" & CStr(ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "TR_ChequePayH"
             End With
+            Return DT_
 
         Catch ex As Exception
             With PublicVariables.Err_
@@ -87,6 +88,7 @@ Public Class TR_Print
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "TR_ChequePayH"
             End With
+            Return DT_
 
         Finally
             Command_.Dispose()

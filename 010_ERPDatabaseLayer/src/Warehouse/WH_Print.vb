@@ -76,10 +76,12 @@ Namespace Warehouse
                 PublicVariables.Err_.ErrDesc = SQLExc.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_InputDocH"
+                Return dataTable_
             Catch Exc As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_InputDocH"
+                Return dataTable_
             Finally
                 cmd.Dispose()
                 dataAdapter_.Dispose()
@@ -166,10 +168,12 @@ Namespace Warehouse
                 ERP_Common.PublicVariables.Err_.ErrDesc = SQLExc.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_InputDocD"
+                Return dataTable_
             Catch Exc As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_InputDocD"
+                Return dataTable_
             Finally
                 cmd.Dispose()
                 dataAdapter_.Dispose()
@@ -415,10 +419,12 @@ Namespace Warehouse
                 PublicVariables.Err_.ErrDesc = SQLExc.Message
                 PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_RequestFromWarehouseH"
+                Return dataTable_
             Catch Exc As Exception
                 PublicVariables.Err_.ErrDesc = Err.Description
                 PublicVariables.Err_.ErrNumber = Err.Number
                 PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_RequestFromWarehouseH"
+                Return dataTable_
             Finally
                 cmd.Dispose()
                 dataAdapter_.Dispose()
@@ -506,10 +512,12 @@ Namespace Warehouse
                 ERP_Common.PublicVariables.Err_.ErrDesc = SQLExc.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_RequestFromWarehouseD"
+                Return dataTable_
             Catch Exc As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_RequestFromWarehouseD"
+                Return dataTable_
             Finally
                 cmd.Dispose()
                 dataAdapter_.Dispose()
@@ -617,10 +625,12 @@ Namespace Warehouse
                 ERP_Common.PublicVariables.Err_.ErrDesc = SQLExc.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocH"
+                Return dataTable_
             Catch Exc As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocH"
+                Return dataTable_
             Finally
                 cmd.Dispose()
                 dataAdapter_.Dispose()
@@ -718,10 +728,12 @@ Namespace Warehouse
                 ERP_Common.PublicVariables.Err_.ErrDesc = SQLExc.Message
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number & "/" & SQLExc.ErrorCode
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocD"
+                Return dataTable_
             Catch Exc As Exception
                 ERP_Common.PublicVariables.Err_.ErrDesc = Err.Description
                 ERP_Common.PublicVariables.Err_.ErrNumber = Err.Number
                 ERP_Common.PublicVariables.Err_.ErrRutine = ClassFullName_ & "WH_OutputDocD"
+                Return dataTable_
             Finally
                 cmd.Dispose()
                 dataAdapter_.Dispose()
