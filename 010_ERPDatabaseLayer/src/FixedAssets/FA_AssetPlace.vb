@@ -224,6 +224,7 @@ Namespace FixedAssets
                       fullRowCode__, fullRowName__, rowLevel__ _
                    }
                     Dim Where_ As String = "(" & RowID & " = @" & RowID & ")"
+                    SqlCmd.Dispose()
                     SqlCmd = Build_Update_Command(TableName_, Columns, Values, Where_)
                     SqlCmd.Connection = Connection_
                     SqlCmd.Transaction = Transaction_
