@@ -474,6 +474,7 @@ Namespace Accounting
                         ValuesList_(UBound(ValuesList_)) = AC_Fix_RemainedType_ID_
                     End If
 
+                    Command_.Dispose()
                     Command_ = Build_Update_Command(TableName_, FieldsList_, ValuesList_, "(RowID = @RowID)")
                     Command_.Connection = Connection_
                     Command_.Transaction = Transaction_

@@ -195,6 +195,7 @@ Public Class AC_ExpenseCenter
 
                 Dim ArrFields() As Object = {FullRowCode, FullRowName, RowLevel}
                 Dim ArrValues() As Object = {FullRowCode_, FullRowName_, RowLevel_}
+                Cmd.Dispose()
                 Cmd = SQL_Builder.Build_Update_Command(TableName_, ArrFields, ArrValues, "(RowID = @RowID)")
                 Cmd.Connection = Connection_
                 Cmd.Transaction = Transaction_

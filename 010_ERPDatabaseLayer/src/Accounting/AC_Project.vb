@@ -229,6 +229,7 @@ Public Class AC_Project
                 ColumnValues(2) = AccountTreeRowLevel
 
 
+                Command.Dispose()
                 Command = SQL_Builder.Build_Update_Command(TableName_, ColumnNames, ColumnValues, "(" + RowID + " = @" + RowID + ")")
                 Command.Connection = Connection_
                 Command.Transaction = Transaction_

@@ -244,6 +244,7 @@ Public Class AR_PlacesChart
                 Dim FullRowCode_ As String = Validating.GetStringValue(dt.Rows(i).Item(FullRowCode), "")
                 Dim FullRowName_ As String = Validating.GetStringValue(dt.Rows(i).Item(FullRowName), "")
                 Dim RowLevel_ As Integer = Validating.GetNumericValue(dt.Rows(i).Item(RowLevel), -1)
+                Com_.Dispose()
                 Com_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, _
                                                                             New Object() _
                                                                             {Me.FullRowCode, _

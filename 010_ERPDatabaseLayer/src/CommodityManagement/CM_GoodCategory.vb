@@ -213,6 +213,7 @@ Public Class CM_GoodCategory
                 Dim ColumnNames_() As Object = {FullRowCode, FullRowName, RowLevel}
                 Dim ColumnValues_() As Object = {FullRowCode_, FullRowName_, RowLevel_}
 
+                SqlCmd.Dispose()
                 SqlCmd = SQL_Builder.Build_Update_Command(TableName_, ColumnNames_, ColumnValues_, "(RowID = @RowID)")
                 SqlCmd.Connection = Connection_
                 SqlCmd.Transaction = Transaction_

@@ -204,6 +204,7 @@ Public Class FA_AssetGroup
                 Dim ColumnName_Array() As Object = {FullRowCode, FullRowName, RowLevel}
                 Dim Value_Array() As Object = {FullRowCode_, FullRowName_, RowLevel_}
 
+                Command.Dispose()
                 Command = Build_Update_Command(TableName_, ColumnName_Array, _
                                                    Value_Array, "(" & RowID & " = @RowID)")
                 Command.Connection = Connection_

@@ -226,6 +226,7 @@ Namespace General
                                                FullRowName_T, _
                                                RowLevel_T}
 
+                    Command_.Dispose()
                     Command_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Update_Command(TableName_, Fields_, Values_, "(" & RowID & " = @" & RowID & ")")
                     Command_.Connection = Connection_
                     Command_.Transaction = Transaction_
