@@ -367,7 +367,7 @@ Namespace Purchase
                 SqlQuery_ &= ",G.RowName AS CM_Good_ID_N" & vbNewLine
                 SqlQuery_ &= ",MU.RowName AS CM_MeasureUnit_ID_N" & vbNewLine
                 SqlQuery_ &= ",GTNH.TechnicalNo" & vbNewLine
-                SqlQuery_ &= ",(SELECT COUNT(*) FROM PR_InvoiceD DD WHERE (DD.PR_InvoiceD_ID = A.RowID)) AS Count_DocD" & vbNewLine
+                SqlQuery_ &= ",(SELECT COUNT(*) FROM PR_BeforeInvoiceD DD WHERE (DD.PR_BeforeInvoiceD_ID = A.RowID)) AS Count_DocD" & vbNewLine
                 SqlQuery_ &= "FROM PR_BeforeInvoiceD A " & vbNewLine
                 SqlQuery_ &= "LEFT JOIN CM_Good G ON A.CM_Good_ID = G.RowID" & vbNewLine
                 SqlQuery_ &= "LEFT JOIN CM_GoodCodes GC ON A.CM_Good_ID = GC.CM_Good_ID AND GC.CM_CodingSystems_ID = @CM_CodingSystems_ID" & vbNewLine
