@@ -424,7 +424,7 @@ Namespace Sale
                 STR_SELECT &= ",SC.RowName AS SL_SaleCenter_ID_N" & vbCrLf
                 STR_SELECT &= ",DP.RowName AS SL_DeliveryPlace_ID_N" & vbCrLf
 
-                STR_SELECT &= ",(SELECT COUNT(*) FROM SL_BeforeInvoiceD DD WHERE (DD.SL_BeforeInvoiceD_ID = A.RowID)) AS Count_DocD" & vbCrLf
+                STR_SELECT &= ",(SELECT COUNT(*) FROM SL_InvoiceD DD WHERE (DD.SL_InvoiceD_ID = A.RowID)) AS Count_DocD" & vbCrLf
 
                 STR_SELECT &= "FROM SL_InvoiceD A " & vbCrLf
                 STR_SELECT &= "LEFT JOIN CM_Good G ON A.CM_Good_ID = G.RowID" & vbCrLf
@@ -614,7 +614,7 @@ Namespace Sale
                 STR_SELECT &= ",SC.RowName AS SL_SaleCenter_ID_N" & vbCrLf
                 STR_SELECT &= ",DP.RowName AS SL_DeliveryPlace_ID_N" & vbCrLf
 
-                STR_SELECT &= ",(SELECT COUNT(*) FROM SL_BeforeInvoiceD DD WHERE (DD.SL_BeforeInvoiceD_ID = A.RowID)) AS Count_DocD" & vbCrLf
+                STR_SELECT &= ",(SELECT COUNT(*) FROM SL_InvoiceReturnD DD WHERE (DD.SL_InvoiceReturnD_ID = A.RowID)) AS Count_DocD" & vbCrLf
 
                 STR_SELECT &= "FROM SL_InvoiceReturnD A " & vbCrLf
                 STR_SELECT &= "LEFT JOIN CM_Good G ON A.CM_Good_ID = G.RowID" & vbCrLf
