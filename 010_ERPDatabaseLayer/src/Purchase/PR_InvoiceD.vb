@@ -520,6 +520,9 @@ Namespace Purchase
                 ComCmd.ExecuteNonQuery()
 
                 Dim PR_InvoiceH_ID_ As Int64 = Get_PR_InvoiceH_ID(RowID_)
+                If PR_InvoiceH_ID_ = -1 Then
+                    Exit Function
+                End If
 
                 If Update_SummurizeInHeader(PR_InvoiceH_ID_) = False Then
                     Exit Function
@@ -796,6 +799,9 @@ Namespace Purchase
                 ComCmd.CommandTimeout = 300
 
                 Dim PR_InvoiceH_ID_ As Int64 = Get_PR_InvoiceH_ID(RowID_)
+                If PR_InvoiceH_ID_ = -1 Then
+                    Exit Function
+                End If
 
                 ComCmd.ExecuteNonQuery()
 
