@@ -358,6 +358,7 @@ Err1:
 
 
                 Dim PR_BeforeInvoiceH_ID_ As Int64 = Get_PR_BeforeInvoiceH_ID(RowID_)
+                If PR_BeforeInvoiceH_ID_ = -1 Then GoTo Err1
                 If Not Update_SummurizeInHeader(PR_BeforeInvoiceH_ID_) Then GoTo Err1
 
                 Update_2 = True
@@ -596,6 +597,7 @@ Err1:
                 SQL_Builder_.CommandTimeout = 300
 
                 Dim PR_BeforeInvoiceH_ID_ As Int64 = Get_PR_BeforeInvoiceH_ID(RowID_)
+                If PR_BeforeInvoiceH_ID_ = -1 Then GoTo Err1
 
                 SQL_Builder_.ExecuteNonQuery()
 

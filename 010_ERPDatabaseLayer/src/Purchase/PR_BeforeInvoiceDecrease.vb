@@ -152,6 +152,7 @@ ExitProc:
             Cmd.CommandTimeout = 300
 
             Dim PR_BeforeInvoiceH_ID_ As Long = Get_PR_BeforeInvoiceH_ID(RowID_)
+            If PR_BeforeInvoiceH_ID_ = -1 Then GoTo ExitProc
 
             Cmd.ExecuteNonQuery()
 

@@ -113,6 +113,7 @@ Public Class PR_BeforeInvoiceIncrease
             Comm_.CommandTimeout = 300
 
             Dim PR_BeforeInvoiceH_ID_ As Int64 = Get_PR_BeforeInvoiceH_ID(RowID_)
+            If PR_BeforeInvoiceH_ID_ = -1 Then Exit Function
 
             Comm_.ExecuteNonQuery()
 

@@ -152,6 +152,7 @@ ByVal RowDesc_ As String,
             comm.Transaction = Transaction_
             comm.CommandTimeout = 300
             Dim PR_InvoiceH_ID_ As Int64 = Get_PR_InvoiceH_ID(RowID_)
+            If PR_InvoiceH_ID_ = -1 Then Exit Function
             comm.ExecuteNonQuery()
             Dim PR_InvoiceD_ As New PR_InvoiceD(Transaction_, Connection_)
             If PR_InvoiceD_.Update_SummurizeInHeader(PR_InvoiceH_ID_) = False Then

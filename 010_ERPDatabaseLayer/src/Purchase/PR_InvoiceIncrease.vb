@@ -149,6 +149,7 @@ Namespace Purchase
                 ThisCommand.CommandTimeout = 300
 
                 Dim PR_InvoiceH_ID_ As Long = Get_PR_InvoiceH_ID(RowID_)
+                If PR_InvoiceH_ID_ = -1 Then Exit Function
 
                 ThisCommand.ExecuteNonQuery()
 

@@ -441,6 +441,7 @@ Public Class PR_InvoiceReturnD
             SQL_Command.ExecuteNonQuery()
 
             Dim PR_InvoiceReturnH_ID_ As Long = Get_PR_InvoiceReturnH_ID(RowID_)
+            If PR_InvoiceReturnH_ID_ = -1 Then Exit Function
             If Update_SummurizeInHeader(PR_InvoiceReturnH_ID_) = False Then Exit Function
 
             Update_2 = True
@@ -686,6 +687,7 @@ Public Class PR_InvoiceReturnD
             SQL_Command.CommandTimeout = 300
 
             Dim PR_InvoiceReturnH_ID_ As Long = Get_PR_InvoiceReturnH_ID(RowID_)
+            If PR_InvoiceReturnH_ID_ = -1 Then Exit Function
 
             SQL_Command.ExecuteNonQuery()
 

@@ -173,6 +173,7 @@ Namespace Purchase
                 DBCmd.CommandTimeout = 300
 
                 Dim PR_InvoiceReturnH_ID As Long = Get_PR_InvoiceReturnH_ID(RowID_)
+                If PR_InvoiceReturnH_ID = -1 Then Exit Function
                 DBCmd.ExecuteNonQuery()
 
                 'Update Summurize On Header

@@ -199,6 +199,7 @@ Namespace Purchase
 
                 'بروز رسانی جمع ردیف ها در هدار
                 Dim PR_OrderToBuyH_ID_ As Int64 = Get_PR_OrderToBuyH_ID(RowID_)
+                If PR_OrderToBuyH_ID_ = -1 Then Exit Function
                 If Not Update_SummurizeInHeader(PR_OrderToBuyH_ID_) Then Exit Function
 
                 Update_2 = True
@@ -334,6 +335,7 @@ Namespace Purchase
                 Cmd_.CommandTimeout = 300
 
                 Dim PR_OrderToBuyH_ID_ As Int64 = Get_PR_OrderToBuyH_ID(RowID_)
+                If PR_OrderToBuyH_ID_ = -1 Then Exit Function
 
                 Cmd_.ExecuteNonQuery()
 

@@ -421,6 +421,7 @@ Public Class SL_BeforeInvoiceD
             SqlC.ExecuteNonQuery()
 
             Dim SL_BeforeInvoiceH_ID_ As Int64 = Get_SL_BeforeInvoiceH_ID(RowID_)
+            If SL_BeforeInvoiceH_ID_ = -1 Then Exit Function
 
             If Not Update_SummurizeInHeader(SL_BeforeInvoiceH_ID_) Then Exit Function
 
@@ -672,6 +673,7 @@ Public Class SL_BeforeInvoiceD
 
             'بازیابی کد سربرگ این ردیف قبل از حذف
             Dim SL_BeforeInvoiceH_ID_ As Int64 = Get_SL_BeforeInvoiceH_ID(RowID_)
+            If SL_BeforeInvoiceH_ID_ = -1 Then Exit Function
 
             SqlC.ExecuteNonQuery()
 

@@ -119,6 +119,7 @@ Public Class SL_BeforeInvoiceDecrease
             cmd.CommandTimeout = 300
 
             Dim SL_BeforeInvoiceH_ID_ As Long = Get_SL_BeforeInvoiceH_ID(RowID_)
+            If SL_BeforeInvoiceH_ID_ = -1 Then Exit Try
 
             cmd.ExecuteNonQuery()
 

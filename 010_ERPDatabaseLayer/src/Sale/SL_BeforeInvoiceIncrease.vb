@@ -140,6 +140,7 @@ Public Class SL_BeforeInvoiceIncrease
             Adapt_.CommandTimeout = 300
 
             Dim SL_BeforeInvoiceH_ID_ As Long = Get_SL_BeforeInvoiceH_ID(RowID_)
+            If SL_BeforeInvoiceH_ID_ = -1 Then Exit Function
 
             Adapt_.ExecuteNonQuery()
 

@@ -448,6 +448,7 @@ Public Class SL_InvoiceD
             Cmd.ExecuteNonQuery()
 
             Dim SL_InvoiceH_ID_ As Long = Get_SL_InvoiceH_ID(RowID_)
+            If SL_InvoiceH_ID_ = -1 Then Exit Try
             If Not Update_SummurizeInHeader(SL_InvoiceH_ID_) Then
                 Exit Try
             End If
@@ -718,6 +719,7 @@ Public Class SL_InvoiceD
             Cmd.CommandTimeout = 300
 
             Dim SL_InvoiceH_ID_ As Long = Get_SL_InvoiceH_ID(RowID_)
+            If SL_InvoiceH_ID_ = -1 Then Exit Try
             'Execute query.
             Cmd.ExecuteNonQuery()
 

@@ -140,6 +140,7 @@ Tx:
             cmd.CommandTimeout = 300
 
             Dim SL_InvoiceH_ID_ As Long = Get_SL_InvoiceH_ID(RowID_)
+            If SL_InvoiceH_ID_ = -1 Then GoTo Tx
 
             cmd.ExecuteNonQuery()
 

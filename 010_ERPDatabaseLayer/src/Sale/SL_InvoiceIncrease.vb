@@ -144,6 +144,7 @@ ErrorExit:
             myCommand.Transaction = Me.Transaction_
             myCommand.CommandTimeout = 300 '5 min
             Dim SL_InvoiceH_ID_ As Int64 = Get_SL_InvoiceH_ID(RowID_)
+            If SL_InvoiceH_ID_ = -1 Then GoTo ErrorExit
             myCommand.ExecuteNonQuery()
 
             Dim InvoiceDetail_ As New SL_InvoiceD(Me.Transaction_, Me.Connection_)

@@ -435,6 +435,7 @@ Public Class SL_InvoiceReturnD
             cmd.ExecuteNonQuery()
 
             Dim SL_InvoiceReturnH_ID_ As Int64 = Get_SL_InvoiceReturnH_ID(RowID_)
+            If SL_InvoiceReturnH_ID_ = -1 Then Exit Function
             If Update_SummurizeInHeader(SL_InvoiceReturnH_ID_) = False Then Exit Function
 
             Update_2 = True
@@ -689,6 +690,7 @@ Public Class SL_InvoiceReturnD
             cmd.CommandTimeout = 300
 
             Dim SL_InvoiceReturnH_ID_ As Int64 = Get_SL_InvoiceReturnH_ID(RowID_)
+            If SL_InvoiceReturnH_ID_ = -1 Then Exit Function
             cmd.ExecuteNonQuery()
 
             If Update_SummurizeInHeader(SL_InvoiceReturnH_ID_) = False Then Exit Function

@@ -94,6 +94,7 @@ Public Class SL_InvoiceReturnDecrease
             Command.CommandTimeout = 5 * 60
 
             Dim SL_InvoiceReturnH_ID_ As Int64 = Get_SL_InvoiceReturnH_ID(RowID_)
+            If SL_InvoiceReturnH_ID_ = -1 Then Exit Function
 
             Command.ExecuteNonQuery()
             Dim OBJ_D As New SL_InvoiceReturnD(Transaction_, Connection_)

@@ -168,6 +168,7 @@ ExitProc:
 
             'Je dans la procedure where les ID's sont utilis‚s, il faut qu'on tienne le ID avant de le delete
             Dim SL_InvoiceReturnH_ID_ As Long = Get_SL_InvoiceReturnH_ID(RowID_)
+            If SL_InvoiceReturnH_ID_ = -1 Then GoTo ExitProc
 
             ' @2.Execute
             Sql_cmd.ExecuteNonQuery()
