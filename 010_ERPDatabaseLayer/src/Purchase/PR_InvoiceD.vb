@@ -385,16 +385,12 @@ Namespace Purchase
                 Dim NewQuantity_ As Decimal
                 Dim UniqueIdentifierValue As String
                 Dim PR_InvoiceH_ID_ As Int64 = -1
-                Dim CM_Good_Select_All As DataTable
 
                 If CM_Good.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = CmFixGoodType1.Set Then
 
                     Dim PR_InvoiceD_ID_ As Int64 = RowID_
 
-                    CM_Good_Select_All = Me.Select_By_RowID(RowID_)
-                    If CM_Good_Select_All.Rows.Count > 0 Then
-                        PR_InvoiceH_ID_ = Validating.GetNumericValue(CM_Good_Select_All.Rows(0)(PR_InvoiceH_ID), -1)
-                    End If
+                    PR_InvoiceH_ID_ = Get_PR_InvoiceH_ID(RowID_)
 
                     CM_GoodComponents = New CM_GoodComponents
                     CM_GoodComponents_Select_All = CM_GoodComponents.Select_All(CM_Good_ID_, "")

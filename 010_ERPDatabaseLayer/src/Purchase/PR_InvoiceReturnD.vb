@@ -322,11 +322,7 @@ Public Class PR_InvoiceReturnD
 
 
                 Dim PR_InvoiceReturnD_ID_ As Long = RowID_
-                Dim PR_InvoiceReturnH_ID_ As Long = -1
-                Dim Dt As DataTable = Select_By_RowID(RowID_)
-                If Dt.Rows.Count > 0 Then
-                    PR_InvoiceReturnH_ID_ = Validating.GetNumericValue(Dt.Rows(0)(PR_InvoiceReturnH_ID), -1)
-                End If
+                Dim PR_InvoiceReturnH_ID_ As Long = Get_PR_InvoiceReturnH_ID(RowID_)
 
                 Dim CM_GoodComponents_ As New CommodityManagement.CM_GoodComponents
 

@@ -294,12 +294,7 @@ Public Class SL_BeforeInvoiceD
                 '-----اگر آیتم انتخاب شده از نوع ست باشد آیتم های درون ست به لیست افزوده می شوند.
 
                 Dim ParentRowID_ As Int64 = RowID_
-                Dim SL_BeforeInvoiceH_ID_ As Int64 = -1
-                Dim DT_ As DataTable = Select_By_RowID(RowID_)
-
-                If DT_.Rows.Count > 0 Then
-                    SL_BeforeInvoiceH_ID_ = Validating.GetNumericValue(DT_.Rows(0)(SL_BeforeInvoiceH_ID), -1)
-                End If
+                Dim SL_BeforeInvoiceH_ID_ As Int64 = Get_SL_BeforeInvoiceH_ID(RowID_)
 
                 Dim CM_GoodComponents_ As New CM_GoodComponents
                 Dim DT As DataTable = CM_GoodComponents_.Select_All(CM_Good_ID_, "")

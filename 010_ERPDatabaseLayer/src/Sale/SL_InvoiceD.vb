@@ -324,11 +324,7 @@ Public Class SL_InvoiceD
             Dim CG As New CM_Good()
             If CG.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = GoodKind.FinalGo Then
                 Dim IrlMain As Long = RowID_
-                Dim SL_InvoiceH_ID_ As Long = -1
-                Dim Dt As DataTable = Select_By_RowID(RowID_)
-                If Dt.Rows.Count > 0 Then
-                    SL_InvoiceH_ID_ = Validating.GetNumericValue(Dt.Rows(0).Item(SL_InvoiceH_ID), -1)
-                End If
+                Dim SL_InvoiceH_ID_ As Long = Get_SL_InvoiceH_ID(RowID_)
 
                 Dim CF As New CM_GoodComponents()
                 Dim Dt2 As DataTable = CF.Select_All(CM_Good_ID_, "")

@@ -312,11 +312,7 @@ Public Class SL_InvoiceReturnD
             Dim Obj_CM_Good As New CommodityManagement.CM_Good
             If Obj_CM_Good.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = 2 Then
                 Dim SL_InvoiceReturnD_ID_ As Int64 = RowID_
-                Dim SL_InvoiceReturnH_ID_ As Int64 = -1
-                Dim dt_Exist_SL_InvoiceReturnD As DataTable = Select_By_RowID(RowID_)
-                If dt_Exist_SL_InvoiceReturnD.Rows.Count > 0 Then
-                    SL_InvoiceReturnH_ID_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(dt_Exist_SL_InvoiceReturnD.Rows(0)(SL_InvoiceReturnH_ID), -1)
-                End If
+                Dim SL_InvoiceReturnH_ID_ As Int64 = Get_SL_InvoiceReturnH_ID(RowID_)
 
                 Dim CM_GoodComponents_ As New CommodityManagement.CM_GoodComponents
                 Dim dt_CM_GoodComponents As DataTable = CM_GoodComponents_.Select_All(CM_Good_ID_, "")
