@@ -36,8 +36,10 @@ Public Class Functions
 
         Catch ex As System.Data.SqlClient.SqlException
             PublicVariables.LastErrorDesc_ = Msg.GetFarsiException(ex)
+            Result_ = System.Guid.NewGuid()
         Catch ex As System.Exception
             PublicVariables.LastErrorDesc_ = Err.Description
+            Result_ = System.Guid.NewGuid()
         Finally
             Command_ = Nothing
 
