@@ -678,12 +678,14 @@ Public Class IN_Article
                 .ErrNumber = Err.Number & "/" & sqlExc.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_IsLocked"
             End With
+            Return_Value = True
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Get_IsLocked"
             End With
+            Return_Value = True
         Finally
             SQLC = Nothing
             If Cn.State = ConnectionState.Open Then Cn.Close()
