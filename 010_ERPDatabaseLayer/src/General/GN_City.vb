@@ -358,9 +358,9 @@ Namespace General
                 sql_str &= "FROM GN_City A" & vbCrLf
                 sql_str &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
                 sql_str &= "AND (A.GN_Province_ID = @GN_Province_ID)" & vbCrLf
-                sql_str &= "AND ((A.RowName LIKE N'' + " & "@RowName" & " + '')" & vbCrLf
-                sql_str &= "OR (A.RowName LIKE N'' + " & "@RowName_Farsi" & " + '')" & vbCrLf
-                sql_str &= "OR (A.RowName LIKE N'' + " & "@RowName_Arabic" & " + ''))" & vbCrLf
+                sql_str &= "AND ((A.RowName = @RowName)" & vbCrLf
+                sql_str &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                sql_str &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
                 sql_str &= "AND (A.RowID <> @RowID)" & vbCrLf
                 sql_str &= vbCrLf
                 Cn.Open()
