@@ -322,6 +322,7 @@ Public Class CR_CommentLogAssociation
             .ErrNumber = Err.Number & "/" & SqlExp.ErrorCode
             .ErrRutine = ClassFullName_ + "Select_By_RowID"
          End With
+         Throw
 
       Catch Exp As Exception
 
@@ -330,6 +331,7 @@ Public Class CR_CommentLogAssociation
             .ErrNumber = Err.Number
             .ErrRutine = ClassFullName_ + "Select_By_RowID"
          End With
+         Throw
 
       Finally
 

@@ -665,10 +665,12 @@ Namespace CRM
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Finally
                 Cmd_.Dispose()
                 Da_.Dispose()
@@ -742,10 +744,12 @@ Namespace CRM
                 Err_.ErrDesc = ex.Message
                 Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Catch ex As Exception
                 Err_.ErrDesc = Err.Description
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = ClassFullName_ & "Select_RowIDs"
+                Throw
             Finally
                 Cmd_.Dispose()
                 Da_.Dispose()

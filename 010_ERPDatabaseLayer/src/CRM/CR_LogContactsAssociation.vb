@@ -409,12 +409,14 @@ Namespace CRM
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Catch ex As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Select_RowIDs"
                 End With
+                Throw
             Finally
                 Comm_.Dispose()
                 DataAdapter_.Dispose()

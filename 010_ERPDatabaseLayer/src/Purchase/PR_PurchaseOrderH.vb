@@ -202,10 +202,12 @@ Public Class PR_PurchaseOrderH
             Err_.ErrDesc = ex_AS.Message
             Err_.ErrNumber = Err.Number & "/" & ex_AS.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cm_.Dispose()
             Da_.Dispose()
@@ -309,10 +311,12 @@ Public Class PR_PurchaseOrderH
             Err_.ErrDesc = ex_AS.Message
             Err_.ErrNumber = Err.Number & "/" & ex_AS.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cm_.Dispose()
             Da_.Dispose()
@@ -506,10 +510,12 @@ Public Class PR_PurchaseOrderH
             Err_.ErrDesc = ex_AS.Message
             Err_.ErrNumber = Err.Number & "/" & ex_AS.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_For_PR_BeforeInvoiceH"
+            Throw
         Catch ex As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_For_PR_BeforeInvoiceH"
+            Throw
         Finally
             Cm_.Dispose()
             Da_.Dispose()

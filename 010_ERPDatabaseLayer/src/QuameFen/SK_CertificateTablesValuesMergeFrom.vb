@@ -233,12 +233,14 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(SQL_Exp.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Catch Exp As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_By_RowID"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 Da.Dispose()
@@ -297,12 +299,14 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(SQL_Exp.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Catch Exp As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 Da.Dispose()
@@ -365,12 +369,14 @@ Namespace QuameFen
                     .ErrNumber = CStr(Err.Number) & "/" & CStr(SQL_Exp.ErrorCode)
                     .ErrRutine = ClassFullName_ & "Select_All_By_SK_CertificateTables_ID"
                 End With
+                Throw
             Catch Exp As Exception
                 With Err_
                     .ErrDesc = Err.Description
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Select_All_By_SK_CertificateTables_ID"
                 End With
+                Throw
             Finally
                 Cm.Dispose()
                 Da.Dispose()

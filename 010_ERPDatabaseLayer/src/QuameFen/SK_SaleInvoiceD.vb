@@ -346,12 +346,14 @@ Public Class SK_SaleInvoiceD
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Catch ex As Exception
       With PublicVariables.Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Finally
       Cmd_.Dispose()
       da_.Dispose()
@@ -410,12 +412,14 @@ Public Class SK_SaleInvoiceD
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Catch ex As Exception
       With PublicVariables.Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Finally
       Cmd_.Dispose()
       da_.Dispose()
@@ -494,12 +498,14 @@ Public Class SK_SaleInvoiceD
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Catch ex As Exception
       With PublicVariables.Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Finally
       Cmd_.Dispose()
       da_.Dispose()
@@ -657,12 +663,14 @@ Public Class SK_SaleInvoiceD
         .ErrNumber = Err.Number & "/" & ex.ErrorCode
         .ErrRutine = ClassFullName_ & "Report_1"
       End With
+      Throw
     Catch ex As Exception
       With PublicVariables.Err_
         .ErrDesc = Err.Description
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Report_1"
       End With
+      Throw
     Finally
       Cmd_.Dispose()
       da_.Dispose()

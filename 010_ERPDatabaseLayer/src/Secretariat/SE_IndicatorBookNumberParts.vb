@@ -291,12 +291,14 @@ Public Class SE_IndicatorBookNumberParts
         .ErrNumber = CStr(Err.Number) & "/" & CStr(Ex.ErrorCode)
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Catch Ex As Exception
       With Err_
         .ErrDesc = Err.Description
         .ErrNumber = CStr(Err.Number)
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Finally
       Cmd.Dispose()
       Da.Dispose()
@@ -359,12 +361,14 @@ Public Class SE_IndicatorBookNumberParts
         .ErrNumber = CStr(Err.Number) & "/" & CStr(Ex.ErrorCode)
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Catch Ex As Exception
       With Err_
         .ErrDesc = Err.Description
         .ErrNumber = CStr(Err.Number)
         .ErrRutine = ClassFullName_ & "Select_All"
       End With
+      Throw
     Finally
       Cmd.Dispose()
       Da.Dispose()

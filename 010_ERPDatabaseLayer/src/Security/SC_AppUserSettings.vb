@@ -538,20 +538,22 @@ Public Class SC_AppUserSettings
         .ErrNumber = CStr(Err.Number) & "/" & ExSQL.ErrorCode
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Catch Ex As Exception
       With Err_
         .ErrDesc = Err.Description
         .ErrNumber = CStr(Err.Number)
         .ErrRutine = ClassFullName_ & "Select_By_RowID"
       End With
+      Throw
     Finally
       cmd.Dispose()
       Adp.Dispose()
       ' Closed here on every path, whether or not Fill succeeded.
       If Cn.State = ConnectionState.Open Then Cn.Close()
     End Try
-    ' This line is outside the Try. If Fill failed, the DataSet has no table and Tables(0) throws
-    ' to the caller, unlike the other methods, which only record the error. When no row matches,
+    ' If Fill failed, the catches rethrow the error to the caller, unlike the other methods,
+    ' which only record the error. When no row matches,
     ' an empty table is returned.
     Return Ds.Tables(0)
   End Function

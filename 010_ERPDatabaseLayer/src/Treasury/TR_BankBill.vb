@@ -278,11 +278,13 @@ Public Class TR_BankBill
             Err_.ErrDesc = Ex.Message
             Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Catch Ex As Exception
             Dim Err_ As ERP_Common.AppErrors = ERP_Common.PublicVariables.Err_
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_By_RowID"
+            Throw
         Finally
             Cmd_.Dispose()
             DA.Dispose()
@@ -339,11 +341,13 @@ Public Class TR_BankBill
             Err_.ErrDesc = Ex.Message
             Err_.ErrNumber = Err.Number & "/" & Ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Catch Ex As Exception
             Dim Err_ As ERP_Common.AppErrors = ERP_Common.PublicVariables.Err_
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Select_All"
+            Throw
         Finally
             Cmd_.Dispose()
             DA.Dispose()

@@ -224,6 +224,7 @@ Public Class TR_GuarantyType
                     .ErrNumber = String.Concat(Err.Number, ControlChars.CrLf, sqlExp.ErrorCode)
                     .ErrRutine = MethodName
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -231,6 +232,7 @@ Public Class TR_GuarantyType
                     .ErrNumber = Err.Number
                     .ErrRutine = MethodName
                 End With
+                Throw
 
             Finally
                 mCommand.Dispose()
@@ -294,6 +296,7 @@ Public Class TR_GuarantyType
                     .ErrNumber = String.Concat(Err.Number, ControlChars.CrLf, sqlExp.ErrorCode)
                     .ErrRutine = MethodName
                 End With
+                Throw
 
             Catch ex As Exception
                 With Err_
@@ -301,6 +304,7 @@ Public Class TR_GuarantyType
                     .ErrNumber = Err.Number
                     .ErrRutine = MethodName
                 End With
+                Throw
 
             Finally
                 mCommand.Dispose()

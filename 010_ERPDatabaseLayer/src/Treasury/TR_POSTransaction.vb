@@ -252,11 +252,13 @@ Public Class TR_POSTransaction
             Err_.ErrDesc = Sq_Exp.Message
             Err_.ErrNumber = Err.Number & "/" & Sq_Exp.ErrorCode
             Err_.ErrRutine = (ClassFullName_ & "Select_By_RowID")
+            Throw
 
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = (ClassFullName_ & "Select_By_RowID")
+            Throw
 
         Finally
             CM_.Dispose()
@@ -337,11 +339,13 @@ Public Class TR_POSTransaction
             Err_.ErrDesc = Sq_Exp.Message
             Err_.ErrNumber = Err.Number & "/" & Sq_Exp.ErrorCode
             Err_.ErrRutine = (ClassFullName_ & "Select_All")
+            Throw
 
         Catch Exp As Exception
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = (ClassFullName_ & "Select_All")
+            Throw
 
         Finally
             CM_.Dispose()
