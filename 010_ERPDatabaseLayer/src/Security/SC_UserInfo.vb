@@ -111,9 +111,9 @@ Namespace Security
                 SQL_ += "select RowID " & vbCrLf
                 SQL_ += "from SC_UserInfo A" & vbCrLf
                 SQL_ += "where (A.IsActive = 1)" & vbCrLf
-                SQL_ += "and ((A.UserLoginName LIKE N''" & " + @UserLoginName + '') " & vbCrLf
-                SQL_ += "or (A.UserLoginName LIKE N''" & " + @UserLoginName_Farsi + '')" & vbCrLf
-                SQL_ += "or (A.UserLoginName LIKE N''" & " + @UserLoginName_Arabic + ''))" & vbCrLf
+                SQL_ += "and ((A.UserLoginName = @UserLoginName) " & vbCrLf
+                SQL_ += "or (A.UserLoginName = @UserLoginName_Farsi)" & vbCrLf
+                SQL_ += "or (A.UserLoginName = @UserLoginName_Arabic))" & vbCrLf
                 SQL_ += "" & vbCrLf
 
                 Cn_.Open()
@@ -520,13 +520,13 @@ Namespace Security
                 SQL_ += "SELECT COUNT(*) " & vbCrLf
                 SQL_ += "FROM SC_UserInfo A" & vbCrLf
                 SQL_ += "WHERE (A.RowID <> @RowID)" & vbCrLf
-                SQL_ += "AND ((A.RowName LIKE N''" & " + @RowName + '')" & vbCrLf
-                SQL_ += "OR (A.RowName LIKE N''" & " + @RowName_Farsi + '')" & vbCrLf
-                SQL_ += "OR (A.RowName LIKE N''" & " + @RowName_Farsi2 + '')" & vbCrLf
-                SQL_ += "OR (A.RowName LIKE N''" & " + @RowName_Farsi3 + '')" & vbCrLf
-                SQL_ += "OR (A.RowName LIKE N''" & " + @RowName_Arabic + '')" & vbCrLf
-                SQL_ += "OR (A.RowName LIKE N''" & " + @RowName_Arabic2 + '')" & vbCrLf
-                SQL_ += "OR (A.RowName LIKE N''" & " + @RowName_Arabic3 + ''))" & vbCrLf
+                SQL_ += "AND ((A.RowName = @RowName)" & vbCrLf
+                SQL_ += "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+                SQL_ += "OR (A.RowName = @RowName_Farsi2)" & vbCrLf
+                SQL_ += "OR (A.RowName = @RowName_Farsi3)" & vbCrLf
+                SQL_ += "OR (A.RowName = @RowName_Arabic)" & vbCrLf
+                SQL_ += "OR (A.RowName = @RowName_Arabic2)" & vbCrLf
+                SQL_ += "OR (A.RowName = @RowName_Arabic3))" & vbCrLf
                 SQL_ += "" & vbCrLf
 
                 Cn_.Open()
@@ -579,13 +579,13 @@ Namespace Security
                 SQL_ += "SELECT COUNT(*) " & vbCrLf
                 SQL_ += "FROM SC_UserInfo A" & vbCrLf
                 SQL_ += "WHERE (A.RowID <> @RowID)" & vbCrLf
-                SQL_ += "AND ((A.UserLoginName LIKE N''" & " + @RowName + '')" & vbCrLf
-                SQL_ += "OR (A.UserLoginName LIKE N''" & " + @RowName_Farsi + '')" & vbCrLf
-                SQL_ += "OR (A.UserLoginName LIKE N''" & " + @RowName_Farsi2 + '')" & vbCrLf
-                SQL_ += "OR (A.UserLoginName LIKE N''" & " + @RowName_Farsi3 + '')" & vbCrLf
-                SQL_ += "OR (A.UserLoginName LIKE N''" & " + @RowName_Arabic + '')" & vbCrLf
-                SQL_ += "OR (A.UserLoginName LIKE N''" & " + @RowName_Arabic2 + '')" & vbCrLf
-                SQL_ += "OR (A.UserLoginName LIKE N''" & " + @RowName_Arabic3 + ''))" & vbCrLf
+                SQL_ += "AND ((A.UserLoginName = @RowName)" & vbCrLf
+                SQL_ += "OR (A.UserLoginName = @RowName_Farsi)" & vbCrLf
+                SQL_ += "OR (A.UserLoginName = @RowName_Farsi2)" & vbCrLf
+                SQL_ += "OR (A.UserLoginName = @RowName_Farsi3)" & vbCrLf
+                SQL_ += "OR (A.UserLoginName = @RowName_Arabic)" & vbCrLf
+                SQL_ += "OR (A.UserLoginName = @RowName_Arabic2)" & vbCrLf
+                SQL_ += "OR (A.UserLoginName = @RowName_Arabic3))" & vbCrLf
                 SQL_ += "" & vbCrLf
 
                 Cn_.Open()
