@@ -1,4 +1,4 @@
-Imports System.Data.SqlClient
+﻿Imports System.Data.SqlClient
 Imports System.IO
 Imports Xunit
 Imports ERP_Common
@@ -12,7 +12,8 @@ Imports ERP_DatabaseLayer.General
 ' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables, the
 ' coffer balance report, the accounting views of a document's reports, a bank account's default account,
 ' a customer's sponsored loans, active or settled, a loan's totals and due instalments, and the contact search
-' run on a whole database made by the Updater (with its first rows).
+' run on a whole database made by the Updater (with its first rows), as do an asset operation's clerk
+' and person names, the before-invoice print's sub-row counts and a city name holding _.
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -380,6 +381,54 @@ Public Class ERPDatabaseLayerTests
             Da_.Fill(Report_)
         End Using
         Assert.Equal(1, Report_.Rows.Count)
+    End Sub
+
+    ' An asset operation's list shows its clerk's and person's names under the _N columns.
+    <Fact>
+    Public Sub FA_AssetOperation_Select_All_ShowsTheClerkAndPersonNames()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO GN_Person (GN_Company_ID, RowCode, RowName) VALUES (1, 'P100', N'علی رضایی');" &
+            "INSERT INTO GN_Person_GN_Fix_PersonType (GN_Person_ID, RowCode) VALUES (SCOPE_IDENTITY(), 'PT100');" &
+            "DECLARE @PT bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO FA_AssetClerk (GN_Company_ID, GN_Person_GN_Fix_PersonType_ID) VALUES (1, @PT);" &
+            "INSERT INTO FA_AssetOperation (GN_Company_ID, FA_Asset_ID, FA_AssetClerk_ID, GN_Person_GN_Fix_PersonType_ID) VALUES (1, 770001, SCOPE_IDENTITY(), @PT)", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Row_ = New ERP_DatabaseLayer.FixedAssets.FA_AssetOperation().Select_All(Enums.IsActive.All, 770001, "").Rows(0)
+        Assert.Equal("علی رضایی", Row_("FA_AssetClerk_ID_N"))
+        Assert.Equal("علی رضایی", Row_("GN_Person_GN_Fix_PersonType_ID_N"))
+    End Sub
+
+    ' The before-invoice print counts each row's sub-rows (the parts of a set) among the before-invoice rows.
+    <Fact>
+    Public Sub PR_Print_PR_BeforeInvoiceD_CountsEachRowsSubRows()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO PR_BeforeInvoiceD (PR_BeforeInvoiceH_ID, Quantity) VALUES (880001, 1);" &
+            "DECLARE @D bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO PR_BeforeInvoiceD (PR_BeforeInvoiceH_ID, PR_BeforeInvoiceD_ID, Quantity) VALUES (880001, @D, 2);" &
+            "INSERT INTO PR_BeforeInvoiceD (PR_BeforeInvoiceH_ID, PR_BeforeInvoiceD_ID, Quantity) VALUES (880001, @D, 3)", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Rows_ = New ERP_DatabaseLayer.Purchase.PR_Print().PR_BeforeInvoiceD(880001, "").Rows
+        Assert.Equal(1, Rows_.Count)
+        Assert.Equal(2, CInt(Rows_(0)("Count_DocD")))
+    End Sub
+
+    ' A city name with _ is a name, not a pattern: it matches no other city of the province.
+    <Fact>
+    Public Sub GN_City_IsUnique_RowName_TakesUnderscoreAsALetter()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO GN_City (GN_Company_ID, GN_Province_ID, RowName) VALUES (1, 990001, N'abc')", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.True(New GN_City().IsUnique_RowName("a_c", 990001, -1))
+        Assert.False(New GN_City().IsUnique_RowName("abc", 990001, -1))
     End Sub
 
 End Class
