@@ -431,9 +431,9 @@ Public Class GN_IndustryTree
                 Str_Main += "AND (A.GN_IndustryTree_ID = @GN_IndustryTree_ID)" & vbCrLf
             End If
 
-            Str_Main += "AND ((A." & RowCode & " = N''" & " + @RowCode + ''" & ")" & vbCrLf
-            Str_Main += "OR (A." & RowCode & " = N''" & " + @RowCode_Farsi + ''" & ")" & vbCrLf
-            Str_Main += "OR (A." & RowCode & " = N''" & " + @RowCode_Arabic + ''" & "))" & vbCrLf
+            Str_Main += "AND ((A." & RowCode & " = @RowCode)" & vbCrLf
+            Str_Main += "OR (A." & RowCode & " = @RowCode_Farsi)" & vbCrLf
+            Str_Main += "OR (A." & RowCode & " = @RowCode_Arabic))" & vbCrLf
             Str_Main += "AND (A." & RowID & " <> @RowID)" & vbCrLf
             Str_Main += vbCrLf
 
@@ -499,9 +499,9 @@ Public Class GN_IndustryTree
                 Str_Main += "AND (A.GN_IndustryTree_ID = @GN_IndustryTree_ID)" & vbCrLf
             End If
 
-            Str_Main += "AND ((A." & RowName & " = N''" & " + @RowName + ''" & ")" & vbCrLf
-            Str_Main += "OR (A." & RowName & " = N''" & " + @RowName_Farsi + ''" & ")" & vbCrLf
-            Str_Main += "OR (A." & RowName & " = N''" & " + @RowName_Arabic + ''" & "))" & vbCrLf
+            Str_Main += "AND ((A." & RowName & " = @RowName)" & vbCrLf
+            Str_Main += "OR (A." & RowName & " = @RowName_Farsi)" & vbCrLf
+            Str_Main += "OR (A." & RowName & " = @RowName_Arabic))" & vbCrLf
             Str_Main += "AND (A." & RowID & " <> @RowID)" & vbCrLf
             Str_Main += vbCrLf
 
