@@ -328,7 +328,7 @@ Public Class SK_CertificatePatternTablesValues
     End Function
 
     Public Function Get_RowID(ByVal SK_CertificatePatternTablesColumns_ID_ As Int64, ByVal RowOrder_ As Integer) As Int64
-        Dim Result_ As Int64 = 1
+        Dim Result_ As Int64 = -1
 
         Dim DbConnection As New SqlConnection(CnString)
         Dim Command As New SqlCommand
@@ -356,7 +356,7 @@ Public Class SK_CertificatePatternTablesValues
                 .Parameters.AddWithValue("@RowOrder", RowOrder_)
             End With
 
-            Result_ = Convert.ToInt64(GetNumericValue(Command.ExecuteScalar(), 1))
+            Result_ = Convert.ToInt64(GetNumericValue(Command.ExecuteScalar(), -1))
         Catch ex As SqlException
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err.Number & "/" & ex.ErrorCode
