@@ -399,7 +399,7 @@ Public Class SK_CertificateTablesValues
 #Region "Util"
 
     Public Function Get_RowID(ByVal SK_CertificateTablesColumns_ID_ As Long, ByVal RowOrder_ As Integer) As Long
-        Get_RowID = 1
+        Get_RowID = -1
 
         Dim cn_ As New SqlClient.SqlConnection(CnString)
         Dim cmd As New SqlClient.SqlCommand()
@@ -427,7 +427,7 @@ Public Class SK_CertificateTablesValues
                 .AddWithValue("@RowOrder", RowOrder_)
             End With
 
-            Get_RowID = GetNumericValue(cmd.ExecuteScalar(), 1)
+            Get_RowID = GetNumericValue(cmd.ExecuteScalar(), -1)
             Return Get_RowID
         Catch objErrException As SqlException
             Err_.ErrDesc = objErrException.Message
@@ -540,7 +540,10 @@ Public Class SK_CertificateTablesValues
 
         Err_.ClearErr()
 
-        If Select_By_RowID(RowID_).Rows.Count = 0 Then
+        Dim dt_ As DataTable = Select_By_RowID(RowID_)
+        If dt_ Is Nothing Then
+            ' Err_ already holds the error raised by Select_By_RowID
+        ElseIf dt_.Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان ویرایش وجود ندارد"
         Else
             Return True
@@ -559,7 +562,10 @@ Public Class SK_CertificateTablesValues
 
         Err_.ClearErr()
 
-        If Select_By_RowID(RowID_).Rows.Count = 0 Then
+        Dim dt_ As DataTable = Select_By_RowID(RowID_)
+        If dt_ Is Nothing Then
+            ' Err_ already holds the error raised by Select_By_RowID
+        ElseIf dt_.Rows.Count = 0 Then
             Err_.ErrDesc = "رکورد انتخاب شده در پایگاه داده یافت نشد، امکان حذف وجود ندارد"
         Else
             Return True
