@@ -401,7 +401,7 @@ Public Class SK_InputLetter
             Query1 += "SELECT ISNULL(MAX(A.LetterNo),0)" & vbCrLf
             Query1 += "FROM SK_InputLetter A" & vbCrLf
             Query1 += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Query1 += "AND (SUBSTRING(ISNULL(A.LetterNo,''),1,2) = @currentYear)" & vbCrLf
+            Query1 += "AND (SUBSTRING(ISNULL(REPLICATE('0', " & lastDocNo_.Length & " - LEN(ISNULL(A.LetterNo,''))),'') + ISNULL(A.LetterNo,''),1,2) = @currentYear)" & vbCrLf
             Query1 += "" & vbCrLf
 
             CN.Open()
