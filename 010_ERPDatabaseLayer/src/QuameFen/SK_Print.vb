@@ -123,8 +123,8 @@ Namespace QuameFen
                     .Item("CalibrationFDate_dd_mm_yyyy") = ERP_Common.Common.Common.YYYY_MM_DD_Date_To_SpeceficFormat(CStr(.Item("CalibrationFDate")), ERP_Common.Common.Common.DateOutputFormat.DD_MM_YYYY)
                     .Item("CalibrationDate_dd_mm_yyyy") = ERP_Common.Common.Common.YYYY_MM_DD_Date_To_SpeceficFormat(CStr(.Item("CalibrationDate")), ERP_Common.Common.Common.DateOutputFormat.DD_MM_YYYY)
 
-                    .Item("DueFDate_dd_mm_yyyy") = ERP_Common.Common.Common.YYYY_MM_DD_Date_To_SpeceficFormat(CStr(.Item("DueFDate")), ERP_Common.Common.Common.DateOutputFormat.DD_MM_YYYY)
-                    .Item("DueDate_dd_mm_yyyy") = ERP_Common.Common.Common.YYYY_MM_DD_Date_To_SpeceficFormat(CStr(.Item("DueDate")), ERP_Common.Common.Common.DateOutputFormat.DD_MM_YYYY)
+                    If Not IsDBNull(.Item("DueFDate")) Then .Item("DueFDate_dd_mm_yyyy") = ERP_Common.Common.Common.YYYY_MM_DD_Date_To_SpeceficFormat(CStr(.Item("DueFDate")), ERP_Common.Common.Common.DateOutputFormat.DD_MM_YYYY)
+                    If Not IsDBNull(.Item("DueDate")) Then .Item("DueDate_dd_mm_yyyy") = ERP_Common.Common.Common.YYYY_MM_DD_Date_To_SpeceficFormat(CStr(.Item("DueDate")), ERP_Common.Common.Common.DateOutputFormat.DD_MM_YYYY)
 
                 End With
             End If
