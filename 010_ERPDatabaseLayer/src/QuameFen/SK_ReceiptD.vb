@@ -1648,6 +1648,13 @@ Public Class SK_ReceiptD
 
             Dim Count_ As Integer = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, 0)
             Result_ = DocNo_ & "-" & (Count_ + 1).ToString("00")
+            Cmd_.CommandText = "SELECT COUNT(*) FROM SK_ReceiptD A WHERE (A.GN_Company_ID = @GN_Company_ID) AND (A.SK_ReceiptH_ID = @SK_ReceiptH_ID) AND (A.ItemNo = @ItemNo)"
+            Cmd_.Parameters.AddWithValue("@ItemNo", Result_)
+            While WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, 0) > 0
+                Count_ += 1
+                Result_ = DocNo_ & "-" & (Count_ + 1).ToString("00")
+                Cmd_.Parameters("@ItemNo").Value = Result_
+            End While
 
         Catch ex As SqlClient.SqlException
             PublicVariables.Err_.ErrDesc = ex.Message
@@ -1697,6 +1704,13 @@ Public Class SK_ReceiptD
 
             Dim Count_ As Integer = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, 0)
             Result_ = CLng(DocNo_) & "-" & (Count_ + 1).ToString("00")
+            Cmd_.CommandText = "SELECT COUNT(*) FROM SK_ReceiptD A WHERE (A.GN_Company_ID = @GN_Company_ID) AND (A.SK_ReceiptH_ID = @SK_ReceiptH_ID) AND (A.ItemNo = @ItemNo)"
+            Cmd_.Parameters.AddWithValue("@ItemNo", Result_)
+            While WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Cmd_.ExecuteScalar, 0) > 0
+                Count_ += 1
+                Result_ = CLng(DocNo_) & "-" & (Count_ + 1).ToString("00")
+                Cmd_.Parameters("@ItemNo").Value = Result_
+            End While
 
         Catch ex As SqlClient.SqlException
             PublicVariables.Err_.ErrDesc = ex.Message
