@@ -208,7 +208,7 @@ Public Class SK_ReceiptH
             '============================================
             Dim ColumnValues_() = {GN_Person_GN_Fix_PersonType_ID_, _
             GN_Person_GN_Fix_PersonType_ID_Certificate_, _
-            SC_UserInfo_ID_Transferee_, _
+            If(SC_UserInfo_ID_Transferee_ = -1, CObj(System.DBNull.Value), CObj(SC_UserInfo_ID_Transferee_)), _
             DocNo_, _
             ReceiptFDate_, _
             ReceiptDate_, _
