@@ -352,6 +352,8 @@ Namespace QuameFen
                     .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
                 End With
 
+            Finally
+                cmd.Dispose()
             End Try
 
             Return Ret_
