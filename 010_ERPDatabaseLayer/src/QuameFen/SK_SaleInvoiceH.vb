@@ -1034,7 +1034,7 @@ Namespace QuameFen
         End Function
 
         Public Function Get_NEW_DocNo(ByVal SK_Fix_SaleInvoiceHType_ID_ As Integer) As Long
-            Dim Result As Long = 1
+            Dim Result As Long = -1
             Dim Connection_ As New SqlConnection(PublicVariables.CnString)
             Dim cmd As New SqlCommand
 
