@@ -390,7 +390,7 @@ ExitHandler:
 
         ''' <summary>
         ''' True when another line of the same list, company, good, technical number, unit and
-        ''' person category has a quantity range containing either end of the given range. Pass -1
+        ''' person category has a quantity range overlapping the given range, ends included. Pass -1
         ''' for a missing technical number or person category. On failure it returns False with Err_
         ''' filled.
         ''' </summary>
@@ -422,10 +422,10 @@ ExitHandler:
                 SqlText &= "AND (ISNULL(A.CM_GoodTechnicalNoH_ID,-1) = @CM_GoodTechnicalNoH_ID)" & ControlChars.CrLf
                 SqlText &= "AND (A.CM_MeasureUnit_ID = @CM_MeasureUnit_ID)" & ControlChars.CrLf
                 SqlText &= "AND (ISNULL(A.GN_PersonCategory_ID,-1) = @GN_PersonCategory_ID)" & ControlChars.CrLf
-                ' BETWEEN includes both ends. With an existing range of 10 to 20, a new range of
+                ' Both ends are inclusive. With an existing range of 10 to 20, a new range of
                 ' 20 to 30 counts as an overlap, because 20 falls inside 10 to 20.
-                SqlText &= "AND ((@QuantityFrom BETWEEN A.QuantityFrom AND A.QuantityTo) " & ControlChars.CrLf
-                SqlText &= "	OR (@QuantityTo BETWEEN A.QuantityFrom AND A.QuantityTo))" & ControlChars.CrLf
+                SqlText &= "AND ((@QuantityFrom <= A.QuantityTo) " & ControlChars.CrLf
+                SqlText &= "	AND (@QuantityTo >= A.QuantityFrom))" & ControlChars.CrLf
                 SqlText &= "" & ControlChars.CrLf
 
                 Connection.Open()
