@@ -401,9 +401,9 @@ Public Class SL_SaleCenter
             Sql_Str &= "SELECT COUNT(*) " & vbCrLf
             Sql_Str &= "FROM SL_SaleCenter A" & vbCrLf
             Sql_Str &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Sql_Str &= "AND ((A.RowCode LIKE N'" & "' + @RowCode + '" & "')" & vbCrLf
-            Sql_Str &= "OR (A.RowCode LIKE N'" & "' + @RowCode_Farsi + '" & "')" & vbCrLf
-            Sql_Str &= "OR (A.RowCode LIKE N'" & "' + @RowCode_Arabic + '" & "'))" & vbCrLf
+            Sql_Str &= "AND ((A.RowCode = @RowCode)" & vbCrLf
+            Sql_Str &= "OR (A.RowCode = @RowCode_Farsi)" & vbCrLf
+            Sql_Str &= "OR (A.RowCode = @RowCode_Arabic))" & vbCrLf
             Sql_Str &= "AND (A.RowID <> @RowID)" & vbCrLf
             Sql_Str &= vbCrLf
 
@@ -467,9 +467,9 @@ Public Class SL_SaleCenter
             Sql_Str &= "SELECT COUNT(*) " & vbCrLf
             Sql_Str &= "FROM SL_SaleCenter A" & vbCrLf
             Sql_Str &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            Sql_Str &= "AND ((A.RowName LIKE N'" & "' + @RowName + '" & "')" & vbCrLf
-            Sql_Str &= "OR (A.RowName LIKE N'" & "' + @RowName_Farsi + '" & "')" & vbCrLf
-            Sql_Str &= "OR (A.RowName LIKE N'" & "' + @RowName_Arabic + '" & "'))" & vbCrLf
+            Sql_Str &= "AND ((A.RowName = @RowName)" & vbCrLf
+            Sql_Str &= "OR (A.RowName = @RowName_Farsi)" & vbCrLf
+            Sql_Str &= "OR (A.RowName = @RowName_Arabic))" & vbCrLf
             Sql_Str &= "AND (A.RowID <> @RowID)" & vbCrLf
             Sql_Str &= vbCrLf
 
