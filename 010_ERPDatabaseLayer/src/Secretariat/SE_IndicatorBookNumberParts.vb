@@ -498,7 +498,7 @@ Public Class SE_IndicatorBookNumberParts
         Dim RowID_ As Long = CLng(Validating.GetNumericValue(Tbl.Rows(Rindex)(RowID), -1))
         Dim MainValue_ As String = CStr(Validating.GetStringValue(Tbl.Rows(Rindex)(MainValue), ""))
         Dim IsAutoNumber_ As Boolean = CBool(Validating.GetBooleanValue(Tbl.Rows(Rindex)(IsAutoNumber), False))
-        Dim NewValue_ As String = ""
+        Dim NewValue_ As String = MainValue_
         '---------------------------------------------------------------
         If IsAutoNumber_ Then
           '-------------
@@ -507,7 +507,7 @@ Public Class SE_IndicatorBookNumberParts
             If IsAutoNumber_ Then
               NewValue += 1
             End If
-            NewValue_ &= NewValue.ToString()
+            NewValue_ = NewValue.ToString()
           End If
           '-------------   
           Dim Str_Update As String = ""
