@@ -65,6 +65,7 @@ Namespace Security
             Catch ex As System.Data.SqlClient.SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ex))
             Catch ex As Exception
+                Throw
             Finally
                 cm.Dispose()
                 ds.Dispose()
@@ -112,6 +113,7 @@ Namespace Security
             Catch ex As System.Data.SqlClient.SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ex))
             Catch ex As Exception
+                Throw
             Finally
                 cm.Dispose()
                 da.Dispose()
