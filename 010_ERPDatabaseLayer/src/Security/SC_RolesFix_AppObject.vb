@@ -117,9 +117,13 @@ Public Class SC_RolesFix_AppObject
             Result = True
 
         Catch ex As SqlException
-
+            Err_.ErrDesc = ex.Message
+            Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(ex.ErrorCode)
+            Err_.ErrRutine = ClassFullName_ & "Delete_"
         Catch ex As Exception
-
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
+            Err_.ErrRutine = ClassFullName_ & "Delete_"
         Finally
             Cmd.Dispose()
         End Try
@@ -155,9 +159,13 @@ Public Class SC_RolesFix_AppObject
             Result = True
 
         Catch ex As SqlException
-
+            Err_.ErrDesc = ex.Message
+            Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(ex.ErrorCode)
+            Err_.ErrRutine = ClassFullName_ & "Delete_Menue"
         Catch ex As Exception
-
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
+            Err_.ErrRutine = ClassFullName_ & "Delete_Menue"
         Finally
             Cmd.Dispose()
         End Try
@@ -343,7 +351,7 @@ Public Class SC_RolesFix_AppObject
              ByVal SC_Fix_AppObject_ID_ As Integer _
              ) As Long
 
-        Dim Result As Long = 1
+        Dim Result As Long = -1
 
         Dim Cn As New SqlConnection(PublicVariables.CnString)
         Dim Cmd As New SqlCommand
