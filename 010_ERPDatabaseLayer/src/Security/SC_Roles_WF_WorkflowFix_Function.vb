@@ -88,7 +88,13 @@ Namespace Security
                 Cmd.ExecuteNonQuery()
                 Res = True
             Catch SqlExc As SqlException
+                Err_.ErrDesc = SqlExc.Message
+                Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(SqlExc.ErrorCode)
+                Err_.ErrRutine = ClassFullName_ & "Insert_"
             Catch ex As Exception
+                Err_.ErrDesc = ex.Message
+                Err_.ErrNumber = CStr(Information.Err.Number)
+                Err_.ErrRutine = ClassFullName_ & "Insert_"
             Finally
                 Cmd.Dispose()
             End Try
@@ -110,7 +116,13 @@ Namespace Security
                 Cmd.ExecuteNonQuery()
                 Res = True
             Catch SqlExc As SqlException
+                Err_.ErrDesc = SqlExc.Message
+                Err_.ErrNumber = CStr(Information.Err.Number) & "/" & CStr(SqlExc.ErrorCode)
+                Err_.ErrRutine = ClassFullName_ & "Delete_"
             Catch ex As Exception
+                Err_.ErrDesc = ex.Message
+                Err_.ErrNumber = CStr(Information.Err.Number)
+                Err_.ErrRutine = ClassFullName_ & "Delete_"
             Finally
                 Cmd.Dispose()
             End Try
@@ -141,7 +153,7 @@ Namespace Security
             Catch SqlExc As SqlException
                 ErrSql(GetFarsiException(SqlExc))
             Catch ex As Exception
-
+                Throw
             Finally
                 Cmd.Dispose()
                 Dataset_temp.Dispose()
@@ -208,7 +220,7 @@ Namespace Security
             Catch SqlExc As SqlException
                 ErrSql(GetFarsiException(SqlExc))
             Catch ex As Exception
-
+                Throw
             Finally
                 Cmd.Dispose()
                 Adapter.Dispose()
