@@ -273,7 +273,7 @@ Public Class SC_UserInfoFinancialYear
 #Region "Get RowID"
     Public Function Get_RowID(ByVal AC_FinancialYear_ID_ As Long,
                               ByVal SC_UserInfo_ID_ As Long) As Long
-        Dim RowID_ As Long = 1
+        Dim RowID_ As Long = -1
         Dim Conn_ As New SqlConnection(PublicVariables.CnString)
         Dim Cmd_ As New SqlCommand
         Try
