@@ -227,7 +227,7 @@ Namespace Security
             End Try
         End Function
         Public Function Get_RowID(ByVal GN_Company_ID_ As Int64, ByVal SC_UserInfo_ID_ As Int64) As Int64
-            Get_RowID = 1
+            Get_RowID = -1
             Dim Cn As New SqlConnection(PublicVariables.CnString)
             Dim Cmd As New SqlCommand
 
