@@ -201,10 +201,12 @@ Public Class SC_UserInfoRestrictedBN_Account
             Err_.ErrDesc = ex.Message
             Err_.ErrNumber = Err().Number & "/" & ex.ErrorCode
             Err_.ErrRutine = ClassFullName_ & "IsAccess_"
+            IsAccess = False
         Catch ex As Exception
             Err_.ErrDesc = Err().Description
             Err_.ErrNumber = Err().Number
             Err_.ErrRutine = ClassFullName_ & "IsAccess_"
+            IsAccess = False
         Finally
             Cm = Nothing
             If (Cnn.State = ConnectionState.Open) Then
