@@ -296,7 +296,7 @@ Public Class SC_UserInfoRestrictions
         Return Out_
     End Function
     Public Function Get_RowID(SC_Fix_Restriction_ID_ As Long, SC_UserInfo_ID_ As Long) As Long
-        Dim Out_ As Long = 1
+        Dim Out_ As Long = -1
         Dim Cn_ As New SqlConnection(CnString)
         Dim Cmd_ As New SqlCommand
 
