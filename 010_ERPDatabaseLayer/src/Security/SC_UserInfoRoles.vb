@@ -106,7 +106,13 @@ Namespace Security
                 SQL_Command.ExecuteNonQuery()
                 DB_OK = True
             Catch sqlExp As SqlException
+                Err_.ErrDesc = sqlExp.Message
+                Err_.ErrNumber = Err.Number & "/" & sqlExp.ErrorCode
+                Err_.ErrRutine = ClassFullName_ & "Delete_"
             Catch expt As Exception
+                Err_.ErrDesc = Err.Description
+                Err_.ErrNumber = Err.Number
+                Err_.ErrRutine = ClassFullName_ & "Delete_"
             Finally
                 SQL_Command.Dispose()
             End Try
@@ -303,7 +309,7 @@ Namespace Security
 
 
         Public Function Get_RowID(ByVal SC_Roles_ID_ As Int64, ByVal SC_UserInfo_ID_ As Int64) As Int64
-            Dim RowID_ As Int64 = 1
+            Dim RowID_ As Int64 = -1
             Dim SQL_Connection As New SqlClient.SqlConnection(CnString)
             Dim SQL_Command As New SqlClient.SqlCommand
             Try
