@@ -126,10 +126,16 @@ Public Class SharedSQL
         Catch Ex_SqlException As System.Data.SqlClient.SqlException
 
             PublicVariables.Err_.ErrDesc = Ex_SqlException.Message
+            PublicVariables.Err_.ErrNumber = Err.Number & "/" & Ex_SqlException.ErrorCode
+            PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_As_DataTable"
+            Throw
 
         Catch ex As Exception
 
             PublicVariables.Err_.ErrDesc = ex.Message
+            PublicVariables.Err_.ErrNumber = Err.Number
+            PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_As_DataTable"
+            Throw
 
         Finally
             SQEL_Sentence.Dispose()
