@@ -394,7 +394,7 @@ Public Class TR_BankTransactionType
     End Function
     '---
     Public Function Get_RowID_By_FixRecordID(ByVal FixRecordID_ As String) As Int64
-        Dim Result As Int64 = 1
+        Dim Result As Int64 = -1
 
         Dim Connection As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim Command As New SqlClient.SqlCommand
