@@ -248,7 +248,17 @@ Namespace Security
                 Result_ = True
 
             Catch SqlExc As SqlClient.SqlException
+                With PublicVariables.Err_
+                    .ErrDesc = SqlExc.Message
+                    .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
+                    .ErrRutine = ClassFullName_ & "Insert_"
+                End With
             Catch Exc As Exception
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "Insert_"
+                End With
             Finally
                 Cmd_.Dispose()
             End Try
@@ -430,7 +440,7 @@ Namespace Security
             Catch SqlExp As SqlClient.SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExp))
             Catch UnknownExp As Exception
-
+                Throw
             Finally
                 MyCmd.Dispose()
                 MyDa.Dispose()
@@ -556,7 +566,11 @@ Namespace Security
             Catch SqlExc As SqlClient.SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExc))
             Catch UnknownExp As Exception
-
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "IsUnique_RowName"
+                End With
             Finally
                 Cmd_.Dispose()
                 If Cn_.State = ConnectionState.Open Then
