@@ -65,6 +65,7 @@ Public Class SC_Fix_FieldValueChangeHistoryTables
         Catch ex As SqlClient.SqlException
             WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ex))
         Catch ex As Exception
+            Throw
         Finally
 
             cmd.Dispose()

@@ -64,7 +64,7 @@ Public Class SC_Fix_Restriction
             Msg.ErrSql(Msg.GetFarsiException(ex_))
 
         Catch ex As Exception
-
+            Throw
         Finally
             SQL_.Dispose()
             DataSet_.Dispose()
@@ -111,7 +111,7 @@ Public Class SC_Fix_Restriction
             Msg.ErrSql(Msg.GetFarsiException(ex_))
 
         Catch ex As Exception
-
+            Throw
         Finally
             SQL_.Dispose()
             DataAdapter.Dispose()

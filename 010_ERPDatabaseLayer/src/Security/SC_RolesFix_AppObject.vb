@@ -200,7 +200,7 @@ Public Class SC_RolesFix_AppObject
         Catch ex As SqlException
             ErrSql(GetFarsiException(ex))
         Catch ex As Exception
-
+            Throw
         Finally
             Cmd.Dispose()
             DS.Dispose()
@@ -274,7 +274,7 @@ Public Class SC_RolesFix_AppObject
         Catch ex As SqlException
             ErrSql(GetFarsiException(ex))
         Catch ex As Exception
-
+            Throw
         Finally
             Cmd.Dispose()
             DA.Dispose()

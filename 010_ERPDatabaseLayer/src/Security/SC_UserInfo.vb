@@ -505,7 +505,7 @@ Namespace Security
             Catch SqlExp As SqlClient.SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExp))
             Catch UnknownExp As Exception
-
+                Throw
             Finally
                 MyCmd.Dispose()
                 MyDa.Dispose()

@@ -142,6 +142,7 @@ Namespace Security
             Catch sqlExp As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(sqlExp))
             Catch expt As Exception
+                Throw
             Finally
                 SQL_Command.Dispose()
                 DT.Dispose()
@@ -198,6 +199,7 @@ Namespace Security
             Catch sqlExp As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(sqlExp))
             Catch expt As Exception
+                Throw
             Finally
                 SQL_Command.Dispose()
                 SQL_Adapter.Dispose()
@@ -256,6 +258,7 @@ Namespace Security
             Catch sqlExp As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(sqlExp))
             Catch expt As Exception
+                Throw
             Finally
                 SQL_Command.Dispose()
                 SQL_Adapter.Dispose()
