@@ -294,7 +294,17 @@ Namespace Security
                 Result_ = True
 
             Catch SqlExc As SqlClient.SqlException
+                With PublicVariables.Err_
+                    .ErrDesc = SqlExc.Message
+                    .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
+                    .ErrRutine = ClassFullName_ & "Update_"
+                End With
             Catch Exc As Exception
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "Update_"
+                End With
             Finally
                 Cmd_.Dispose()
             End Try
@@ -324,7 +334,17 @@ Namespace Security
                 Result_ = True
 
             Catch SqlExc As SqlClient.SqlException
+                With PublicVariables.Err_
+                    .ErrDesc = SqlExc.Message
+                    .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
+                    .ErrRutine = ClassFullName_ & "Update_Password"
+                End With
             Catch Exc As Exception
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "Update_Password"
+                End With
             Finally
                 Cmd_.Dispose()
             End Try
@@ -354,7 +374,17 @@ Namespace Security
                 Result_ = True
 
             Catch SqlExc As SqlClient.SqlException
+                With PublicVariables.Err_
+                    .ErrDesc = SqlExc.Message
+                    .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
+                    .ErrRutine = ClassFullName_ & "Update_SecondPassword"
+                End With
             Catch Exc As Exception
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "Update_SecondPassword"
+                End With
             Finally
                 Cmd_.Dispose()
             End Try
@@ -380,7 +410,17 @@ Namespace Security
                 Result_ = True
 
             Catch SqlExc As SqlClient.SqlException
+                With PublicVariables.Err_
+                    .ErrDesc = SqlExc.Message
+                    .ErrNumber = Err.Number & "/" & SqlExc.ErrorCode
+                    .ErrRutine = ClassFullName_ & "Delete_"
+                End With
             Catch Exc As Exception
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "Delete_"
+                End With
             Finally
                 Cmd_.Dispose()
             End Try
