@@ -334,7 +334,9 @@ Public Class SC_RolesFix_AppObject
         Catch ex As SqlException
             ErrSql(GetFarsiException(ex))
         Catch ex As Exception
-
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
+            Err_.ErrRutine = ClassFullName_ & "IsUnique_Roles_ID"
         Finally
             Cmd.Dispose()
             If Cn.State = ConnectionState.Open Then
@@ -385,7 +387,9 @@ Public Class SC_RolesFix_AppObject
         Catch ex As SqlException
             ErrSql(GetFarsiException(ex))
         Catch ex As Exception
-
+            Err_.ErrDesc = Information.Err.Description
+            Err_.ErrNumber = CStr(Information.Err.Number)
+            Err_.ErrRutine = ClassFullName_ & "Get_RowID"
         Finally
             Cmd = Nothing
             If Cn.State = ConnectionState.Open Then

@@ -275,6 +275,9 @@ Namespace Security
             Catch SqlExc As SqlException
                 ErrSql(GetFarsiException(SqlExc))
             Catch ex As Exception
+                Err_.ErrDesc = Information.Err.Description
+                Err_.ErrNumber = CStr(Information.Err.Number)
+                Err_.ErrRutine = ClassFullName_ & "IsUnique_Roles_ID"
             Finally
                 Cmd.Dispose()
 

@@ -669,7 +669,11 @@ Namespace Security
             Catch SqlExc As SqlClient.SqlException
                 WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExc))
             Catch UnknownExp As Exception
-
+                With PublicVariables.Err_
+                    .ErrDesc = Err.Description
+                    .ErrNumber = Err.Number
+                    .ErrRutine = ClassFullName_ & "IsUnique_UserLoginName"
+                End With
             Finally
                 Cmd_.Dispose()
                 If Cn_.State = ConnectionState.Open Then

@@ -303,6 +303,9 @@ Namespace Security
             Catch sqlExp As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(sqlExp))
             Catch expt As Exception
+                Err_.ErrDesc = Err.Description
+                Err_.ErrNumber = Err.Number
+                Err_.ErrRutine = ClassFullName_ & "IsUnique_UserInfo_ID"
             Finally
                 SQL_Command.Dispose()
                 If SQL_Connection.State = ConnectionState.Open Then SQL_Connection.Close()
@@ -340,6 +343,9 @@ Namespace Security
             Catch sqlExp As SqlException
                 Msg.ErrSql(Msg.GetFarsiException(sqlExp))
             Catch expt As Exception
+                Err_.ErrDesc = Err.Description
+                Err_.ErrNumber = Err.Number
+                Err_.ErrRutine = ClassFullName_ & "Get_RowID"
             Finally
                 SQL_Command = Nothing
                 If SQL_Connection.State = ConnectionState.Open Then SQL_Connection.Close()
