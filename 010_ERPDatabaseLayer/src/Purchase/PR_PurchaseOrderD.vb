@@ -216,7 +216,7 @@ Public Class PR_PurchaseOrderD
 
     Public Function Update_FDateNeed(ByVal RowID_ As Long, ByVal FDateNeed_ As String) As Boolean
         Update_FDateNeed = False
-        Dim Sql_ As New SqlCommand
+        Dim Sql_ As SqlCommand = Nothing
 
         Try
             Dim Columns_() As Object = {FDateNeed}
@@ -244,6 +244,8 @@ Public Class PR_PurchaseOrderD
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_FDateNeed"
             End With
+        Finally
+            If Sql_ IsNot Nothing Then Sql_.Dispose()
         End Try
     End Function
 
