@@ -59,7 +59,7 @@ Public Class AC_AcceptDocH
 
   Public Function Insert_(ByVal AC_DocH_ID_ As Int64, ByVal AC_AcceptDocLevel_ID_ As Int32, ByVal RowDesc_ As String, ByVal UniqueIdentifierValue_ As String) As Boolean
     Insert_ = False
-    Dim Command_ As New SqlClient.SqlCommand
+    Dim Command_ As SqlClient.SqlCommand = Nothing
     Try
       Dim GN_Company_ID_ As Int32 = PublicVariables.CurrentCompanyInfo_.RowID
       Dim AC_FinancialYear_ID_ As Int32 = PublicVariables.CurrentFinancialYearInfo_.RowID
@@ -92,6 +92,7 @@ Public Class AC_AcceptDocH
         .ErrRutine = "ERP_DatabaseLayer.Accounting.AC_AcceptDocH.Insert_"
       End With
     Finally
+      If Command_ IsNot Nothing Then Command_.Dispose()
     End Try
 
   End Function

@@ -97,7 +97,7 @@ Public Class AC_DocD
                             , ByVal Control_Account_In_LastLevel_ As Boolean _
                             ) As Boolean
         Insert_ = False
-        Dim cm As New SqlClient.SqlCommand
+        Dim cm As SqlClient.SqlCommand = Nothing
         Try
             If Control_Account_In_LastLevel_ = True Then
                 Dim AC_AccountTree As New AC_AccountTree
@@ -154,7 +154,7 @@ Public Class AC_DocD
         Catch ex As SqlClient.SqlException
             ErrSql(GetFarsiException(ex))
         Finally
-
+            If cm IsNot Nothing Then cm.Dispose()
         End Try
     End Function
     Public Function INSERT_INTO_SELECT_FROM(ByVal TableName_INSERT_ As String, ByVal TableName_SELECT_ As String, ByVal AC_DocH_ID_SELECT_ As Long, ByVal AC_DocH_ID_INSERT_ As Long) As Boolean
@@ -200,7 +200,7 @@ Public Class AC_DocD
                 .ErrRutine = ClassFullName_ & "INSERT_INTO_SELECT_FROM"
             End With
         Finally
-            cm = Nothing
+            cm.Dispose()
 
         End Try
     End Function

@@ -182,7 +182,7 @@ Namespace Accounting
                                 , ByVal RowDesc_ As String, ByVal UniqueIdentifierValue_ As String) As Boolean
 
             Dim R As Boolean = False
-            Dim CMD As New SqlClient.SqlCommand
+            Dim CMD As SqlClient.SqlCommand = Nothing
 
             Try
                 Dim MDate_ As Date = WelmeviaLibrary.FarsiDate.En_Date(FDate_)
@@ -231,7 +231,7 @@ Namespace Accounting
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.Insert_"
             Finally
-
+                If CMD IsNot Nothing Then CMD.Dispose()
             End Try
 
             Return R
@@ -289,7 +289,7 @@ Namespace Accounting
                 Err_.ErrNumber = Err.Number
                 Err_.ErrRutine = "ERP_DatabaseLayer.Accounting.AC_DocH.INSERT_INTO_SELECT_FROM"
             Finally
-                CMD = Nothing
+                CMD.Dispose()
             End Try
 
             Return R

@@ -64,7 +64,7 @@ Public Class BN_AccountBalanceCoefficient
     Public Function Insert_(ByVal FromPrice_ As Decimal, ByVal ToPrice_ As Decimal, ByVal FromDays_ As Integer, ByVal ToDays_ As Integer _
                             , ByVal Coefficient_ As Integer, ByVal RowDesc_ As String, ByVal UniqueIdentifierValue_ As String) As Boolean
         Dim RetVal As Boolean = False
-        Dim command_ As New SqlCommand
+        Dim command_ As SqlCommand = Nothing
         Try
             Dim GN_CompanyVal_ As Integer = PublicVariables.CurrentCompanyInfo_.RowID
             Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
@@ -92,6 +92,8 @@ Public Class BN_AccountBalanceCoefficient
             _Err.ErrDesc = ex.Message
             _Err.ErrNumber = Err.Number
             _Err.ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountBalanceCoefficient.Insert_"
+        Finally
+            If command_ IsNot Nothing Then command_.Dispose()
         End Try
         Return RetVal
     End Function
@@ -99,7 +101,7 @@ Public Class BN_AccountBalanceCoefficient
     Public Function Update_(ByVal RowID_ As Long, ByVal FromPrice_ As Decimal, ByVal ToPrice_ As Decimal, ByVal FromDays_ As Integer, ByVal ToDays_ As Integer _
                             , ByVal Coefficient_ As Integer, ByVal RowDesc_ As String) As Boolean
         Dim RetVal As Boolean = False
-        Dim command_ As New SqlCommand
+        Dim command_ As SqlCommand = Nothing
         Try
             Dim UpdatedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
             Dim FDateUpdate_ As String = WelmeviaLibrary.FarsiDate.strFarsiDate
@@ -131,6 +133,8 @@ Public Class BN_AccountBalanceCoefficient
             _Err.ErrDesc = ex.Message
             _Err.ErrNumber = Err.Number
             _Err.ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountBalanceCoefficient.Update_"
+        Finally
+            If command_ IsNot Nothing Then command_.Dispose()
         End Try
         Return RetVal
     End Function

@@ -178,7 +178,7 @@ Leave_Function:
                 .ErrNumber = Err.Number
             End With
         Finally
-            Insert_Command_ = Nothing
+            Insert_Command_.Dispose()
         End Try
 Leave_Function:
         Return functionReturnValue

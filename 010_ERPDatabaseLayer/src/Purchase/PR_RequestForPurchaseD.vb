@@ -266,7 +266,7 @@ ExitFunction:
                             , ByVal FDateNeed_ As String _
                             ) As Boolean
         Dim ReturnValue As Boolean = False
-        Dim Command As New SqlClient.SqlCommand
+        Dim Command As SqlClient.SqlCommand = Nothing
 
         Try
             Dim FN As Object() = {FDateNeed}
@@ -291,6 +291,8 @@ ExitFunction:
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_FDateNeed"
             End With
+        Finally
+            If Command IsNot Nothing Then Command.Dispose()
         End Try
         Return ReturnValue
     End Function
@@ -299,7 +301,7 @@ ExitFunction:
                             , ByVal NotAcceptedReason_ As String _
                             ) As Boolean
         Dim ReturnValue As Boolean = False
-        Dim Command As New SqlClient.SqlCommand
+        Dim Command As SqlClient.SqlCommand = Nothing
 
         Try
             Dim FN As Object() = {NotAccepted, NotAcceptedReason, QuantityAccepted}
@@ -324,13 +326,15 @@ ExitFunction:
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_NotAccepted"
             End With
+        Finally
+            If Command IsNot Nothing Then Command.Dispose()
         End Try
         Return ReturnValue
     End Function
     Public Function Update_QuantityAccepted_Or_NotAccepted_To_NULL(ByVal RowID_ As Long _
                         ) As Boolean
         Dim ReturnValue As Boolean = False
-        Dim Command As New SqlClient.SqlCommand
+        Dim Command As SqlClient.SqlCommand = Nothing
 
         Try
             Dim FN As Object() = {NotAccepted, NotAcceptedReason, QuantityAccepted}
@@ -355,6 +359,8 @@ ExitFunction:
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_QuantityAccepted_Or_NotAccepted_To_NULL"
             End With
+        Finally
+            If Command IsNot Nothing Then Command.Dispose()
         End Try
         Return ReturnValue
     End Function
@@ -362,7 +368,7 @@ ExitFunction:
                             , ByVal QuantityAccepted_ As Decimal _
                             ) As Boolean
         Dim ReturnValue As Boolean = False
-        Dim Command As New SqlClient.SqlCommand
+        Dim Command As SqlClient.SqlCommand = Nothing
 
         Try
             Dim FN As Object() = {QuantityAccepted, NotAccepted, NotAcceptedReason}
@@ -387,6 +393,8 @@ ExitFunction:
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_QuantityAccepted"
             End With
+        Finally
+            If Command IsNot Nothing Then Command.Dispose()
         End Try
         Return ReturnValue
     End Function

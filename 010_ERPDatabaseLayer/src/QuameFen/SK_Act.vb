@@ -99,7 +99,7 @@ Public Class SK_Act
                             ByVal UniqueIdentifierValue_ As String) As Boolean
 
         Dim RowsAffected As Boolean = False
-        Dim Command_ As SqlCommand = New SqlCommand()
+        Dim Command_ As SqlCommand = Nothing
         Try
             Dim GN_Company_ID_ As Integer = CInt(PublicVariables.CurrentCompanyInfo_.RowID)
             Dim InsertedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
@@ -145,6 +145,8 @@ Public Class SK_Act
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Insert_"
             End With
+        Finally
+            If Command_ IsNot Nothing Then Command_.Dispose()
         End Try
         Return RowsAffected
     End Function
@@ -161,7 +163,7 @@ Public Class SK_Act
                             ByVal AllowedUserLab_ As String, ByVal RowDesc_ As String) As Boolean
 
         Dim RowsAffected As Boolean = False
-        Dim Command_ As SqlCommand = New SqlCommand()
+        Dim Command_ As SqlCommand = Nothing
         Try
             Dim UpdatedBy_ As Integer = CInt(PublicVariables.CurrentUserInfo_.RowID)
             Dim FDateUpdate_ As String = FarsiDate.strFarsiDate
@@ -210,6 +212,8 @@ Public Class SK_Act
                 .ErrNumber = Err().Number
                 .ErrRutine = ClassFullName_ & "Update_"
             End With
+        Finally
+            If Command_ IsNot Nothing Then Command_.Dispose()
         End Try
         Return RowsAffected
     End Function

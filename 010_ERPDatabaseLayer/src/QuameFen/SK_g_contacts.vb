@@ -50,7 +50,7 @@ Public Class SK_g_contacts
     End Sub
     Public Function Insert_(Name_ As String, Organization_ As String, PhoneNum1_ As String, PhoneNum2_ As String, Fax_ As String, Address_ As String, Email_ As String, codeEghtesadi_ As String, Memo_ As String) As Boolean
         Dim ret As Boolean = False
-        Dim sqlCom As New SqlCommand
+        Dim sqlCom As SqlCommand = Nothing
 
         Try
 
@@ -76,13 +76,15 @@ Public Class SK_g_contacts
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Insert_"
             End With
+        Finally
+            If sqlCom IsNot Nothing Then sqlCom.Dispose()
         End Try
 
         Return ret
     End Function
     Public Function Update_(ID_ As Long, Name_ As String, Organization_ As String, PhoneNum1_ As String, PhoneNum2_ As String, Fax_ As String, Address_ As String, Email_ As String, codeEghtesadi_ As String, Memo_ As String) As Boolean
         Dim ret As Boolean = False
-        Dim sqlCom As New SqlCommand
+        Dim sqlCom As SqlCommand = Nothing
 
         Try
 
@@ -112,6 +114,8 @@ Public Class SK_g_contacts
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_"
             End With
+        Finally
+            If sqlCom IsNot Nothing Then sqlCom.Dispose()
         End Try
 
         Return ret

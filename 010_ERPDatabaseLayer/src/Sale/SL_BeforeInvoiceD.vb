@@ -585,6 +585,8 @@ Public Class SL_BeforeInvoiceD
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
             End With
+        Finally
+            SqlC.Dispose()
         End Try
 
     End Function

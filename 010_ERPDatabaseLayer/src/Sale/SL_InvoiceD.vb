@@ -632,6 +632,8 @@ Public Class SL_InvoiceD
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
             End With
+        Finally
+            Cmd.Dispose()
         End Try
 
         Return Result_

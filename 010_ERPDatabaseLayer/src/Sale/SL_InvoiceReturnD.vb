@@ -597,6 +597,8 @@ Public Class SL_InvoiceReturnD
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
             End With
+        Finally
+            cmd.Dispose()
         End Try
     End Function
 

@@ -517,13 +517,17 @@ Public Class SE_IndicatorBookNumberParts
           Str_Update &= "" & vbCrLf
           '---------------------------------------------------------------
           Dim Cmd As New SqlClient.SqlCommand()
-          Cmd.Connection = Connection_
-          Cmd.Transaction = Transaction_
-          Cmd.CommandType = CommandType.Text
-          Cmd.CommandText = Str_Update
-          Cmd.Parameters.AddWithValue("@RowID", RowID_)
-          Cmd.Parameters.AddWithValue("@MainValue", NewValue_)
-          Cmd.ExecuteNonQuery()
+          Try
+            Cmd.Connection = Connection_
+            Cmd.Transaction = Transaction_
+            Cmd.CommandType = CommandType.Text
+            Cmd.CommandText = Str_Update
+            Cmd.Parameters.AddWithValue("@RowID", RowID_)
+            Cmd.Parameters.AddWithValue("@MainValue", NewValue_)
+            Cmd.ExecuteNonQuery()
+          Finally
+            Cmd.Dispose()
+          End Try
         End If
       Next
       RetVal = True

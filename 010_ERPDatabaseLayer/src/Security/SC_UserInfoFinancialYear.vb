@@ -59,7 +59,7 @@ Public Class SC_UserInfoFinancialYear
 #Region "Insert"
     Public Function Insert_(ByVal AC_FinancialYear_ID_ As Long, ByVal SC_UserInfo_ID_ As Long) As Boolean
         Dim Retrieve_Boolean As Boolean = False
-        Dim Com As New SqlCommand
+        Dim Com As SqlCommand = Nothing
         Try
             Dim InsertedBy_ As Integer = PublicVariables.CurrentUserInfo_.RowID
 
@@ -84,6 +84,8 @@ Public Class SC_UserInfoFinancialYear
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Insert_"
 
+        Finally
+            If Com IsNot Nothing Then Com.Dispose()
         End Try
         Return Retrieve_Boolean
     End Function

@@ -51,7 +51,7 @@ Namespace Security
         Public Function Insert_(ByVal GN_Company_ID_ As Int64, _
                                       ByVal SC_UserInfo_ID_ As Int64) As Boolean
             Insert_ = False
-            Dim Cmd As New SqlCommand
+            Dim Cmd As SqlCommand = Nothing
             Try
                 Dim InsertedBy_ As Int32 = CInt(PublicVariables.CurrentUserInfo_.RowID)
                 Dim FDateInsert_ As String = FarsiDate.strFarsiDate
@@ -73,6 +73,8 @@ Namespace Security
                 PublicVariables.Err_.ErrDesc = ex.Message
                 PublicVariables.Err_.ErrNumber = CStr(Err.Number)
                 PublicVariables.Err_.ErrRutine = "ERP_DatabaseLayer.Taxi.SC_UserInfoGN_Company.Insert_"
+            Finally
+                If Cmd IsNot Nothing Then Cmd.Dispose()
             End Try
         End Function
         Public Function Delete_(ByVal RowID_ As Int64) As Boolean

@@ -62,7 +62,7 @@ Public Class SC_UserInfoRestrictions
 
     Public Function Insert_(SC_Fix_Restriction_ID_ As Long, SC_UserInfo_ID_ As Long) As Boolean
         Dim Out_ As Boolean = False
-        Dim Cmd_ As New SqlClient.SqlCommand
+        Dim Cmd_ As SqlClient.SqlCommand = Nothing
 
         Try
             Dim InsertedBy_ As Integer = CInt(CurrentUserInfo_.RowID)
@@ -100,6 +100,8 @@ Public Class SC_UserInfoRestrictions
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Insert_"
             End With
+        Finally
+            If Cmd_ IsNot Nothing Then Cmd_.Dispose()
         End Try
 
         Return Out_

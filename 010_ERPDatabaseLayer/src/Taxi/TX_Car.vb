@@ -74,7 +74,7 @@ Public Class TX_Car
                             ByVal UniqueIdentifierValue_ As String _
     ) As Boolean
         Insert_ = False
-        Dim SqlCommand_Insert As New SqlCommand()
+        Dim SqlCommand_Insert As SqlCommand = Nothing
         Try
             Dim RowCodeSort_ As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
             Dim GN_Company_ID_ As Int32 = CInt(CurrentCompanyInfo_.RowID)
@@ -134,6 +134,8 @@ Public Class TX_Car
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Insert_"
             End With
+        Finally
+            If SqlCommand_Insert IsNot Nothing Then SqlCommand_Insert.Dispose()
         End Try
     End Function
     Public Function Update_(ByVal RowID_ As Int64, _
@@ -150,7 +152,7 @@ Public Class TX_Car
                             ByVal RowDesc_ As String _
                             ) As Boolean
         Update_ = False
-        Dim SqlCommand_Update As New SqlCommand()
+        Dim SqlCommand_Update As SqlCommand = Nothing
         Try
             Dim RowCodeSort_ As String = ERP_Common.Common.Common.GetRowCodeSort(RowCode_, 10)
             Dim UpdatedBy_ As Integer = CInt(CurrentUserInfo_.RowID)
@@ -215,6 +217,8 @@ Public Class TX_Car
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Update_"
             End With
+        Finally
+            If SqlCommand_Update IsNot Nothing Then SqlCommand_Update.Dispose()
         End Try
     End Function
     Public Function Delete_(ByVal RowID_ As Int64) As Boolean

@@ -70,7 +70,7 @@ Public Class TX_CarDriverAuxiliary
 
         Dim Result_ As Boolean = False
 
-        Dim Sql_Command_ As New SqlCommand
+        Dim Sql_Command_ As SqlCommand = Nothing
 
         Try
 
@@ -116,6 +116,7 @@ Public Class TX_CarDriverAuxiliary
             End With
 
         Finally
+            If Sql_Command_ IsNot Nothing Then Sql_Command_.Dispose()
 
         End Try
 
@@ -129,7 +130,7 @@ Public Class TX_CarDriverAuxiliary
 
         Dim Result_ As Boolean = False
 
-        Dim Sql_Command_ As New SqlCommand
+        Dim Sql_Command_ As SqlCommand = Nothing
 
         Try
 
@@ -175,6 +176,7 @@ Public Class TX_CarDriverAuxiliary
             End With
 
         Finally
+            If Sql_Command_ IsNot Nothing Then Sql_Command_.Dispose()
 
         End Try
 
@@ -186,7 +188,7 @@ Public Class TX_CarDriverAuxiliary
 
         Dim Result_ As Boolean = False
 
-        Dim Sql_Command_ As New SqlCommand
+        Dim Sql_Command_ As SqlCommand = Nothing
 
         Try
 
@@ -232,6 +234,7 @@ Public Class TX_CarDriverAuxiliary
             End With
 
         Finally
+            If Sql_Command_ IsNot Nothing Then Sql_Command_.Dispose()
 
         End Try
 
@@ -243,7 +246,7 @@ Public Class TX_CarDriverAuxiliary
 
         Dim Result_ As Boolean = False
 
-        Dim Sql_Command_ As New SqlCommand
+        Dim Sql_Command_ As SqlCommand = Nothing
 
         Try
 
@@ -290,6 +293,7 @@ Public Class TX_CarDriverAuxiliary
             End With
 
         Finally
+            If Sql_Command_ IsNot Nothing Then Sql_Command_.Dispose()
 
         End Try
 

@@ -88,7 +88,7 @@ Namespace Taxi
 									) As Boolean
 			
 			Dim ExitValue As Boolean = False
-			Dim Obj_Command As New SqlCommand
+			Dim Obj_Command As SqlCommand = Nothing
 			
 			Try
 				#Region "Get Values And Validating"
@@ -153,6 +153,8 @@ Namespace Taxi
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Insert_"
                 End With
+			Finally
+				If Obj_Command IsNot Nothing Then Obj_Command.Dispose()
 			End Try
 
 			Return ExitValue
@@ -174,7 +176,7 @@ Namespace Taxi
 									) As Boolean
 
             Dim ExitValue As Boolean = False
-            Dim Obj_Command As New SqlCommand
+            Dim Obj_Command As SqlCommand = Nothing
 
             Try
                 Dim tmpUpdatedBy As Integer = CInt(CurrentUserInfo_.RowID)
@@ -238,6 +240,8 @@ Namespace Taxi
 					.ErrNumber = CStr(Err.Number)
 					.ErrRutine = ClassFullName_ & "Update_"
 				End With
+			Finally
+				If Obj_Command IsNot Nothing Then Obj_Command.Dispose()
 			End Try
 
 			Return ExitValue
@@ -248,7 +252,7 @@ Namespace Taxi
 											) As Boolean
 
             Dim ExitValue As Boolean = False
-            Dim Obj_Command As New SqlCommand
+            Dim Obj_Command As SqlCommand = Nothing
 
             Try
                 Dim tmpUpdatedBy As Integer = CInt(CurrentUserInfo_.RowID)
@@ -296,6 +300,8 @@ Namespace Taxi
 					.ErrNumber = CStr(Err.Number)
 					.ErrRutine = ClassFullName_ & "Update_IsCurrent"
 				End With
+			Finally
+				If Obj_Command IsNot Nothing Then Obj_Command.Dispose()
 			End Try
 
 			Return ExitValue
@@ -305,7 +311,7 @@ Namespace Taxi
 											  	 ) As Boolean
 
             Dim ExitValue As Boolean = False
-            Dim Obj_Command As New SqlCommand
+            Dim Obj_Command As SqlCommand = Nothing
 				
             Try
                 Dim tmpIsCurrent As Boolean = False
@@ -354,6 +360,8 @@ Namespace Taxi
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Update_IsCurrentToFalse"
                 End With
+            Finally
+                If Obj_Command IsNot Nothing Then Obj_Command.Dispose()
             End Try
 
             Return ExitValue

@@ -85,7 +85,7 @@ Public Class TX_Driver
 
         Dim RetBln As Boolean = False
 
-        Dim Cmd As New SqlCommand
+        Dim Cmd As SqlCommand = Nothing
 
         Try
 
@@ -126,6 +126,7 @@ Public Class TX_Driver
                 .ErrRutine = MethodName_
             End With
         Finally
+            If Cmd IsNot Nothing Then Cmd.Dispose()
         End Try
 
         Return RetBln
@@ -140,7 +141,7 @@ Public Class TX_Driver
         Const MethodName_ As String = ClassFullName_ & "Update_"
         Dim RetBln As Boolean = False
 
-        Dim Cmd As New SqlCommand
+        Dim Cmd As SqlCommand = Nothing
 
         Try
 
@@ -180,6 +181,7 @@ Public Class TX_Driver
                 .ErrRutine = MethodName_
             End With
         Finally
+            If Cmd IsNot Nothing Then Cmd.Dispose()
         End Try
 
         Return RetBln

@@ -264,7 +264,7 @@ Public Class WH_RequestFromWarehouseD
         End Try
     End Function
     Public Function Update_NotAccepted(ByVal RowID_ As Long, ByVal NotAcceptedReason_ As String) As Boolean
-        Dim Com_ As New SqlClient.SqlCommand
+        Dim Com_ As SqlClient.SqlCommand = Nothing
         Try
             Dim Field_() As Object = {	NotAccepted,
                                         NotAcceptedReason
@@ -288,10 +288,12 @@ Public Class WH_RequestFromWarehouseD
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Update_NotAccepted"
+        Finally
+            If Com_ IsNot Nothing Then Com_.Dispose()
         End Try
     End Function
     Public Function Update_NotAccepted_Cancel(ByVal RowID_ As Long) As Boolean
-        Dim Com_ As New SqlClient.SqlCommand
+        Dim Com_ As SqlClient.SqlCommand = Nothing
         Try
             Dim Field_() As Object = {	NotAccepted,
                                         NotAcceptedReason
@@ -315,6 +317,8 @@ Public Class WH_RequestFromWarehouseD
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Update_NotAccepted_Cancel"
+        Finally
+            If Com_ IsNot Nothing Then Com_.Dispose()
         End Try
     End Function
     Public Function Delete_(ByVal RowID_ As Long) As Boolean
