@@ -283,7 +283,7 @@ Namespace QuabeRen
 
                 SqlStr = ""
                 SqlStr += " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-                SqlStr += "SELECT ISNULL(MAX(CAST(V.RowCode AS FLOAT)),0) + 1" & vbCrLf
+                SqlStr += "SELECT ISNULL(MAX(CAST(CASE WHEN V.RowCode NOT LIKE '%[^0-9]%' THEN V.RowCode END AS FLOAT)),0) + 1" & vbCrLf
                 SqlStr += "FROM" & vbCrLf
                 SqlStr += "(" & vbCrLf
                 SqlStr += "SELECT A.RowCode" & vbCrLf
