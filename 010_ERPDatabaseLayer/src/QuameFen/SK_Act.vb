@@ -198,8 +198,9 @@ Public Class SK_Act
             Command_.Connection = Connection_
             Command_.Transaction = Transaction_
             Command_.Parameters.AddWithValue("@RowID", RowID_)
-            Command_.ExecuteNonQuery()
-            RowsAffected = True
+            If Command_.ExecuteNonQuery() > 0 Then
+                RowsAffected = True
+            End If
         Catch Ex As SqlException
             With PublicVariables.Err_
                 .ErrDesc = Ex.Message
