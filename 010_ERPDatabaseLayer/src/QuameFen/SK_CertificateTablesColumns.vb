@@ -835,7 +835,7 @@ Public Class SK_CertificateTablesColumns
                               , ByVal ColumnOrder_ As Int64 _
                               ) As Int64
         Dim MethodName As String = ClassFullName_ & "Get_RowID"
-        Dim Result As Int64 = 1
+        Dim Result As Int64 = -1
         Dim SQLCN As New SqlConnection(PublicVariables.CnString)
         Dim SQLC As New SqlCommand
         Try
@@ -859,7 +859,7 @@ Public Class SK_CertificateTablesColumns
                 .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@SK_CertificateTables_ID", SK_CertificateTables_ID_)
                 .Parameters.AddWithValue("@ColumnOrder", ColumnOrder_)
-                Result = CLng(WelmeviaValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, 1))
+                Result = CLng(WelmeviaValidation.Validating.GetNumericValue(SQLC.ExecuteScalar, -1))
             End With
         Catch ex As SqlException
             With PublicVariables.Err_
