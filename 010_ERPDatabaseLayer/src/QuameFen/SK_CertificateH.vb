@@ -274,9 +274,9 @@ Public Class SK_CertificateH
             Cmd.Connection = Connection_
             Cmd.Transaction = Transaction_
             Cmd.Parameters.AddWithValue("@RowID", RowID_)
-            Cmd.ExecuteNonQuery()
-
-            MustReturn = True
+            If Cmd.ExecuteNonQuery() > 0 Then
+                MustReturn = True
+            End If
 
         Catch SQLExp As SqlClient.SqlException
             Err_.ErrDesc = SQLExp.Message

@@ -133,9 +133,7 @@ Public Class SK_CertificateHReference
             MyCms.Connection = Connection_
             MyCms.Transaction = Transaction_
             MyCms.Parameters.AddWithValue("@RowID", RowID_)
-            MyCms.ExecuteNonQuery()
-
-            Result_ = True
+            If MyCms.ExecuteNonQuery() > 0 Then Result_ = True
 
         Catch sqlExc As SqlException
             Err_.ErrDesc = sqlExc.Message

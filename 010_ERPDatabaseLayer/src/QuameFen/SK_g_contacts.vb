@@ -100,8 +100,7 @@ Public Class SK_g_contacts
 
             sqlCom.Parameters.AddWithValue("@ID", ID_)
 
-            sqlCom.ExecuteNonQuery()
-            ret = True
+            If sqlCom.ExecuteNonQuery() > 0 Then ret = True
         Catch SqlExp As SqlException
             With PublicVariables.Err_
                 .ErrDesc = SqlExp.Message

@@ -203,8 +203,9 @@ Public Class TX_Car
             SqlCommand_Update.Transaction = Transaction_
             SqlCommand_Update.Parameters.AddWithValue("@" & RowID, RowID_)
 
-            SqlCommand_Update.ExecuteNonQuery()
-            Update_ = True
+            If SqlCommand_Update.ExecuteNonQuery() > 0 Then
+                Update_ = True
+            End If
         Catch SqlException_ As SqlException
             With Err_
                 .ErrDesc = SqlException_.Message

@@ -155,9 +155,9 @@ Public Class TX_CarDriverAuxiliary
 
             Sql_Command_.Parameters.AddWithValue("@RowID", RowID_)
 
-            Sql_Command_.ExecuteNonQuery()
-
-            Result_ = True
+            If Sql_Command_.ExecuteNonQuery() > 0 Then
+                Result_ = True
+            End If
 
         Catch ex As SqlException
 

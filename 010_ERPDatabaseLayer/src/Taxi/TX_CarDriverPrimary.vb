@@ -225,9 +225,9 @@ Namespace Taxi
                 Obj_Command.Transaction = Transaction_
                 Obj_Command.Parameters.AddWithValue("@RowID", RowID_)
 
-                Obj_Command.ExecuteNonQuery()
-				
-				ExitValue = True
+				If Obj_Command.ExecuteNonQuery() > 0 Then
+					ExitValue = True
+				End If
             Catch Ex As SqlException
                 With Err_
                     .ErrDesc = Ex.Message

@@ -164,9 +164,9 @@ Public Class TX_Driver
             Cmd.Transaction = Transaction_
             Cmd.Parameters.AddWithValue("@RowID", RowID_)
 
-            Cmd.ExecuteNonQuery()
-
-            RetBln = True
+            If Cmd.ExecuteNonQuery() > 0 Then
+                RetBln = True
+            End If
 
         Catch ex As SqlException
             With ERP_Common.PublicVariables.Err_
