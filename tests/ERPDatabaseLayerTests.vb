@@ -431,4 +431,57 @@ Public Class ERPDatabaseLayerTests
         Assert.False(New GN_City().IsUnique_RowName("abc", 990001, -1))
     End Sub
 
+    ' An input letter of the years 1400-1409 is saved with the number Get_New_LetterNo gives (030001 as the
+    ' number 30001, without its leading zero): the next letter of the year follows it.
+    <Fact>
+    Public Sub SK_InputLetter_Get_New_LetterNo_FollowsTheLastLetterOfTheYear()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim FDate_ As String = PublicVariables.FDate_Server
+        PublicVariables.FDate_Server = "1403/05/12"
+        Try
+            Dim LetterNo_ As Long = New ERP_DatabaseLayer.QuameFen.SK_InputLetter().Get_New_LetterNo()
+            Assert.Equal(30001L, LetterNo_)
+            Using c As New SqlConnection(PublicVariables.CnString)
+                c.Open()
+                Dim Tr_ = c.BeginTransaction()
+                Assert.True(New ERP_DatabaseLayer.QuameFen.SK_InputLetter(Tr_, c).Insert_(-1, -1, "s", "1403/05/12", CStr(LetterNo_), "", "", "", Functions.Get_UniqueIdentifier().ToString), PublicVariables.Err_.ErrDesc)
+                Tr_.Commit()
+            End Using
+            Assert.Equal(30002L, New ERP_DatabaseLayer.QuameFen.SK_InputLetter().Get_New_LetterNo())
+        Finally
+            PublicVariables.FDate_Server = FDate_
+        End Try
+    End Sub
+
+    ' A certificate table's value row or column looked up by an order that has none: -1, not a row id.
+    <Fact>
+    Public Sub SK_Certificate_Get_RowID_IsMinusOneWhenNotFound()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Id_ = CLng(TestDatabase.Scalar(PublicVariables.CnString, "INSERT INTO SK_CertificateTablesValues (GN_Company_ID, SK_CertificateTablesColumns_ID, RowOrder) VALUES (1, 990002, 2); SELECT SCOPE_IDENTITY()"))
+        Assert.Equal(Id_, New ERP_DatabaseLayer.QuameFen.SK_CertificateTablesValues().Get_RowID(990002, 2))
+        Assert.Equal(-1L, New ERP_DatabaseLayer.QuameFen.SK_CertificateTablesValues().Get_RowID(990002, 1))
+        Assert.Equal(-1L, New ERP_DatabaseLayer.QuameFen.SK_CertificatePatternTablesValues().Get_RowID(990002, 1))
+        Assert.Equal(-1L, New ERP_DatabaseLayer.QuameFen.SK_CertificateTablesColumns().Get_RowID(990002, 1))
+        Assert.Equal("", PublicVariables.Err_.ErrDesc)
+    End Sub
+
+    ' An act edited after another user deleted it: Update_ changes no row and says so, as Delete_ does.
+    <Fact>
+    Public Sub SK_Act_Update_FailsForADeletedRow()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Id_ = CLng(TestDatabase.Scalar(PublicVariables.CnString, "INSERT INTO SK_Act (GN_Company_ID, RowName) VALUES (1, N'a'); SELECT SCOPE_IDENTITY()"))
+        Dim Update_ = Function() As Boolean
+                          Using c As New SqlConnection(PublicVariables.CnString)
+                              c.Open()
+                              Dim Tr_ = c.BeginTransaction()
+                              Dim Done_ = New ERP_DatabaseLayer.QuameFen.SK_Act(Tr_, c).Update_(Id_, "b", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "")
+                              Tr_.Commit()
+                              Return Done_
+                          End Using
+                      End Function
+        Assert.True(Update_(), PublicVariables.Err_.ErrDesc)
+        TestDatabase.Scalar(PublicVariables.CnString, "DELETE FROM SK_Act WHERE RowID = " & Id_)
+        Assert.False(Update_())
+    End Sub
+
 End Class
