@@ -194,7 +194,26 @@ Namespace QuameFen
             Try
 
                 Dim SelectQuery_ As String = ""
-                SelectQuery_ &= "SELECT COUNT(*) AS CountRecords" & vbCrLf
+                SelectQuery_ &= "SELECT A.RowID" & vbCrLf
+                SelectQuery_ &= ",A.ItemNo" & vbCrLf
+                SelectQuery_ &= ",A.ItemName" & vbCrLf
+                SelectQuery_ &= ",A.Calibration" & vbCrLf
+                SelectQuery_ &= ",A.Test" & vbCrLf
+                SelectQuery_ &= ",A.Repair" & vbCrLf
+                SelectQuery_ &= ",A.ApproximateFDateOfReturnItem" & vbCrLf
+                SelectQuery_ &= ",A.IsAssignedToSpecialist" & vbCrLf
+                SelectQuery_ &= ",A.AssignedToSpecialistFDate" & vbCrLf
+                SelectQuery_ &= ",A.IsOutsourc" & vbCrLf
+                SelectQuery_ &= ",A.OutsourcingFDate" & vbCrLf
+                SelectQuery_ &= ",RH.ReceiptFDate" & vbCrLf
+                SelectQuery_ &= ",DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE()) as DaysAfterReturnDays" & vbCrLf
+                SelectQuery_ &= ",P.RowCode AS GN_Person_GN_Fix_PersonType_ID_C" & vbCrLf
+                SelectQuery_ &= ",P.RowName AS GN_Person_GN_Fix_PersonType_ID_N" & vbCrLf
+                SelectQuery_ &= ",CH.CertificateNo" & vbCrLf
+                SelectQuery_ &= ",CH.IsFinish" & vbCrLf
+                SelectQuery_ &= ",SIH.DocNo" & vbCrLf
+                SelectQuery_ &= ",SIH.InvoiceFDate" & vbCrLf
+                SelectQuery_ &= ",SIH.CanDeliver" & vbCrLf
                 SelectQuery_ &= "FROM SK_ReceiptD A" & vbCrLf
                 SelectQuery_ &= "LEFT JOIN SK_ReceiptH RH ON A.SK_ReceiptH_ID = RH.RowID" & vbCrLf
                 SelectQuery_ &= "LEFT JOIN GN_Person_GN_Fix_PersonType PFPT ON RH.GN_Person_GN_Fix_PersonType_ID = PFPT.RowID" & vbCrLf
@@ -213,7 +232,7 @@ Namespace QuameFen
                 '-------------------------- Complete Query
                 Dim CompleteQuery_ As String = ""
                 CompleteQuery_ &= " SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED; " & vbCrLf
-                CompleteQuery_ &= "SELECT * FROM " & vbCrLf
+                CompleteQuery_ &= "SELECT COUNT(*) AS CountRecords FROM " & vbCrLf
                 CompleteQuery_ &= "(" & SelectQuery_ & ")Q" & vbCrLf
                 CompleteQuery_ &= "WHERE (1=1) " & vbCrLf
                 CompleteQuery_ &= "" & Where_ & vbCrLf
