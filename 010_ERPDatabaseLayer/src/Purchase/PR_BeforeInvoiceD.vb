@@ -520,6 +520,8 @@ Err1:
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ + "Update_SummurizeInHeader"
                 End With
+            Finally
+                SQL_Builder_.Dispose()
             End Try
         End Function
 

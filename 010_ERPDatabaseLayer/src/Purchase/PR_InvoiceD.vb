@@ -701,6 +701,8 @@ Namespace Purchase
                     .ErrNumber = Err.Number
                     .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
                 End With
+            Finally
+                ComCmd.Dispose()
             End Try
 
         End Function

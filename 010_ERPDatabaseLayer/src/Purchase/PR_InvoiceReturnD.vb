@@ -605,6 +605,8 @@ Public Class PR_InvoiceReturnD
             Err_.ErrDesc = Err.Description
             Err_.ErrNumber = Err.Number
             Err_.ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
+        Finally
+            SQL_Command.Dispose()
         End Try
 
     End Function

@@ -267,6 +267,8 @@ Namespace Purchase
                     .ErrNumber = CStr(Err.Number)
                     .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
                 End With
+            Finally
+                Cmd_.Dispose()
             End Try
         End Function
 

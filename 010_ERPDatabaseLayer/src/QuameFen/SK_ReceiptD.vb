@@ -441,6 +441,8 @@ Public Class SK_ReceiptD
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
+        Finally
+            Cmd_.Dispose()
         End Try
 
         Return Result_

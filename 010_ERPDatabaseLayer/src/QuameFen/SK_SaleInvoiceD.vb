@@ -300,6 +300,8 @@ Public Class SK_SaleInvoiceD
         .ErrNumber = Err.Number
         .ErrRutine = ClassFullName_ & "Update_SummurizeInHeader"
       End With
+    Finally
+      Cmd_.Dispose()
     End Try
   End Function
   Public Function Delete_(ByVal [RowID_] As Long) As Boolean
