@@ -1387,7 +1387,7 @@ Namespace Accounting
 
         Public Function Get_New_DocNo() As Long
 
-            Dim R As Long = 1
+            Dim R As Long = -1
 
             Dim CN As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim CMD As New SqlClient.SqlCommand
@@ -1433,7 +1433,7 @@ Namespace Accounting
 
         Public Function Get_New_ReferenceNo() As Long
 
-            Dim R As Long = 1
+            Dim R As Long = -1
 
             Dim CN As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim CMD As New SqlClient.SqlCommand
@@ -1479,7 +1479,7 @@ Namespace Accounting
 
         Public Function Get_New_DocNoFixed() As Long
 
-            Dim R As Long = 1
+            Dim R As Long = -1
 
             Dim CN As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim CMD As New SqlClient.SqlCommand

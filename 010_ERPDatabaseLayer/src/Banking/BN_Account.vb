@@ -1182,7 +1182,7 @@ Public Class BN_Account
     End Function
 
     Public Function Get_NEW_AccountNo() As Int64
-        Get_NEW_AccountNo = 1
+        Get_NEW_AccountNo = -1
 
         Dim cn_ As New SqlConnection(PublicVariables.CnString)
         Dim comm_ As New SqlCommand

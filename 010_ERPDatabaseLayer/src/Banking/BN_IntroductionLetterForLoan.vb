@@ -621,7 +621,7 @@ Public Class BN_IntroductionLetterForLoan
 
     Public Function Get_NEW_DocNo() As Long
 
-        Dim lngReturn As Long = 1
+        Dim lngReturn As Long = -1
 
         Dim Cn_ As New SqlConnection(CnString)
         Dim Cm_ As New SqlCommand

@@ -264,7 +264,7 @@ Partial Public Class BN_Loan
 
     Public Function Get_NEW_LoanNo() As Long
 
-        Dim NEW_LoanNo As Long = 1
+        Dim NEW_LoanNo As Long = -1
         Dim Sql_Str As String = ""
 
         Dim Cn As New SqlConnection(PublicVariables.CnString)

@@ -815,7 +815,7 @@ Public Class BN_LoanRequestH
     End Function
 
     Public Function Get_NEW_LoanRequestHNo() As Long
-        Dim lRet As Long = 1
+        Dim lRet As Long = -1
         Dim cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
 

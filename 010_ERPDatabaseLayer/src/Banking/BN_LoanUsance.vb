@@ -518,7 +518,7 @@ Public Class BN_LoanUsance
         End Try
     End Function
     Public Function Get_NEW_LoanUsanceNumber(ByVal BN_Loan_ID_ As Int64) As Int64
-        Get_NEW_LoanUsanceNumber = 1
+        Get_NEW_LoanUsanceNumber = -1
         Dim Cnn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim Cmd As New SqlClient.SqlCommand
         Try

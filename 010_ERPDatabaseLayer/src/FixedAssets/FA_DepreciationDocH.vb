@@ -328,7 +328,7 @@ Public Class FA_DepreciationDocH
 
     Public Function Get_New_DocNo() As Int64
 
-        Dim Ret_ As Int64 = 1
+        Dim Ret_ As Int64 = -1
         Dim cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
 

@@ -590,7 +590,7 @@ Namespace Purchase
 
 		Public Function Get_New_DocNo() As Int64
 
-			Dim Res_ As Int64 = 1
+			Dim Res_ As Int64 = -1
 			Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
 			Dim Comm As New SqlClient.SqlCommand
 

@@ -703,7 +703,7 @@ Namespace Purchase
         End Function
 
         Public Function Get_New_DocNo() As Long
-            Dim Ret As Long = 1
+            Dim Ret As Long = -1
             Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim Cmd As New SqlClient.SqlCommand
             Try

@@ -915,7 +915,7 @@ Public Class PR_InvoiceReturnH
     ' ---------------------------------------------------------------------------------------------------------------
     Public Function Get_New_DocNo() As Long
 
-        Get_New_DocNo = 1
+        Get_New_DocNo = -1
 
         Dim Connection_ As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim Command_ As New SqlClient.SqlCommand

@@ -491,7 +491,7 @@ Public Class PR_OrderToBuyH
     End Function
 
     Public Function Get_New_DocNo() As Int64
-        Dim New_DocNo As Int64 = 1
+        Dim New_DocNo As Int64 = -1
         Dim Connection_ As New SqlConnection(PublicVariables.CnString)
         Dim Command_ As New SqlCommand
         Try

@@ -383,7 +383,7 @@ Public Class PR_PurchaseOrderH
     '-----------------------------------------------------
     '-----------------------------------------------------
     Public Function Get_New_DocNo() As Int64
-        Dim Result_ As Int64 = 1
+        Dim Result_ As Int64 = -1
         '--------------------------
         Dim Cn_ As New SqlConnection(PublicVariables.CnString)
         Dim Cm_ As New SqlCommand

@@ -516,7 +516,7 @@ Public Class PR_RequestForPurchaseH
     '========================================
     Public Function Get_New_DocNo() As Int64
 
-        Get_New_DocNo = 1
+        Get_New_DocNo = -1
         Dim Cn_ As New SqlClient.SqlConnection(ERP_Common.PublicVariables.CnString)
         Dim Comm As New SqlClient.SqlCommand
 

@@ -1034,7 +1034,7 @@ Public Class SK_ReceiptH
 
     Public Function Get_New_DocNo_TransferMode(ByVal year_ As String) As Int64
 
-        Dim res_ As Int64 = 1
+        Dim res_ As Int64 = -1
         Dim CN As New SqlClient.SqlConnection(CnString)
         Dim Cmd As New SqlClient.SqlCommand
 

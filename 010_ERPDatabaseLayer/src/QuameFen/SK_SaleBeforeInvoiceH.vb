@@ -564,7 +564,7 @@ Namespace QuameFen
         End Function
         Public Function Get_NEW_DocNo() As Long
 
-            Get_NEW_DocNo = 1
+            Get_NEW_DocNo = -1
 
             Dim Connection As New SqlClient.SqlConnection(CnString)
             Dim objComm As New SqlClient.SqlCommand

@@ -623,7 +623,7 @@ Public Class SL_BeforeInvoiceH
         Return ReturnValue
     End Function
     Public Function Get_New_DocNo() As Int64
-        Dim ReturnValue As Int64 = 1
+        Dim ReturnValue As Int64 = -1
 
         Dim cn As New SqlConnection(CnString)
         Dim cmd As New SqlCommand

@@ -748,7 +748,7 @@ Public Class SL_InvoiceH
 #End Region
     Public Function Get_New_DocNo() As Long
         Const MethodName As String = ClassFullName_ & "Get_New_DocNo"
-        Get_New_DocNo = 1
+        Get_New_DocNo = -1
         Dim CN As New SqlConnection(CnString)
         Dim SqlCmd As New SqlCommand
         Try

@@ -802,7 +802,7 @@ Public Class SL_InvoiceReturnH
 
     Public Function Get_New_DocNo() As Long
 
-        Get_New_DocNo = 1
+        Get_New_DocNo = -1
 
         Dim cn_ As New SqlConnection(PublicVariables.CnString)
         Dim cmd_ As New SqlCommand

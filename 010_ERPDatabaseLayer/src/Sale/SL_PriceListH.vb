@@ -445,7 +445,7 @@ ExitFunc:
     End Function
 
     Public Function Get_New_DocNo() As Long
-        Dim DocNo As Long = 1
+        Dim DocNo As Long = -1
         Dim Sql_Connection As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim Sql_Command As New SqlCommand
         Dim SqlText As String = ""

@@ -362,7 +362,7 @@ Public Class TR_BankToBank
     End Function
 
     Public Function Get_New_DocNo() As Int64
-        Dim Rslt As Int64 = 1
+        Dim Rslt As Int64 = -1
         Dim Cn As New SqlConnection(PublicVariables.CnString)
         Dim Cmd As New SqlCommand
         Try

@@ -581,7 +581,7 @@ Public Class TR_BankTransaction
 
     End Function
     Public Function Get_New_DocNo(ByVal TR_Fix_BankTransactionType_ID_ As ERP_Common.Enums.TR_Fix_BankTransactionType) As Long
-        Dim MaxCode As Long = 1
+        Dim MaxCode As Long = -1
 
         Dim Cnn As New SqlConnection(PublicVariables.CnString)
         Dim sqlcmd As New SqlCommand

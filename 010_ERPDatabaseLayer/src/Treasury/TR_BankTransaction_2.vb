@@ -453,7 +453,7 @@ Public Class TR_BankTransaction_2
     End Function
 
     Public Function Get_New_DocNo(ByVal TR_Fix_BankTransactionType_ID_ As Enums.TR_Fix_BankTransactionType) As Long
-        Dim result As Long = 1
+        Dim result As Long = -1
         Dim Temp_Sql_Connection As New SqlConnection(PublicVariables.CnString)
         Dim Temp_Sql_Command As New SqlCommand
         Try

@@ -491,7 +491,7 @@ Namespace Treasury
         End Function
 
         Public Function Get_New_DocNo(ByVal TR_Fix_CashType_ID_ As ERP_Common.Enums.TR_Fix_CashType) As Long
-            Dim RVal As Long = 1
+            Dim RVal As Long = -1
             Dim Cn_ As New SqlConnection(ERP_Common.PublicVariables.CnString)
             Dim Com_ As New SqlCommand
             Try

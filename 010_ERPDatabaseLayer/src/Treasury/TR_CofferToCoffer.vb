@@ -398,7 +398,7 @@ Namespace Treasury
 
 #Region "Get_New_DocNo"
 		Public Function Get_New_DocNo() As Int64
-			Dim Res_ As Int64 = 1
+			Dim Res_ As Int64 = -1
 			Dim Cn_ As New SqlClient.SqlConnection(CnString)
 			Dim Cm_ As New SqlClient.SqlCommand
 			Try

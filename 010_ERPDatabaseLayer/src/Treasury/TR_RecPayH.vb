@@ -681,7 +681,7 @@ Public Class TR_RecPayH
     End Function
 
     Public Function Get_New_DocNo(ByVal TR_Fix_RecPayType_ID_ As TR_Fix_RecPayType) As Long
-        Dim RetVal As Long = 1
+        Dim RetVal As Long = -1
         Dim Cn As New SqlConnection(PublicVariables.CnString)
         Dim Com As New SqlCommand
 

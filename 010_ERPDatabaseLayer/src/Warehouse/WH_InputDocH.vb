@@ -744,7 +744,7 @@ Public Class WH_InputDocH
 
     Public Function Get_New_DocNo(ByVal WH_Warehouse_ID_ As Int64) As Int64
 
-        Dim Result_ As Int64 = 1
+        Dim Result_ As Int64 = -1
         Dim MyConnection As New SqlClient.SqlConnection(CnString)
         Dim myCommand As New SqlClient.SqlCommand
         Try

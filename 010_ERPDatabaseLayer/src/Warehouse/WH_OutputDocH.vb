@@ -646,7 +646,7 @@ Public Class WH_OutputDocH
 #Region "Get_"
 
     Public Function Get_New_DocNo(ByVal WH_Warehouse_ID_ As Long) As Long
-        Dim Result As Long = 1
+        Dim Result As Long = -1
         Dim sqlConn As New SqlConnection(PublicVariables.CnString)
         Dim SqlComm As New SqlCommand
 

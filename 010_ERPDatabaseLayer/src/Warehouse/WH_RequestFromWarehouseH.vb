@@ -404,7 +404,7 @@ Public Class WH_RequestFromWarehouseH
     End Function
 
     Public Function Get_New_DocNo(ByVal WH_Warehouse_ID_ As Long) As Long
-        Dim Result_ As Long = 1
+        Dim Result_ As Long = -1
         Dim Connection_ As New SqlClient.SqlConnection(CnString)
         Dim Command_ As New SqlClient.SqlCommand
         Try
