@@ -484,4 +484,74 @@ Public Class ERPDatabaseLayerTests
         Assert.False(Update_())
     End Sub
 
+    ' A certificate without a due date prints: its due date stays empty.
+    <Fact>
+    Public Sub SK_Print_SK_CertificateH_PrintsACertificateWithoutDueDate()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim RowID_ = CLng(TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO SK_CertificateH (GN_Company_ID, CertificateNo, IssueFDate, IssueDate, CalibrationFDate, CalibrationDate) " &
+            "VALUES (1, N'C-880001', N'1402/07/15', N'2023/10/07', N'1402/07/14', N'2023/10/06'); SELECT SCOPE_IDENTITY()"))
+        Dim Rows_ = New ERP_DatabaseLayer.QuameFen.SK_Print().SK_CertificateH(RowID_, "").Rows
+        Assert.Equal(1, Rows_.Count)
+        Assert.Equal("07/10/2023", Rows_(0)("IssueDate_dd_mm_yyyy"))
+        Assert.Equal(DBNull.Value, Rows_(0)("DueDate_dd_mm_yyyy"))
+    End Sub
+
+    ' After an item of a receipt is deleted, the next item number is one no remaining item holds.
+    <Fact>
+    Public Sub SK_ReceiptD_Get_New_ItemNo_SkipsANumberStillHeld()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim H_ = CLng(TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO SK_ReceiptH (GN_Company_ID, DocNo) VALUES (1, N'8800001'); SELECT SCOPE_IDENTITY()"))
+        TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO SK_ReceiptD (GN_Company_ID, SK_ReceiptH_ID, ItemNo) VALUES (1, " & H_ & ", N'8800001-01');" &
+            "INSERT INTO SK_ReceiptD (GN_Company_ID, SK_ReceiptH_ID, ItemNo) VALUES (1, " & H_ & ", N'8800001-03')")
+        Assert.Equal("8800001-04", New ERP_DatabaseLayer.QuameFen.SK_ReceiptD().Get_New_ItemNo(H_))
+    End Sub
+
+    ' A receipt's transferee taken away on update is stored as none (NULL), as the insert stores it.
+    <Fact>
+    Public Sub SK_ReceiptH_UpdateWithoutTransfereeStoresNull()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
+        Dim Write_ = Sub(f As Func(Of ERP_DatabaseLayer.QuameFen.SK_ReceiptH, Boolean))
+                         Using c As New SqlConnection(PublicVariables.CnString)
+                             c.Open()
+                             Dim Tr_ = c.BeginTransaction()
+                             Assert.True(f(New ERP_DatabaseLayer.QuameFen.SK_ReceiptH(Tr_, c)), PublicVariables.Err_.ErrDesc)
+                             Tr_.Commit()
+                         End Using
+                     End Sub
+        Write_(Function(h) h.Insert_(-1, -1, 7, "8800002", "1402/07/15", "1402/07/20", "", "", "", Guid_))
+        Dim RowID_ = CLng(Functions.Get_RowID_By_UniqueIdentifier(ERP_DatabaseLayer.QuameFen.SK_ReceiptH.TableName_, Guid_))
+        Write_(Function(h) h.Update_(RowID_, -1, -1, -1, "8800002", "1402/07/15", "1402/07/20", "", "", ""))
+        Assert.Equal(DBNull.Value, TestDatabase.Scalar(PublicVariables.CnString, "SELECT SC_UserInfo_ID_Transferee FROM SK_ReceiptH WHERE RowID = " & RowID_))
+    End Sub
+
+    ' The alarm count takes the alarm list's filter and counts what the list shows.
+    <Fact>
+    Public Sub SK_Reports_SK_ReceiptD_Alarm_1_Count_TakesTheListsFilter()
+        PublicVariables.CnString = UpdaterDb.Value
+        PublicVariables.CurrentCompanyInfo_.RowID = 880003
+        TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO GN_AppSetting (GN_Company_ID, SK_AlarmReceiptDNotDeliveredDays) VALUES (880003, 10);" &
+            "INSERT INTO SK_SaleInvoiceH (GN_Company_ID, IsDelivered) VALUES (880003, 0);" &
+            "DECLARE @SIH bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO SK_ReceiptH (GN_Company_ID, DocNo) VALUES (880003, N'8800003');" &
+            "DECLARE @H bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO SK_ReceiptD (GN_Company_ID, SK_ReceiptH_ID, ItemName, ApproximateDateOfReturnItem, IsDelivered) VALUES (880003, @H, N'Scale', N'2000/01/01', 0);" &
+            "DECLARE @D1 bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO SK_ReceiptD (GN_Company_ID, SK_ReceiptH_ID, ItemName, ApproximateDateOfReturnItem, IsDelivered) VALUES (880003, @H, N'Gauge', N'2000/01/01', 0);" &
+            "DECLARE @D2 bigint = SCOPE_IDENTITY();" &
+            "INSERT INTO SK_SaleInvoiceD (GN_Company_ID, SK_SaleInvoiceH_ID) VALUES (880003, @SIH);" &
+            "INSERT INTO SK_SaleInvoiceD_ReceiptD (GN_Company_ID, SK_SaleInvoiceD_ID, SK_ReceiptD_ID) VALUES (880003, SCOPE_IDENTITY(), @D1);" &
+            "INSERT INTO SK_SaleInvoiceD (GN_Company_ID, SK_SaleInvoiceH_ID) VALUES (880003, @SIH);" &
+            "INSERT INTO SK_SaleInvoiceD_ReceiptD (GN_Company_ID, SK_SaleInvoiceD_ID, SK_ReceiptD_ID) VALUES (880003, SCOPE_IDENTITY(), @D2)")
+        Dim Reports_ As New ERP_DatabaseLayer.QuameFen.SK_Reports()
+        Dim Where_ = "AND (ItemName = N'Scale')"
+        Assert.Equal(1, Reports_.SK_ReceiptD_Alarm_1(Where_).Rows.Count)
+        Assert.Equal(1, Reports_.SK_ReceiptD_Alarm_1_Count(Where_))
+        Assert.Equal(2, Reports_.SK_ReceiptD_Alarm_1_Count(""))
+    End Sub
+
 End Class
