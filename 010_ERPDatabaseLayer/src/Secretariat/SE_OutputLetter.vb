@@ -682,9 +682,9 @@ Namespace Secretariat
                 StrSql = StrSql & "FROM SE_OutputLetter A" & vbCrLf
                 StrSql = StrSql & "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
                 StrSql = StrSql & "AND (A.SE_IndicatorBook_ID = @SE_IndicatorBook_ID)" & vbCrLf
-                StrSql = StrSql & "AND ((A.IndicatorBookNo LIKE N'" & "' + @RowCode + '" & "')" & vbCrLf
-                StrSql = StrSql & "OR (A.IndicatorBookNo LIKE N'" & "' + @RowCode_Farsi + '" & "')" & vbCrLf
-                StrSql = StrSql & "OR (A.IndicatorBookNo LIKE N'" & "' + @RowCode_Arabic + '" & "'))" & vbCrLf
+                StrSql = StrSql & "AND ((A.IndicatorBookNo = @RowCode)" & vbCrLf
+                StrSql = StrSql & "OR (A.IndicatorBookNo = @RowCode_Farsi)" & vbCrLf
+                StrSql = StrSql & "OR (A.IndicatorBookNo = @RowCode_Arabic))" & vbCrLf
                 StrSql = StrSql & "AND (A.RowID <> @RowID)" & vbCrLf
                 StrSql = StrSql & "" & vbCrLf
 
