@@ -295,6 +295,7 @@ Public Class SL_BeforeInvoiceD
 
                 Dim ParentRowID_ As Int64 = RowID_
                 Dim SL_BeforeInvoiceH_ID_ As Int64 = Get_SL_BeforeInvoiceH_ID(RowID_)
+                If SL_BeforeInvoiceH_ID_ = -1 Then Exit Function
 
                 Dim CM_GoodComponents_ As New CM_GoodComponents
                 Dim DT As DataTable = CM_GoodComponents_.Select_All(CM_Good_ID_, "")

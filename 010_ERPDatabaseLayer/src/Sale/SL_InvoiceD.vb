@@ -325,6 +325,7 @@ Public Class SL_InvoiceD
             If CG.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = GoodKind.FinalGo Then
                 Dim IrlMain As Long = RowID_
                 Dim SL_InvoiceH_ID_ As Long = Get_SL_InvoiceH_ID(RowID_)
+                If SL_InvoiceH_ID_ = -1 Then Exit Try
 
                 Dim CF As New CM_GoodComponents()
                 Dim Dt2 As DataTable = CF.Select_All(CM_Good_ID_, "")

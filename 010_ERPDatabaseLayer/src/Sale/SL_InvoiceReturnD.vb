@@ -313,6 +313,7 @@ Public Class SL_InvoiceReturnD
             If Obj_CM_Good.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = 2 Then
                 Dim SL_InvoiceReturnD_ID_ As Int64 = RowID_
                 Dim SL_InvoiceReturnH_ID_ As Int64 = Get_SL_InvoiceReturnH_ID(RowID_)
+                If SL_InvoiceReturnH_ID_ = -1 Then Exit Function
 
                 Dim CM_GoodComponents_ As New CommodityManagement.CM_GoodComponents
                 Dim dt_CM_GoodComponents As DataTable = CM_GoodComponents_.Select_All(CM_Good_ID_, "")
