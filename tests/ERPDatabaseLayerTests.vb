@@ -13,7 +13,11 @@ Imports ERP_DatabaseLayer.General
 ' coffer balance report, the accounting views of a document's reports, a bank account's default account,
 ' a customer's sponsored loans, active or settled, a loan's totals and due instalments, and the contact search
 ' run on a whole database made by the Updater (with its first rows), as do an asset operation's clerk
-' and person names, the before-invoice print's sub-row counts and a city name holding _.
+' and person names, the before-invoice print's sub-row counts, a city name and a sale center's code holding _,
+' a price line's enclosing quantity range, an indicator book's text number part, the next input letter number
+' of a year 140x, a not-found certificate row id, an act's update after its deletion, a certificate printed
+' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee
+' and the alarm count with the list's filter.
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -552,6 +556,54 @@ Public Class ERPDatabaseLayerTests
         Assert.Equal(1, Reports_.SK_ReceiptD_Alarm_1(Where_).Rows.Count)
         Assert.Equal(1, Reports_.SK_ReceiptD_Alarm_1_Count(Where_))
         Assert.Equal(2, Reports_.SK_ReceiptD_Alarm_1_Count(""))
+    End Sub
+
+    ' A price line whose quantity range encloses another line's range overlaps it, though neither end lies inside.
+    <Fact>
+    Public Sub SL_PriceListD_IsExist_CM_Good_ID_FindsAnEnclosedRange()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO SL_PriceListD (GN_Company_ID, SL_PriceListH_ID, CM_Good_ID, CM_MeasureUnit_ID, QuantityFrom, QuantityTo) VALUES (1, 770001, 5, 6, 10, 20)", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim Lines_ As New ERP_DatabaseLayer.Sale.SL_PriceListD()
+        Assert.True(Lines_.IsExist_CM_Good_ID(-1, 770001, 5, -1, 6, -1, 5, 30))
+        Assert.True(Lines_.IsExist_CM_Good_ID(-1, 770001, 5, -1, 6, -1, 20, 30))
+        Assert.False(Lines_.IsExist_CM_Good_ID(-1, 770001, 5, -1, 6, -1, 21, 30))
+    End Sub
+
+    ' A sale center's code with _ is a code, not a pattern: it matches no other center's code.
+    <Fact>
+    Public Sub SL_SaleCenter_IsUnique_RowCode_TakesUnderscoreAsALetter()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString), cmd As New SqlCommand(
+            "INSERT INTO SL_SaleCenter (GN_Company_ID, RowCode, RowName) VALUES (1, N'x1y', N'x1y')", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.True(New ERP_DatabaseLayer.Sale.SL_SaleCenter().IsUnique_RowCode("x_y", -1))
+        Assert.False(New ERP_DatabaseLayer.Sale.SL_SaleCenter().IsUnique_RowCode("x1y", -1))
+    End Sub
+
+    ' Moving an indicator book's number on counts up its numeric auto-number part and keeps a text one.
+    <Fact>
+    Public Sub SE_IndicatorBookNumberParts_UPDATE_IndicatorBookNo_KeepsATextPart()
+        PublicVariables.CnString = UpdaterDb.Value
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Using cmd As New SqlCommand(
+                "INSERT INTO SE_IndicatorBookNumberParts (GN_Company_ID, SE_IndicatorBook_ID, MainValue, SortIndex, IsAutoNumber) VALUES (1, 660001, N'AB', 1, 1);" &
+                "INSERT INTO SE_IndicatorBookNumberParts (GN_Company_ID, SE_IndicatorBook_ID, MainValue, SortIndex, IsAutoNumber) VALUES (1, 660001, N'41', 2, 1)", c)
+                cmd.ExecuteNonQuery()
+            End Using
+            Dim Tr_ = c.BeginTransaction()
+            Assert.True(New ERP_DatabaseLayer.Secretariat.SE_IndicatorBookNumberParts(Tr_, c).UPDATE_IndicatorBookNo(660001))
+            Tr_.Commit()
+        End Using
+        Dim Rows_ = New ERP_DatabaseLayer.Secretariat.SE_IndicatorBookNumberParts().Select_All(Enums.IsActive.All, 660001, "").Rows
+        Assert.Equal("AB", CStr(Rows_(0)("MainValue")))
+        Assert.Equal("42", CStr(Rows_(1)("MainValue")))
     End Sub
 
 End Class
