@@ -612,7 +612,7 @@ Public Class AC_DocD
         End Try
     End Function
     Public Function Get_AC_DocH_ID(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long) As Long
-        Get_AC_DocH_ID = 1
+        Get_AC_DocH_ID = -1
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim CM As New SqlClient.SqlCommand
         Try
@@ -642,7 +642,7 @@ Public Class AC_DocD
         End Try
     End Function
     Public Function Get_AC_DocH_ID(ByVal RowID_ As Long) As Long
-        Get_AC_DocH_ID = 1
+        Get_AC_DocH_ID = -1
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim CM As New SqlClient.SqlCommand
         Try
@@ -668,7 +668,7 @@ Public Class AC_DocD
         End Try
     End Function
     Public Function Get_RowID(ByVal AC_Fix_AutoDoc_ID_ As Enums.AC_Fix_AutoDoc, ByVal AutoDocID_ As Long, ByVal AutoDoc_Recognition_ As Long) As Long
-        Get_RowID = 1
+        Get_RowID = -1
         Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
         Dim CM As New SqlClient.SqlCommand
         Try

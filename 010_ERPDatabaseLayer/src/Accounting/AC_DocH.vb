@@ -1749,7 +1749,7 @@ Namespace Accounting
         Public Function Get_RowID_By_AC_Fix_AutoDoc_ID(ByVal AC_Fix_AutoDoc_ID_ As ERP_Common.Enums.AC_Fix_AutoDoc _
                                                        , ByVal AutoDocID_ As Long) As Long
 
-            Dim R As Long = 1
+            Dim R As Long = -1
 
             Dim CN As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim CMD As New SqlClient.SqlCommand

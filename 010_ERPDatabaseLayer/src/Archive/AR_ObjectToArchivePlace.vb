@@ -437,7 +437,7 @@ Namespace Archive
         Public Function Get_MAX_RowID( _
             ByVal AR_ObjectToArchive_ID_ As Long _
             ) As Long
-            Get_MAX_RowID = 1
+            Get_MAX_RowID = -1
 
             Dim Cn As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim Cmd As New SqlClient.SqlCommand
