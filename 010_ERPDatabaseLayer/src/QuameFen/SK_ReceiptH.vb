@@ -1051,7 +1051,7 @@ Public Class SK_ReceiptH
 
             SQL_QUERY &= "FROM SK_ReceiptH A" & vbCrLf
             SQL_QUERY &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-            SQL_QUERY &= "AND (SUBSTRING(ISNULL(A.DocNo,''),1,2) = @currentYear)" & vbCrLf
+            SQL_QUERY &= "AND (SUBSTRING(ISNULL(REPLICATE('0', " & NEW_DocNo_.Length & " - LEN(ISNULL(A.DocNo,''))),'') + ISNULL(A.DocNo,''),1,2) = @currentYear)" & vbCrLf
 
             SQL_QUERY &= vbCrLf
 
