@@ -471,7 +471,7 @@ Namespace Accounting
 
                     If IsUpdate_AC_Fix_RemainedType_ID_Recursively_ Then
                         ReDim Preserve ValuesList_(UBound(ValuesList_) + 1)
-                        ValuesList_(UBound(ValuesList_)) = AC_Fix_RemainedType_ID_
+                        ValuesList_(UBound(ValuesList_)) = If(AC_Fix_RemainedType_ID_ = -1, CObj(DBNull.Value), CObj(AC_Fix_RemainedType_ID_))
                     End If
 
                     Command_.Dispose()

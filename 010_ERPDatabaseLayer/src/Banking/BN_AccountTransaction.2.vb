@@ -184,7 +184,7 @@ Namespace Banking
 #Region "Update_PayTo_INFO"
         ''' <summary>
         ''' Rewrites the pay-to details of one row and stamps UpdatedBy, the update date and time,
-        ''' and the server time. TR_Coffer_ID_ is a Long and is always written, with no -1 mapping.
+        ''' and the server time. TR_Coffer_ID_ of -1 is written as NULL, as Insert_ writes it.
         ''' </summary>
         Public Function Update_PayTo_INFO(ByVal RowID_ As Long _
                                    , ByVal TR_Coffer_ID_ As Long _
@@ -223,7 +223,7 @@ Namespace Banking
                                                      , PayToBankAccountOrCoffer, PayToWage1Type, PayToWage2Type _
                                                      , UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}
 
-                Dim NewFieldValueArray() As Object = {TR_Coffer_ID_, TR_BankAccount_ID_, PayToBank_, PayToBranch_, PayToAccountNo_, PayToPersonName_, PayToNo_, PayToFDate_, PayToWage1_, PayToWage2_ _
+                Dim NewFieldValueArray() As Object = {If(TR_Coffer_ID_ = -1, CObj(DBNull.Value), CObj(TR_Coffer_ID_)), TR_BankAccount_ID_, PayToBank_, PayToBranch_, PayToAccountNo_, PayToPersonName_, PayToNo_, PayToFDate_, PayToWage1_, PayToWage2_ _
                                                       , PayToBankAccountOrCoffer_, PayToWage1Type_, PayToWage2Type_ _
                                                      , NewRowID, UpdateUniqueDateStr, UpdateUniqueTimeStr, UpdateServerDateTime_, NewRowUpdateVersion}
 

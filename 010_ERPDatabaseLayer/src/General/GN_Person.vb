@@ -464,7 +464,7 @@ Public Class GN_Person
             Dim FieldArr_() As Object = {INS_Number, FatherName, IdNumber, INS_PlaceOfID_Desc, INS_PlaceOfID_Code, INS_Nationality, INS_Job_Desc, INS_Job_Code, NationalNumber, DateOfBirth, GN_Fix_Sex_ID, INS_DSW_SDATE, INS_DSW_EDATE, _
                                          UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}
 
-            Dim ValueArr_() As Object = {INS_Number_, FatherName_, IdNumber_, INS_PlaceOfID_Desc_, INS_PlaceOfID_Code_, INS_Nationality_, INS_Job_Desc_, INS_Job_Code_, NationalNumber_, DateOfBirth_, GN_Fix_Sex_ID_, INS_DSW_SDATE_, INS_DSW_EDATE_, _
+            Dim ValueArr_() As Object = {INS_Number_, FatherName_, IdNumber_, INS_PlaceOfID_Desc_, INS_PlaceOfID_Code_, INS_Nationality_, INS_Job_Desc_, INS_Job_Code_, NationalNumber_, DateOfBirth_, If(GN_Fix_Sex_ID_ = -1, CObj(DBNull.Value), CObj(GN_Fix_Sex_ID_)), INS_DSW_SDATE_, INS_DSW_EDATE_, _
                                          UpdatedBy_, FDateUpdate_, FTimeUpdate_, UpdateServerDateTime_, RowUpdateVersion_}
 
             dbCommand = SQL_Builder.Build_Update_Command(TableName_, FieldArr_, ValueArr_, "(RowID = @" & RowID & ")")
