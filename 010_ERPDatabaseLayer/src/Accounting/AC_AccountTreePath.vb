@@ -97,7 +97,7 @@ Public Class AC_AccountTreePath
                 Delete_ = True
             End If
         Catch ex As SqlException
-
+            Err_.ErrDesc = ex.Message
         Finally
             cmd.Dispose()
         End Try

@@ -269,6 +269,9 @@ Public Class AC_FinancialStatementsD_AccountTree
         Catch SqlExp As SqlClient.SqlException
             WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(SqlExp))
         Catch ex As Exception
+            Err_.ErrDesc = Err.Description
+            Err_.ErrNumber = Err.Number
+            Err_.ErrRutine = ClassFullName_ & "IsUnique_AC_AccountTree_ID"
         Finally
             sq1.Dispose()
             If cn.State = ConnectionState.Open Then cn.Close()

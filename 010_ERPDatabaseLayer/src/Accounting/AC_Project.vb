@@ -938,6 +938,7 @@ Public Class AC_Project
 
             Return_ = True
         Catch exp As SqlException
+            Msg.ErrSql(Msg.GetFarsiException(exp))
         End Try
 
         Return Return_

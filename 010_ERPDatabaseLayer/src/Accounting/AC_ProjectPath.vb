@@ -65,7 +65,7 @@ Public Class AC_ProjectPath
                 Result_ = True
             End If
         Catch ex As SqlException
-
+            ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
         Finally
             com_.Dispose()
         End Try
@@ -86,7 +86,7 @@ Public Class AC_ProjectPath
                 Result_ = True
             End If
         Catch ex As SqlException
-
+            ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
         Finally
             com_.Dispose()
         End Try

@@ -328,6 +328,10 @@ Public Class WF_WorkflowFix_Function
             WelmeviaLibrary.Msg.ErrSql(WelmeviaLibrary.Msg.GetFarsiException(ex))
 
         Catch ex As Exception
+            PublicVariables.Err_.ErrDesc = Err.Description
+            PublicVariables.Err_.ErrNumber = Err.Number
+            PublicVariables.Err_.ErrRutine = ClassFullName_ & "Select_All_2"
+            Throw
 
         Finally
             Comm.Dispose()
