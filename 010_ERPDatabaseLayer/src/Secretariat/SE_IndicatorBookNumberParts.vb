@@ -517,17 +517,14 @@ Public Class SE_IndicatorBookNumberParts
           Str_Update &= "" & vbCrLf
           '---------------------------------------------------------------
           Dim Cmd As New SqlClient.SqlCommand()
-          Try
-            Cmd.Connection = Connection_
-            Cmd.Transaction = Transaction_
-            Cmd.CommandType = CommandType.Text
-            Cmd.CommandText = Str_Update
-            Cmd.Parameters.AddWithValue("@RowID", RowID_)
-            Cmd.Parameters.AddWithValue("@MainValue", NewValue_)
-            Cmd.ExecuteNonQuery()
-          Finally
-            Cmd.Dispose()
-          End Try
+          Cmd.Connection = Connection_
+          Cmd.Transaction = Transaction_
+          Cmd.CommandType = CommandType.Text
+          Cmd.CommandText = Str_Update
+          Cmd.Parameters.AddWithValue("@RowID", RowID_)
+          Cmd.Parameters.AddWithValue("@MainValue", NewValue_)
+          Cmd.ExecuteNonQuery()
+          Cmd.Dispose()
         End If
       Next
       RetVal = True
