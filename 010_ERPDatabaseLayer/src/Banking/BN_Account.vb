@@ -1196,7 +1196,7 @@ Public Class BN_Account
             SQl_Text += "SELECT ISNULL(MAX(V.AccountNo),0) + 1" & vbNewLine
             SQl_Text += "FROM" & vbNewLine
             SQl_Text += "(" & vbNewLine
-            SQl_Text += "SELECT CAST(A.AccountNo AS BIGINT) AS AccountNo " & vbNewLine
+            SQl_Text += "SELECT CAST(CASE WHEN A.AccountNo NOT LIKE '%[^0-9]%' THEN A.AccountNo END AS BIGINT) AS AccountNo " & vbNewLine
             SQl_Text += "FROM BN_Account A" & vbNewLine
             SQl_Text += "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbNewLine
             SQl_Text += "AND (ISNUMERIC(A.AccountNo)=1)" & vbNewLine
