@@ -95,6 +95,45 @@ Namespace QuameFen
         End Function
 
 
+        ' The alarm list's rows, which SK_ReceiptD_Alarm_1 lists and SK_ReceiptD_Alarm_1_Count counts.
+        Private Function SK_ReceiptD_Alarm_1_SelectQuery() As String
+            Dim SelectQuery_ As String = ""
+            SelectQuery_ &= "SELECT A.RowID" & vbCrLf
+            SelectQuery_ &= ",A.ItemNo" & vbCrLf
+            SelectQuery_ &= ",A.ItemName" & vbCrLf
+            SelectQuery_ &= ",A.Calibration" & vbCrLf
+            SelectQuery_ &= ",A.Test" & vbCrLf
+            SelectQuery_ &= ",A.Repair" & vbCrLf
+            SelectQuery_ &= ",A.ApproximateFDateOfReturnItem" & vbCrLf
+            SelectQuery_ &= ",A.IsAssignedToSpecialist" & vbCrLf
+            SelectQuery_ &= ",A.AssignedToSpecialistFDate" & vbCrLf
+            SelectQuery_ &= ",A.IsOutsourc" & vbCrLf
+            SelectQuery_ &= ",A.OutsourcingFDate" & vbCrLf
+            SelectQuery_ &= ",RH.ReceiptFDate" & vbCrLf
+            SelectQuery_ &= ",DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE()) as DaysAfterReturnDays" & vbCrLf
+            SelectQuery_ &= ",P.RowCode AS GN_Person_GN_Fix_PersonType_ID_C" & vbCrLf
+            SelectQuery_ &= ",P.RowName AS GN_Person_GN_Fix_PersonType_ID_N" & vbCrLf
+            SelectQuery_ &= ",CH.CertificateNo" & vbCrLf
+            SelectQuery_ &= ",CH.IsFinish" & vbCrLf
+            SelectQuery_ &= ",SIH.DocNo" & vbCrLf
+            SelectQuery_ &= ",SIH.InvoiceFDate" & vbCrLf
+            SelectQuery_ &= ",SIH.CanDeliver" & vbCrLf
+            SelectQuery_ &= "FROM SK_ReceiptD A" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN SK_ReceiptH RH ON A.SK_ReceiptH_ID = RH.RowID" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN GN_Person_GN_Fix_PersonType PFPT ON RH.GN_Person_GN_Fix_PersonType_ID = PFPT.RowID" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN GN_Person P ON PFPT.GN_Person_ID = P.RowID" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN SK_CertificateH CH ON A.RowID = CH.SK_ReceiptD_ID" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceD_ReceiptD SIDRD ON A.RowID = SIDRD.SK_ReceiptD_ID" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceD SIND ON SIDRD.SK_SaleInvoiceD_ID = SIND.RowID" & vbCrLf
+            SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceH SIH ON SIND.SK_SaleInvoiceH_ID = SIH.RowID" & vbCrLf
+            SelectQuery_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
+            SelectQuery_ &= "AND ((DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE())) > (SELECT ISNULL(GAS.SK_AlarmReceiptDNotDeliveredDays,0) FROM GN_AppSetting GAS WHERE (GAS.GN_Company_ID = @GN_Company_ID)))" & vbCrLf
+            SelectQuery_ &= "AND (A.IsDelivered = 'False')" & vbCrLf
+            SelectQuery_ &= "AND (SIH.IsDelivered = 0)" & vbCrLf
+            SelectQuery_ &= "" & vbCrLf
+            Return SelectQuery_
+        End Function
+
         Public Function SK_ReceiptD_Alarm_1(ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
             Dim da As New SqlDataAdapter
@@ -103,40 +142,7 @@ Namespace QuameFen
 
             Try
 
-                Dim SelectQuery_ As String = ""
-                SelectQuery_ &= "SELECT A.RowID" & vbCrLf
-                SelectQuery_ &= ",A.ItemNo" & vbCrLf
-                SelectQuery_ &= ",A.ItemName" & vbCrLf
-                SelectQuery_ &= ",A.Calibration" & vbCrLf
-                SelectQuery_ &= ",A.Test" & vbCrLf
-                SelectQuery_ &= ",A.Repair" & vbCrLf
-                SelectQuery_ &= ",A.ApproximateFDateOfReturnItem" & vbCrLf
-                SelectQuery_ &= ",A.IsAssignedToSpecialist" & vbCrLf
-                SelectQuery_ &= ",A.AssignedToSpecialistFDate" & vbCrLf
-                SelectQuery_ &= ",A.IsOutsourc" & vbCrLf
-                SelectQuery_ &= ",A.OutsourcingFDate" & vbCrLf
-                SelectQuery_ &= ",RH.ReceiptFDate" & vbCrLf
-                SelectQuery_ &= ",DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE()) as DaysAfterReturnDays" & vbCrLf
-                SelectQuery_ &= ",P.RowCode AS GN_Person_GN_Fix_PersonType_ID_C" & vbCrLf
-                SelectQuery_ &= ",P.RowName AS GN_Person_GN_Fix_PersonType_ID_N" & vbCrLf
-                SelectQuery_ &= ",CH.CertificateNo" & vbCrLf
-                SelectQuery_ &= ",CH.IsFinish" & vbCrLf
-                SelectQuery_ &= ",SIH.DocNo" & vbCrLf
-                SelectQuery_ &= ",SIH.InvoiceFDate" & vbCrLf
-                SelectQuery_ &= ",SIH.CanDeliver" & vbCrLf
-                SelectQuery_ &= "FROM SK_ReceiptD A" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_ReceiptH RH ON A.SK_ReceiptH_ID = RH.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN GN_Person_GN_Fix_PersonType PFPT ON RH.GN_Person_GN_Fix_PersonType_ID = PFPT.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN GN_Person P ON PFPT.GN_Person_ID = P.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_CertificateH CH ON A.RowID = CH.SK_ReceiptD_ID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceD_ReceiptD SIDRD ON A.RowID = SIDRD.SK_ReceiptD_ID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceD SIND ON SIDRD.SK_SaleInvoiceD_ID = SIND.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceH SIH ON SIND.SK_SaleInvoiceH_ID = SIH.RowID" & vbCrLf
-                SelectQuery_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SelectQuery_ &= "AND ((DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE())) > (SELECT ISNULL(GAS.SK_AlarmReceiptDNotDeliveredDays,0) FROM GN_AppSetting GAS WHERE (GAS.GN_Company_ID = @GN_Company_ID)))" & vbCrLf
-                SelectQuery_ &= "AND (A.IsDelivered = 'False')" & vbCrLf
-                SelectQuery_ &= "AND (SIH.IsDelivered = 0)" & vbCrLf
-                SelectQuery_ &= "" & vbCrLf
+                Dim SelectQuery_ As String = SK_ReceiptD_Alarm_1_SelectQuery()
 
 
                 '-------------------------- Complete Query
@@ -193,40 +199,7 @@ Namespace QuameFen
             Dim cnt_ As Integer = 0
             Try
 
-                Dim SelectQuery_ As String = ""
-                SelectQuery_ &= "SELECT A.RowID" & vbCrLf
-                SelectQuery_ &= ",A.ItemNo" & vbCrLf
-                SelectQuery_ &= ",A.ItemName" & vbCrLf
-                SelectQuery_ &= ",A.Calibration" & vbCrLf
-                SelectQuery_ &= ",A.Test" & vbCrLf
-                SelectQuery_ &= ",A.Repair" & vbCrLf
-                SelectQuery_ &= ",A.ApproximateFDateOfReturnItem" & vbCrLf
-                SelectQuery_ &= ",A.IsAssignedToSpecialist" & vbCrLf
-                SelectQuery_ &= ",A.AssignedToSpecialistFDate" & vbCrLf
-                SelectQuery_ &= ",A.IsOutsourc" & vbCrLf
-                SelectQuery_ &= ",A.OutsourcingFDate" & vbCrLf
-                SelectQuery_ &= ",RH.ReceiptFDate" & vbCrLf
-                SelectQuery_ &= ",DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE()) as DaysAfterReturnDays" & vbCrLf
-                SelectQuery_ &= ",P.RowCode AS GN_Person_GN_Fix_PersonType_ID_C" & vbCrLf
-                SelectQuery_ &= ",P.RowName AS GN_Person_GN_Fix_PersonType_ID_N" & vbCrLf
-                SelectQuery_ &= ",CH.CertificateNo" & vbCrLf
-                SelectQuery_ &= ",CH.IsFinish" & vbCrLf
-                SelectQuery_ &= ",SIH.DocNo" & vbCrLf
-                SelectQuery_ &= ",SIH.InvoiceFDate" & vbCrLf
-                SelectQuery_ &= ",SIH.CanDeliver" & vbCrLf
-                SelectQuery_ &= "FROM SK_ReceiptD A" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_ReceiptH RH ON A.SK_ReceiptH_ID = RH.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN GN_Person_GN_Fix_PersonType PFPT ON RH.GN_Person_GN_Fix_PersonType_ID = PFPT.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN GN_Person P ON PFPT.GN_Person_ID = P.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_CertificateH CH ON A.RowID = CH.SK_ReceiptD_ID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceD_ReceiptD SIDRD ON A.RowID = SIDRD.SK_ReceiptD_ID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceD SIND ON SIDRD.SK_SaleInvoiceD_ID = SIND.RowID" & vbCrLf
-                SelectQuery_ &= "LEFT JOIN SK_SaleInvoiceH SIH ON SIND.SK_SaleInvoiceH_ID = SIH.RowID" & vbCrLf
-                SelectQuery_ &= "WHERE (A.GN_Company_ID = @GN_Company_ID)" & vbCrLf
-                SelectQuery_ &= "AND ((DATEDIFF(DAY,A.ApproximateDateOfReturnItem,GETDATE())) > (SELECT ISNULL(GAS.SK_AlarmReceiptDNotDeliveredDays,0) FROM GN_AppSetting GAS WHERE (GAS.GN_Company_ID = @GN_Company_ID)))" & vbCrLf
-                SelectQuery_ &= "AND (A.IsDelivered = 'False')" & vbCrLf
-                SelectQuery_ &= "AND (SIH.IsDelivered = 0)" & vbCrLf
-                SelectQuery_ &= "" & vbCrLf
+                Dim SelectQuery_ As String = SK_ReceiptD_Alarm_1_SelectQuery()
 
 
                 '-------------------------- Complete Query
