@@ -1010,6 +1010,7 @@ Namespace Warehouse
                 Dim str_Select As String = ""
                 str_Select += "SELECT A.CM_Good_ID, A.WH_Warehouse_ID" + vbNewLine
                 str_Select += "FROM WH_Stock A" + vbNewLine
+                str_Select += "WHERE (A.GN_Company_ID = @GN_Company_ID)" + vbNewLine
 
                 str_Select += "" + vbNewLine
 
