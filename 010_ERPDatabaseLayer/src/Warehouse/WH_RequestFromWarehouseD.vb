@@ -176,8 +176,8 @@ Public Class WH_RequestFromWarehouseD
                 Dim _WH_RequestFromWarehouseD_ID As Long = RowID_
                 Dim _WH_RequestFromWarehouseH_ID As Long = -1
 
-                Dim _Table As DataTable = Select_By_RowID(RowID_)
-                If _Table.Rows.Count > 0 Then _WH_RequestFromWarehouseH_ID = Validating.GetNumericValue(_Table.Rows(0)(WH_RequestFromWarehouseH_ID), -1)
+                _WH_RequestFromWarehouseH_ID = Get_WH_RequestFromWarehouseH_ID(RowID_)
+                If _WH_RequestFromWarehouseH_ID = -1 Then Exit Try
 
                 Dim _CM_GoodComponents As New CM_GoodComponents()
                 Dim _Table2 As DataTable = _CM_GoodComponents.Select_All(CM_Good_ID_, "")
@@ -722,6 +722,7 @@ Public Class WH_RequestFromWarehouseD
             Str_GetLocalVariables += "SELECT @CM_CodingSystems_ID = CS.RowID" & vbCrLf
             Str_GetLocalVariables += "FROM CM_CodingSystems CS" & vbCrLf
             Str_GetLocalVariables += "WHERE (CS.IsDefault = 1)" & vbCrLf
+            Str_GetLocalVariables += "AND (CS.GN_Company_ID = @GN_Company_ID)" & vbCrLf
             Str_GetLocalVariables += vbCrLf
             '---------------------------------------------------------------
             Dim Str_Select As String
