@@ -73,14 +73,15 @@ Public Class WH_Stock
 
             Dim Stock_ As Decimal
 
-            If IsExist_(CM_Good_ID_, WH_Warehouse_ID_) = False Then
+            Dim Current_ As Object = Read_Stock_Locked_(CM_Good_ID_, WH_Warehouse_ID_)
+            If Current_ Is Nothing Then
                 ' Insert_ and Update_ have already recorded their error, so exiting here just
                 ' returns False.
                 If Insert_(CM_Good_ID_, WH_Warehouse_ID_, Value_) = False Then Exit Function
             Else
-                ' The read runs on its own connection, so it sees the stock the way IsExist_ does,
-                ' including uncommitted changes.
-                Stock_ = Get_Stock(CM_Good_ID_, WH_Warehouse_ID_)
+                ' The read runs in the caller's transaction, so it sees that transaction's own
+                ' changes and holds the row until the transaction ends.
+                Stock_ = Validating.GetNumericValue(Current_, Decimal.Zero)
                 Stock_ = Stock_ + Value_
                 If Update_(CM_Good_ID_, WH_Warehouse_ID_, Stock_) = False Then Exit Function
             End If
@@ -110,13 +111,14 @@ Public Class WH_Stock
 
             Dim Stock_ As Decimal
 
-            If IsExist_(CM_Good_ID_, WH_Warehouse_ID_) = False Then
+            Dim Current_ As Object = Read_Stock_Locked_(CM_Good_ID_, WH_Warehouse_ID_)
+            If Current_ Is Nothing Then
                 ' With no row yet, the negated amount becomes the starting stock. For example,
                 ' decreasing by 5 inserts -5.
                 Value_ = -Value_
                 If Insert_(CM_Good_ID_, WH_Warehouse_ID_, Value_) = False Then Exit Function
             Else
-                Stock_ = Get_Stock(CM_Good_ID_, WH_Warehouse_ID_)
+                Stock_ = Validating.GetNumericValue(Current_, Decimal.Zero)
                 Stock_ = Stock_ - Value_
                 If Update_(CM_Good_ID_, WH_Warehouse_ID_, Stock_) = False Then Exit Function
             End If
@@ -176,12 +178,13 @@ Public Class WH_Stock
             Dim Columns_() As Object = {Stock}
             Dim Values_() As Object = {Stock_}
 
-            ' The parameter names in this filter must match the two parameters added below.
-            Cmd_ = SQL_Builder.Build_Update_Command(TableName_, Columns_, Values_, "(CM_Good_ID = @CM_Good_ID) and (WH_Warehouse_ID = @WH_Warehouse_ID)")
+            ' The parameter names in this filter must match the three parameters added below.
+            Cmd_ = SQL_Builder.Build_Update_Command(TableName_, Columns_, Values_, "(GN_Company_ID = @GN_Company_ID) and (CM_Good_ID = @CM_Good_ID) and (WH_Warehouse_ID = @WH_Warehouse_ID)")
             Cmd_.Connection = Connection_
             Cmd_.Transaction = Transaction_
             Cmd_.CommandTimeout = 300
             With Cmd_
+                .Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
                 .Parameters.AddWithValue("@CM_Good_ID", CM_Good_ID_)
                 .Parameters.AddWithValue("@WH_Warehouse_ID", WH_Warehouse_ID_)
             End With
@@ -303,6 +306,22 @@ Public Class WH_Stock
             cmd = Nothing
             If cn.State = ConnectionState.Open Then cn.Close()
         End Try
+    End Function
+    ''' <summary>
+    ''' Reads the stored stock inside the caller's transaction and locks the row, or the key range
+    ''' when no row exists, until that transaction ends. Returns Nothing when there is no row.
+    ''' Errors are passed on to the caller.
+    ''' </summary>
+    Private Function Read_Stock_Locked_(CM_Good_ID_ As Long, WH_Warehouse_ID_ As Long) As Object
+        Using cmd As New SqlCommand("SELECT A.Stock FROM WH_Stock A WITH (UPDLOCK, HOLDLOCK) " &
+                                    "WHERE (A.GN_Company_ID = @GN_Company_ID) AND (A.CM_Good_ID = @CM_Good_ID) " &
+                                    "AND (A.WH_Warehouse_ID = @WH_Warehouse_ID)", Connection_, Transaction_)
+            cmd.CommandTimeout = 300
+            cmd.Parameters.AddWithValue("@GN_Company_ID", PublicVariables.CurrentCompanyInfo_.RowID)
+            cmd.Parameters.AddWithValue("@CM_Good_ID", CM_Good_ID_)
+            cmd.Parameters.AddWithValue("@WH_Warehouse_ID", WH_Warehouse_ID_)
+            Return cmd.ExecuteScalar
+        End Using
     End Function
 #End Region
 
