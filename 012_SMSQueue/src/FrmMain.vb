@@ -266,6 +266,7 @@ Public Class FrmMain
             TransactionComplete = True
 
         Catch exp As Exception
+            Err_.ErrDesc = exp.Message
         End Try
 1000:
         If Cn.State = ConnectionState.Open Then
@@ -438,9 +439,9 @@ Public Class FrmMain
                 Dim SMS_Text As String = GetStringValue(GridEX1.GetRow(i).Cells("SMS_Text").Value, "").Trim
                 Dim MobileNumberTo As String = GetStringValue(GridEX1.GetRow(i).Cells("MobileNumberTo").Value, "").Trim
 
-                ' Only rows with text and an 11-character number are sent. All other rows go to
+                ' Only rows with text and a valid 11-character number are sent. All other rows go to
                 ' the Else branch and are marked sent without sending, so they leave the queue.
-                If SMS_Text.Trim.Length > 0 And MobileNumberTo.Length = 11 Then
+                If SMS_Text.Trim.Length > 0 And MobileNumberTo.Length = 11 And IsMobileNumberValid(MobileNumberTo) Then
 
                     SMS_Text = GetFarsi(SMS_Text)
 
