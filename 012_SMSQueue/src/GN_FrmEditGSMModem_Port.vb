@@ -101,11 +101,12 @@ Public Class GN_FrmEditGSMModem_Port
             Result_ = True
 
         Catch ex As Exception
+            ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
         End Try
 
 A01:
-        ' Reached after success, after a False update, and after an exception swallowed by the
-        ' empty Catch. Result_ alone records whether Commit ran.
+        ' Reached after success, after a False update, and after an exception recorded in Err_ by
+        ' the Catch. Result_ alone records whether Commit ran.
         If Conn_.State = ConnectionState.Open Then Conn_.Close()
 
         If Not Result_ Then ERP_Common.PublicVariables.Err_.MsgErr()
@@ -131,6 +132,8 @@ A01:
             Result_ = True
 
         Catch ex As Exception
+            ' A getter that failed has already recorded its cause (and returned -1, which throws here).
+            If Not ERP_Common.PublicVariables.Err_.IsErr Then ERP_Common.PublicVariables.Err_.ErrDesc = ex.Message
         End Try
 
         If Not Result_ Then ERP_Common.PublicVariables.Err_.MsgErr()
