@@ -142,11 +142,8 @@ Public Class PR_PurchaseOrderD
 
                 'اگر کالای جدید از نوع کامپوننتی است سطرهای کامپوننتی درج میشوند
                 Dim ParenID_ As Long = RowID_
-                Dim PR_PurchaseOrderH_ID_ As Long = (-1)
-                Dim PurchaseOrderD_DT As DataTable = Select_By_RowID(RowID_)
-                If PurchaseOrderD_DT.Rows.Count > 0 Then
-                    PR_PurchaseOrderH_ID_ = CLng(Validating.GetNumericValue(PurchaseOrderD_DT.Rows(0).Item(PR_PurchaseOrderH_ID), -1))
-                End If
+                Dim PR_PurchaseOrderH_ID_ As Long = Get_PR_PurchaseOrderH_ID(RowID_)
+                If PR_PurchaseOrderH_ID_ = -1 Then Exit Function
 
                 Dim CM_GoodComponents As New ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents
                 Dim CM_GoodComponents_DT As DataTable = CM_GoodComponents.Select_All(CM_Good_ID_, "")

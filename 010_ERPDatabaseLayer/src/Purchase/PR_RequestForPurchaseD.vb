@@ -177,11 +177,8 @@ ExitFunction:
 
             If (BCM_Good.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = 2) Then
                 Dim PR_RequestForPurchaseD_ID_ As Long = RowID_
-                Dim PR_RequestForPurchaseH_ID_ As Long = -1
-                Dim Table_PR_RFPD As DataTable = Select_By_RowID(RowID_)
-                If Table_PR_RFPD.Rows.Count > 0 Then
-                    PR_RequestForPurchaseH_ID_ = WelmeviaLibrary.WelmeviaValidation.Validating.GetNumericValue(Table_PR_RFPD.Rows(0).Item(PR_RequestForPurchaseH_ID), -1)
-                End If
+                Dim PR_RequestForPurchaseH_ID_ As Long = Get_PR_RequestForPurchaseH_ID(RowID_)
+                If PR_RequestForPurchaseH_ID_ = -1 Then GoTo ExitFunction
                 Dim BCM_GoodComponents As New ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents()
                 Dim Table As DataTable = BCM_GoodComponents.Select_All(CM_Good_ID_, "")
 

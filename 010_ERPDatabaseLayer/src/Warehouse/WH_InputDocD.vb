@@ -217,11 +217,8 @@ Exit_Try:
 			If CM_Good_.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = 2 Then
 
 				Dim inserted_id As Long = RowID_
-				Dim WH_InputDocH_ID_ As Long = -1
-				Dim DT As DataTable = Select_By_RowID(RowID_)
-				If DT.Rows.Count > 0 Then
-					WH_InputDocH_ID_ = Validating.GetNumericValue(DT.Rows(0)(WH_InputDocH_ID), -1)
-				End If
+				Dim WH_InputDocH_ID_ As Long = Get_WH_InputDocH_ID(RowID_)
+				If WH_InputDocH_ID_ = -1 Then GoTo Exit_Try
 
 				' if componet read components list
 				Dim com_ As New ERP_DatabaseLayer.CommodityManagement.CM_GoodComponents()

@@ -262,9 +262,8 @@ Namespace Warehouse
                 If CM_Good.Get_CM_Fix_GoodType1_ID(CM_Good_ID_) = 2 Then
 
                     Dim RowID_Main_ As Int64 = RowID_
-                    Dim WH_OutputDocH_ID_ As Int64 = -1
-                    Dim Dt_WH_OutputDocD As DataTable = Me.Select_By_RowID(RowID_)
-                    If Dt_WH_OutputDocD.Rows.Count > 0 Then WH_OutputDocH_ID_ = CLng(Validating.GetNumericValue(Dt_WH_OutputDocD.Rows(0).Item(WH_OutputDocH_ID), -1))
+                    Dim WH_OutputDocH_ID_ As Int64 = Get_WH_OutputDocH_ID(RowID_)
+                    If WH_OutputDocH_ID_ = -1 Then Exit Try
 
                     Dim CM_GoodComponents As New CM_GoodComponents
                     Dim Dt_CM_GoodComponents As DataTable = CM_GoodComponents.Select_All(CM_Good_ID_, "")
