@@ -16,8 +16,8 @@ Imports ERP_DatabaseLayer.General
 ' and person names, the before-invoice print's sub-row counts, a city name and a sale center's code holding _,
 ' a price line's enclosing quantity range, an indicator book's text number part, the next input letter number
 ' of a year 140x, a not-found certificate row id, an act's update after its deletion, a certificate printed
-' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee
-' and the alarm count with the list's filter.
+' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee,
+' the alarm count with the list's filter and a good's stock changed while another company holds the same ids.
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -604,6 +604,24 @@ Public Class ERPDatabaseLayerTests
         Dim Rows_ = New ERP_DatabaseLayer.Secretariat.SE_IndicatorBookNumberParts().Select_All(Enums.IsActive.All, 660001, "").Rows
         Assert.Equal("AB", CStr(Rows_(0)("MainValue")))
         Assert.Equal("42", CStr(Rows_(1)("MainValue")))
+    End Sub
+
+    ' A good's stock changed in one company leaves another company's stock of the same good and warehouse ids alone.
+    <Fact>
+    Public Sub WH_Stock_INCREASE_Stock_LeavesAnotherCompanysStock()
+        PublicVariables.CnString = UpdaterDb.Value
+        TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO WH_Stock (GN_Company_ID, CM_Good_ID, WH_Warehouse_ID, Stock) VALUES (1, 880004, 880005, 10);" &
+            "INSERT INTO WH_Stock (GN_Company_ID, CM_Good_ID, WH_Warehouse_ID, Stock) VALUES (2, 880004, 880005, 50)")
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Assert.True(New ERP_DatabaseLayer.Warehouse.WH_Stock(Tr_, c).INCREASE_Stock(880004, 880005, 3), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Dim Stock_ = Function(Company_ As Integer) CDec(TestDatabase.Scalar(PublicVariables.CnString, "SELECT Stock FROM WH_Stock WHERE GN_Company_ID = " & Company_ & " AND CM_Good_ID = 880004"))
+        Assert.Equal(13D, Stock_(1))
+        Assert.Equal(50D, Stock_(2))
     End Sub
 
 End Class
