@@ -887,10 +887,12 @@ Public Class WH_OutputDocH
             PublicVariables.Err_.ErrDesc = ex.Message
             PublicVariables.Err_.ErrNumber = Err.Number() & "/" & ex.ErrorCode
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Get_IsAutomatic"
+            Result = True
         Catch ex As Exception
             PublicVariables.Err_.ErrDesc = Err.Description
             PublicVariables.Err_.ErrNumber = Err.Number()
             PublicVariables.Err_.ErrRutine = ClassFullName_ & "Get_IsAutomatic"
+            Result = True
         Finally
             SqlComm = Nothing
             If sqlConn.State = ConnectionState.Open Then
