@@ -388,6 +388,7 @@ Namespace Banking
                     .ErrNumber = Err.Number & "/" & ex.ErrorCode
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Get_IsTransfered"
                 End With
+                Get_IsTransfered = True
 
             Catch ex As Exception
                 With Err_
@@ -395,6 +396,7 @@ Namespace Banking
                     .ErrNumber = Err.Number
                     .ErrRutine = "ERP_DatabaseLayer.Banking.BN_AccountTransaction.Get_IsTransfered"
                 End With
+                Get_IsTransfered = True
 
             Finally
                 Cm_ = Nothing

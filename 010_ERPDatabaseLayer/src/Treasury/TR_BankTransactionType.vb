@@ -466,12 +466,14 @@ Public Class TR_BankTransactionType
                 .ErrNumber = CStr(Err.Number & "/" & ex.ErrorCode)
                 .ErrRutine = ClassFullName_ & "Get_IsFixRecord"
             End With
+            Result = True
         Catch ex As Exception
             With PublicVariables.Err_
                 .ErrDesc = Err.Description
                 .ErrNumber = CStr(Err.Number)
                 .ErrRutine = ClassFullName_ & "Get_IsFixRecord"
             End With
+            Result = True
         Finally
             Command = Nothing
             If Connection.State = ConnectionState.Open Then

@@ -1274,6 +1274,7 @@ Public Class WH_InputDocH
                 .ErrNumber = Err.Number & "/" & ExceptionObj.ErrorCode
                 .ErrRutine = ClassFullName_ & "Get_IsAutomatic"
             End With
+            Result_ = True
 
         Catch ExceptionObj As Exception
 
@@ -1282,6 +1283,7 @@ Public Class WH_InputDocH
                 .ErrNumber = Err.Number
                 .ErrRutine = ClassFullName_ & "Get_IsAutomatic"
             End With
+            Result_ = True
 
         Finally
             myCommand = Nothing
