@@ -17,7 +17,8 @@ Imports ERP_DatabaseLayer.General
 ' a price line's enclosing quantity range, an indicator book's text number part, the next input letter number
 ' of a year 140x, a not-found certificate row id, an act's update after its deletion, a certificate printed
 ' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee,
-' the alarm count with the list's filter and a good's stock changed while another company holds the same ids.
+' the alarm count with the list's filter, a good's stock changed while another company holds the same ids
+' and the goods in stock of the current company only.
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -622,6 +623,19 @@ Public Class ERPDatabaseLayerTests
         Dim Stock_ = Function(Company_ As Integer) CDec(TestDatabase.Scalar(PublicVariables.CnString, "SELECT Stock FROM WH_Stock WHERE GN_Company_ID = " & Company_ & " AND CM_Good_ID = 880004"))
         Assert.Equal(13D, Stock_(1))
         Assert.Equal(50D, Stock_(2))
+    End Sub
+
+    ' The goods in stock are the current company's: another company's stock rows in the same database are not listed.
+    <Fact>
+    Public Sub WH_Reports_CM_Good_IDs_From_WH_Stock_TakesTheCurrentCompany()
+        PublicVariables.CnString = UpdaterDb.Value
+        PublicVariables.CurrentCompanyInfo_.RowID = 880004
+        TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO WH_Stock (GN_Company_ID, CM_Good_ID, WH_Warehouse_ID, Stock) VALUES (880004, 880004, 11, 5);" &
+            "INSERT INTO WH_Stock (GN_Company_ID, CM_Good_ID, WH_Warehouse_ID, Stock) VALUES (880005, 880004, 12, 7)")
+        Dim Rows_ = New ERP_DatabaseLayer.Warehouse.WH_Reports().CM_Good_IDs_From_WH_Stock("AND (CM_Good_ID = 880004)").Rows
+        Assert.Equal(1, Rows_.Count)
+        Assert.Equal(11L, CLng(Rows_(0)("WH_Warehouse_ID")))
     End Sub
 
 End Class
