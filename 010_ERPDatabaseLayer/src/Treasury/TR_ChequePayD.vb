@@ -718,7 +718,8 @@ Public Class TR_ChequePayD
                     SelectCore &= "LEFT JOIN AC_DocD DD ON A.RowID = DD.AutoDocID AND DD.AC_Fix_AutoDoc_ID = " & CInt(Enums.AC_Fix_AutoDoc.Cheque_ChequeReceiver) & " AND DD.AutoDoc_Recognition = " & CInt(Enums.Ordinary.Yes) & vbCrLf
                 Case CStr(CInt(Enums.TR_Fix_ChequePayAction.ChequeReceiverRemove))
                     SelectCore &= "LEFT JOIN AC_DocD DD ON A.RowID = DD.AutoDocID AND DD.AC_Fix_AutoDoc_ID = " & CInt(Enums.AC_Fix_AutoDoc.Cheque_ChequeReceiverRemove) & " AND DD.AutoDoc_Recognition = " & CInt(Enums.Ordinary.Yes) & vbCrLf
-                Case CStr(CInt(Enums.TR_Fix_ChequePayAction.PayChequeToOtherPerson))
+                Case Else '---PayChequeToOtherPerson (no automatic document), no action or another list: DD matches nothing
+                    SelectCore &= "LEFT JOIN AC_DocD DD ON 1 = 0" & vbCrLf
             End Select
 
 
