@@ -17,8 +17,9 @@ Imports ERP_DatabaseLayer.General
 ' a price line's enclosing quantity range, an indicator book's text number part, the next input letter number
 ' of a year 140x, a not-found certificate row id, an act's update after its deletion, a certificate printed
 ' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee,
-' the alarm count with the list's filter, a good's stock changed while another company holds the same ids
-' and the goods in stock of the current company only.
+' the alarm count with the list's filter, a good's stock changed while another company holds the same ids,
+' the goods in stock of the current company only and the paid cheques, passed on to another person, awaiting
+' a document.
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -585,6 +586,19 @@ Public Class ERPDatabaseLayerTests
         End Using
         Assert.True(New ERP_DatabaseLayer.Sale.SL_SaleCenter().IsUnique_RowCode("x_y", -1))
         Assert.False(New ERP_DatabaseLayer.Sale.SL_SaleCenter().IsUnique_RowCode("x1y", -1))
+    End Sub
+
+    ' A cheque paid on to another person, with no automatic document, is listed for one; so is it with no action given.
+    <Fact>
+    Public Sub TR_ChequePayD_Select_For_AutoDoc_ListsAPayToOtherPersonCheque()
+        PublicVariables.CnString = UpdaterDb.Value
+        PublicVariables.CurrentCompanyInfo_.RowID = 550001
+        TestDatabase.Scalar(PublicVariables.CnString,
+            "INSERT INTO TR_ChequePayD (GN_Company_ID, TR_Fix_ChequePayAction_ID, FDate, Tot) VALUES (550001, 5, N'1405/01/10', 1000)")
+        Dim ChequePayD_ As New ERP_DatabaseLayer.Treasury.TR_ChequePayD()
+        Assert.Equal(1, ChequePayD_.Select_For_AutoDoc(CStr(CInt(Enums.TR_Fix_ChequePayAction.PayChequeToOtherPerson)), "").Rows.Count)
+        Assert.Equal(1, ChequePayD_.Select_For_AutoDoc("", "").Rows.Count)
+        Assert.Equal("", PublicVariables.Err_.ErrDesc)
     End Sub
 
     ' Moving an indicator book's number on counts up its numeric auto-number part and keeps a text one.
