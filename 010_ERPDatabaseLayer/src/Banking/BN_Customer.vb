@@ -158,7 +158,6 @@ Public Class BN_Customer
                                    ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_By_RowID"
         Dim Records_v As New DataSet
-        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -197,7 +196,6 @@ Public Class BN_Customer
                               ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_All"
         Dim Records_v As New DataSet
-        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -349,7 +347,6 @@ Public Class BN_Customer
                                               ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_For_DateOfBirth_SMS"
         Dim Records_v As New DataSet
-        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand
@@ -436,7 +433,6 @@ Public Class BN_Customer
                                          ) As DataTable
         Const rutine_v As String = ClassFullName_ & "Select_With_RowNumber"
         Dim Records_v As New DataSet
-        Records_v.Tables.Add("Table")
         Dim Adapter_v As New SqlClient.SqlDataAdapter()
         Dim cnSQL As New SqlConnection(PublicVariables.CnString)
         Dim cmd As New SqlClient.SqlCommand

@@ -232,7 +232,6 @@ Namespace Banking
                                 ByVal InsertedBy_ As Long, _
                                 ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -533,7 +532,6 @@ Namespace Banking
             ByVal FDate_2_ As String, _
             ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -633,7 +631,6 @@ Namespace Banking
             ByVal FDate_2_ As String, _
             ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -729,7 +726,6 @@ Namespace Banking
        ByVal FDate_2_ As String, _
        ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -830,7 +826,6 @@ Namespace Banking
         ByVal FDate_2_ As String, _
         ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -920,7 +915,6 @@ Namespace Banking
         ByVal FDate_2_ As String, _
         ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -1044,7 +1038,6 @@ Namespace Banking
         ByVal FDate_2_ As String, _
         ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -1190,7 +1183,6 @@ Namespace Banking
 
         Public Function BN_Account_IntroductionLetterForLoan_01(ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
@@ -1295,7 +1287,6 @@ Namespace Banking
 
         Public Function BN_AccountTransaction_Negative_RemainedPrice(ByVal Where_ As String) As DataTable
             Dim ds As New DataSet
-            ds.Tables.Add("Table")
             Dim adptr As New SqlClient.SqlDataAdapter
             Dim cnSQL As New SqlClient.SqlConnection(PublicVariables.CnString)
             Dim SQLCommand As New SqlClient.SqlCommand
