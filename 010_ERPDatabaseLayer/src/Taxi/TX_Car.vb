@@ -34,6 +34,10 @@ Public Class TX_Car
     Public Const UpdateServerDateTime As String = "UpdateServerDateTime"                            'زمان آخرین به روز رسانی سطر بر اساس زمان سرور
     Public Const RowUpdateVersion As String = "RowUpdateVersion"                                    'شماره آخرین به روز رسان ردیف
     Public Const UniqueIdentifierValue As String = "UniqueIdentifierValue"                          'شناسه یکتا کد گذاری شده
+    ' Names of the columns that Select_All adds to the car's own columns.
+    Public Const TX_CarDriverPrimary_N As String = "TX_CarDriverPrimary_N"
+    Public Const InsertedBy_N As String = "InsertedBy_N"
+    Public Const UpdatedBy_N As String = "UpdatedBy_N"
     Public Property Transaction() As SqlTransaction
         Get
             Return Transaction_
