@@ -88,18 +88,18 @@ Namespace QuameFen
                 ' ========================================================================================
                 Dim InvoiceDate_ = ERP_Common.Common.Common.MiladiDate_YYYY_MM_DD(InvoiceFDate_)
                 ' ========================================================================================
-                Dim M001 As Decimal = 0
-                Dim M002 As Decimal = 0
-                Dim M003 As Decimal = 0
-                Dim M004 As Decimal = 0
-                Dim M005 As Decimal = 0
+                Dim SumTotal_ As Decimal = 0
+                Dim SumDiscount_ As Decimal = 0
+                Dim SumTotalMinusSumDiscount_ As Decimal = 0
+                Dim SumTax_ As Decimal = 0
+                Dim SumTotalMinusSumDiscountPlusSumTax_ As Decimal = 0
                 ' ========================================================================================
-                Dim S001 As Integer = 0
+                Dim CountDetail_ As Integer = 0
 
-                Dim F006 As Integer = CInt(CurrentCompanyInfo_.RowID)
-                Dim F007 As Integer = CInt(CurrentUserInfo_.RowID)
-                Dim F008 As String = strFarsiDate
-                Dim F009 As String = WelmeviaLibrary.Common.Common.MyFormatTime
+                Dim CurrentCompanyInfo_RowID_ As Integer = CInt(CurrentCompanyInfo_.RowID)
+                Dim CurrentUserInfo_RowID_ As Integer = CInt(CurrentUserInfo_.RowID)
+                Dim fDateInsert_ As String = strFarsiDate
+                Dim fTimeInsert_ As String = WelmeviaLibrary.Common.Common.MyFormatTime
 
                 Dim ObjectField() As Object = { _
                                               GN_Company_ID, _
@@ -123,24 +123,24 @@ Namespace QuameFen
                                               UniqueIdentifierValue}
 
                 Dim ObjectValue() As Object = { _
-                                              F006, _
+                                              CurrentCompanyInfo_RowID_, _
                                               GN_Person_GN_Fix_PersonType_ID_, _
                                               DocNo_, _
                                               InvoiceFDate_, _
                                               InvoiceDate_, _
                                               IsCash_, _
                                               IsNonCash_, _
-                                              S001, _
-                                              M001, _
-                                              M002, _
-                                              M003, _
-                                              M004, _
-                                              M005, _
+                                              CountDetail_, _
+                                              SumTotal_, _
+                                              SumDiscount_, _
+                                              SumTotalMinusSumDiscount_, _
+                                              SumTax_, _
+                                              SumTotalMinusSumDiscountPlusSumTax_, _
                                               ExpirationFDate_, _
                                               RowDesc_, _
-                                              F007, _
-                                              F008, _
-                                              F009, _
+                                              CurrentUserInfo_RowID_, _
+                                              fDateInsert_, _
+                                              fTimeInsert_, _
                                               UniqueIdentifierValue_}
 
                 objComm = SQL_Builder.Build_Insert_Command(TableName_, ObjectField, ObjectValue)
