@@ -567,8 +567,8 @@ Namespace Engine
                         t(v).Suffix = " INTO"
                     End If
                     Dim tmp As Boolean
-                    Dim kk As Integer = k
-                    target = Ddl.TableName(_ctx, t, kk, tmp)
+                    Dim nameAt As Integer = k
+                    target = Ddl.TableName(_ctx, t, nameAt, tmp)
                 Case "DELETE"
                     Dim k As Integer = v + 1
                     If k < n AndAlso t(k).IsWord("TOP") Then Throw New SqlError(50000, "The SQL Server stand-in cannot run DELETE TOP.")
