@@ -229,8 +229,8 @@ Namespace Tds
             If Verbose Then Console.WriteLine("[session " & _session.Id & "] batch: " & Shorten(sql))
             _inProc = False
             Try
-                Dim ex As New Executor(_session, Me)
-                ex.Run(sql)
+                Dim executor As New Executor(_session, Me)
+                executor.Run(sql)
             Catch e As Exception
                 [Error](New SqlError(50000, "The SQL Server stand-in failed: " & e.Message))
             End Try
@@ -271,11 +271,11 @@ Namespace Tds
                     Dim sql As String = AsText(params(0).Value)
                     If Verbose Then Console.WriteLine("[session " & _session.Id & "] rpc: " & Shorten(sql) & String.Concat(params.Skip(2).Select(Function(p) " " & p.Name & "=" & AsText(If(p.Value, "")))))
                     Try
-                        Dim ex As New Executor(_session, Me)
+                        Dim executor As New Executor(_session, Me)
                         For k As Integer = 2 To params.Count - 1
-                            ex.AddParameter(params(k).Name, params(k).Type, params(k).Value)
+                            executor.AddParameter(params(k).Name, params(k).Type, params(k).Value)
                         Next
-                        ex.Run(sql)
+                        executor.Run(sql)
                     Catch e As Exception
                         [Error](New SqlError(50000, "The SQL Server stand-in failed: " & e.Message))
                     End Try
