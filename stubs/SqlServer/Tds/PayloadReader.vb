@@ -208,7 +208,7 @@ Namespace Tds
             Select Case t.Id
                 Case &HA5, &HAD, &HA7, &HAF, &HE7, &HEF
                     Dim n As Integer = U16()
-                    Dim kind As String = Choose(t.Id)
+                    Dim kind As String = UShortLenTypeName(t.Id)
                     spec = New TypeSpec(kind, If(kind.StartsWith("n"), t.MaxLen \ 2, t.MaxLen))
                     If n = &HFFFF Then Return DBNull.Value
                     Dim b() As Byte = Bytes(n)
@@ -304,7 +304,7 @@ Namespace Tds
             End Select
         End Function
 
-        Private Shared Function Choose(ByVal id As Byte) As String
+        Private Shared Function UShortLenTypeName(ByVal id As Byte) As String
             Select Case id
                 Case &HA5 : Return "varbinary"
                 Case &HAD : Return "binary"
