@@ -191,7 +191,7 @@ Namespace Engine
                     End If
                     Select Case col.Kind
                         Case ColKind.Int1
-                            If l < 0 OrElse l > 255 Then Return False
+                            If l < Byte.MinValue OrElse l > Byte.MaxValue Then Return False
                             o = CByte(l)
                         Case ColKind.Int2
                             If l < Short.MinValue OrElse l > Short.MaxValue Then Return False
