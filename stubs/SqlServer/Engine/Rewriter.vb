@@ -421,8 +421,7 @@ Namespace Engine
                         _t(parts(0)(0)).Text = Lexer.QuoteString(typeStr)
                     Case "SCOPE_IDENTITY", "IDENT_CURRENT", "OBJECT_ID", "DB_NAME", "DB_ID", "SUSER_SNAME", "SUSER_NAME",
                          "USER_NAME", "HOST_NAME", "APP_NAME", "ERROR_MESSAGE", "ERROR_NUMBER"
-                        Dim value As String = CallValue(t.Up, i + 2, close)
-                        t.Text = value
+                        t.Text = CallValue(t.Up, i + 2, close)
                         For k As Integer = i + 1 To close
                             _t(k).Text = ""
                         Next
@@ -469,8 +468,7 @@ Namespace Engine
                     Return "(SELECT seq FROM sqlite_sequence WHERE name = " & Lexer.QuoteString(StripSchema(AsText(args(0)))) & " COLLATE NOCASE)"
                 Case "OBJECT_ID"
                     If args.Count = 0 OrElse TypeOf args(0) Is DBNull Then Return "NULL"
-                    Dim id As Object = Catalog.ObjectId(_ctx, AsText(args(0)), If(args.Count > 1 AndAlso TypeOf args(1) IsNot DBNull, AsText(args(1)), Nothing))
-                    Return Literal(id)
+                    Return Literal(Catalog.ObjectId(_ctx, AsText(args(0)), If(args.Count > 1 AndAlso TypeOf args(1) IsNot DBNull, AsText(args(1)), Nothing)))
                 Case "DB_NAME" : Return Lexer.QuoteString(_ctx.Db.Name)
                 Case "DB_ID"
                     If args.Count = 0 Then Return "1"
