@@ -116,8 +116,7 @@ Namespace Tds
             p.Name = BVarChar()
             Dim status As Byte = U8()
             p.IsOutput = (status And 1) <> 0
-            Dim ti As TypeInfo = ReadTypeInfo()
-            p.Value = ReadValue(ti, p.Type)
+            p.Value = ReadValue(ReadTypeInfo(), p.Type)
             Return p
         End Function
 
