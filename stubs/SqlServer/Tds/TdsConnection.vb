@@ -171,7 +171,6 @@ Namespace Tds
 
         Private Function Login(ByVal msg() As Byte) As Boolean
             Try
-                Dim r As New PayloadReader(msg)
                 Dim field = Function(at As Integer) As String
                                 Dim ib As Integer = BitConverter.ToUInt16(msg, at)
                                 Dim cch As Integer = BitConverter.ToUInt16(msg, at + 2)
