@@ -18,8 +18,7 @@ Namespace Engine
             SyncLock All
                 Dim db As Database = Nothing
                 If Not All.TryGetValue(name, db) Then
-                    Dim bad As Char() = Path.GetInvalidFileNameChars
-                    If name.IndexOfAny(bad) >= 0 OrElse name.Contains("..") Then Throw New SqlError(4060, "Cannot open database """ & name & """ requested by the login. The login failed.", 11)
+                    If name.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 OrElse name.Contains("..") Then Throw New SqlError(4060, "Cannot open database """ & name & """ requested by the login. The login failed.", 11)
                     db = New Database(name)
                     All(name) = db
                 End If
