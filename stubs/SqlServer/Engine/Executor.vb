@@ -126,8 +126,7 @@ Namespace Engine
             Guard(st.Text, "SELECT", False,
                   Sub()
                       Dim rw As New Rewriter(_ctx, st.Toks)
-                      Dim sql As String = "SELECT CASE WHEN (" & rw.Run() & ") THEN 1 ELSE 0 END"
-                      Dim q As QueryResult = Query(sql)
+                      Dim q As QueryResult = Query("SELECT CASE WHEN (" & rw.Run() & ") THEN 1 ELSE 0 END")
                       result = q.Rows.Count > 0 AndAlso TypeOf q.Rows(0)(0) Is Long AndAlso CLng(q.Rows(0)(0)) = 1
                   End Sub)
             Return result
