@@ -82,8 +82,7 @@ Namespace GsmModem
                     Log("length " & Length & " does not fit PDU " & Hex)
                     Return vbCrLf & "+CMS ERROR: 304" & vbCrLf
                 End If
-                Dim sms As SubmitPdu = SubmitPdu.Decode(data)
-                Collect(sms)
+                Collect(SubmitPdu.Decode(data))
                 MessageReference = (MessageReference + 1) Mod 256
                 Return vbCrLf & "+CMGS: " & MessageReference & vbCrLf & vbCrLf & "OK" & vbCrLf
             Catch ex As Exception
