@@ -120,8 +120,7 @@ Namespace Global.Microsoft.Office.Interop.Word
             Dim Result As New List(Of List(Of XElement))
             If Xml Is Nothing Then Return Result
             For Each p As XElement In Xml.Descendants(W + "p")
-                Dim Para As XElement = p
-                Result.Add(p.Descendants(W + "t").Where(Function(t) t.Ancestors(W + "p").First() Is Para).ToList)
+                Result.Add(p.Descendants(W + "t").Where(Function(t) t.Ancestors(W + "p").First() Is p).ToList)
             Next
             Return Result
         End Function
