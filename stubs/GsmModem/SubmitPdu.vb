@@ -101,7 +101,7 @@ Namespace GsmModem
                 Case &H3E : Return "]"
                 Case &H40 : Return "|"
                 Case &H65 : Return "€"
-                Case &HA : Return ChrW(12)
+                Case &HA : Return vbFormFeed
             End Select
             Return " "
         End Function
