@@ -130,7 +130,7 @@ Namespace SMS.Encoder
                 Case "]"c : Return &H3E
                 Case "|"c : Return &H40
                 Case "€"c : Return &H65
-                Case ChrW(12) : Return &HA
+                Case ControlChars.FormFeed : Return &HA
             End Select
             Return -1
         End Function
