@@ -160,8 +160,7 @@ Namespace DevComponents.DotNetBar
                     If rects(i).IsEmpty Then Continue For
                     Dim r As Rectangle = rects(i)
                     Dim selected As Boolean = (i = m_SelectedTabIndex)
-                    Dim back As Color = If(selected, Color.FromArgb(253, 253, 254), ColorScheme.GetColor(eColorSchemePart.PanelBackground2))
-                    Using b As New SolidBrush(back)
+                    Using b As New SolidBrush(If(selected, Color.FromArgb(253, 253, 254), ColorScheme.GetColor(eColorSchemePart.PanelBackground2)))
                         g.FillRectangle(b, r)
                     End Using
                     g.DrawRectangle(p, r.X, r.Y, r.Width - 1, r.Height - If(selected, 0, 1))
