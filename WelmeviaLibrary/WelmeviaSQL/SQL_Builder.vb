@@ -127,8 +127,7 @@ Namespace WelmeviaSQL
         Private Function ValueText(ByVal Cmd_ As SqlCommand, ByVal Prefix_ As String, ByVal Column_ As Object _
                                  , ByVal Value_ As Object, ByVal Used_ As List(Of String)) As String
             If IsSqlKeyword(Value_) Then
-                Dim Expr_ As String = CStr(Value_).TrimStart()
-                Return Expr_.Substring(Sql_Keyword.Length).Trim
+                Return CStr(Value_).TrimStart().Substring(Sql_Keyword.Length).Trim
             End If
 
             Dim Name_ As New StringBuilder("@" & Prefix_)
