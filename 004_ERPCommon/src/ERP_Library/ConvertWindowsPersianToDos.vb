@@ -122,7 +122,7 @@ Namespace Global.ERP_Library
                     End If
                     Codes.Add(DualJoining(c)(Shape)) : IsLtr.Add(False)
                 ElseIf RightJoining.ContainsKey(c) Then
-                    Codes.Add(RightJoining(c)(If(JoinsPrev, 1, 0))) : IsLtr.Add(False)
+                    Codes.Add(RightJoining(c)(If(JoinsPrev, Final, Isolated))) : IsLtr.Add(False)
                 ElseIf NonJoining.ContainsKey(c) Then
                     Codes.Add(NonJoining(c)) : IsLtr.Add(False)
                 ElseIf DigitValue(c) >= 0 Then
