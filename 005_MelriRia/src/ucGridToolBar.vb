@@ -429,7 +429,7 @@ Public Class ucGridToolBar
         If Cols_.Count = 0 Then Exit Sub
         Dim Bounds_ As Rectangle = e.MarginBounds
         Dim Total_ As Single = Cols_.Sum(Function(c) CSng(Math.Max(c.Width, 60)))
-        Dim Widths_ As Single() = Cols_.Select(Function(c) CSng(Math.Max(c.Width, 60) * Bounds_.Width / Total_)).ToArray
+        Dim Widths_ As Single() = Cols_.Select(Function(c) Math.Max(c.Width, 60) * Bounds_.Width / Total_).ToArray
         Dim RTL_ As Boolean = (Grid_EXValue.RightToLeft = RightToLeft.Yes)
         Dim Font_ As Font = Grid_EXValue.Font
         Dim RowHeight_ As Single = Font_.GetHeight(e.Graphics) + 6
