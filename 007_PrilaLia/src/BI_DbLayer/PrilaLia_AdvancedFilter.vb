@@ -152,7 +152,7 @@ Public Class PrilaLia_AdvancedFilter
 
         Try
 
-            Dim InsertedBy_ As Integer = CInt(CurrentUserInfo_.RowID)
+            Dim InsertedBy_ As Integer = CurrentUserInfo_.RowID
             Dim FDateInsert_ As String = FarsiDate.strFarsiDate
             Dim FTimeInsert_ As String = Common.Common.MyFormatTime()
 
