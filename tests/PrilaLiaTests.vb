@@ -4,7 +4,8 @@ Imports System.Xml.Linq
 Imports Xunit
 
 ' 007 PrilaLia: FrmBI's grouped query (Create_Main_Select) over the program's own source query (Main_Select of its
-' app.config) on a fresh ERP database on the SQL Server stand-in, and a report saved and reopened through FrmMain.
+' app.config) on a fresh ERP database on the SQL Server stand-in, a report saved and reopened through FrmMain, and the
+' connection form's credential boxes after the data source changes.
 Public Class PrilaLiaTests
 
     Private ReadOnly Boxes As New List(Of String)
@@ -145,6 +146,17 @@ Public Class PrilaLiaTests
         Assert.Equal({"توجه"}, Boxes)                                   ' only "saved" (Msg.Info); no error box
         Assert.Equal(Saved_.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName), Reopened_.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal(Saved_.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray), Reopened_.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectToDataBase_SqlAuthenticationKeepsItsCredentialsAfterExcel()
+        Using Frm_ As New PrilaLia.FrmConnectToDataBase With {.IsShowMaximized = False}
+            Frm_.Show()
+            Frm_.cboAuthenticationMode.SelectedIndex = 1
+            Frm_.cboDataSource.SelectedIndex = 1
+            Frm_.cboDataSource.SelectedIndex = 0
+            Assert.True(Frm_.txtUserName.Enabled AndAlso Frm_.txtPassword.Enabled)
+        End Using
     End Sub
 
 End Class

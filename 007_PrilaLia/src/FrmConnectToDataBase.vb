@@ -197,8 +197,8 @@ Public Class FrmConnectToDataBase
         Try
 
             ' Both controls start hidden, so at most one is visible afterwards. Index 0 (SQL
-            ' Server) shows the parameters panel, index 1 (Excel) shows the Properties button, and
-            ' an index of -1 leaves both hidden.
+            ' Server) shows the parameters panel with the credentials that its authentication mode
+            ' allows, index 1 (Excel) shows the Properties button, and an index of -1 leaves both hidden.
             Panel_ConnectionParameters.Visible = False
             btnConnectionProperties.Visible = False
             txtUserName.Enabled = False
@@ -208,6 +208,7 @@ Public Class FrmConnectToDataBase
             Select Case cboDataSource.SelectedIndex
                 Case 0
                     Panel_ConnectionParameters.Visible = True
+                    cboAuthenticationMode_SelectedIndexChanged(sender, e)
                 Case 1
                     btnConnectionProperties.Visible = True
             End Select
