@@ -255,8 +255,9 @@ Partial Public Class AC_AutoDoc
 Err_Section:
     End Function
     ''' <summary>
-    ''' Posts the entries for returning a received cheque into voucher AC_DocH_ID_. It debits the
-    ''' coffer heading and credits either the payer's heading or a chosen receiver's heading.
+    ''' Posts the entries for taking back a handed-over received cheque into voucher AC_DocH_ID_,
+    ''' the reverse of TR_ChequeRecD_3. It debits the coffer heading and credits either the payable
+    ''' heading of the detail row's person or a chosen receiver's heading.
     ''' Returns False on any missing record, missing heading or failed insert. UPDATE mode writes
     ''' nothing.
     ''' </summary>
@@ -285,7 +286,7 @@ Err_Section:
                 ' from the header.
                 AC_AccountFloat_ID_ = Convert.ToInt64(Validating.GetNumericValue(dt_TR_ChequeRecD.Rows(0)("GN_Person_ID"), -1))
 
-                ' Pay-to type 1 returns the cheque to its payer. Type 2 credits the receiver
+                ' Pay-to type 1 takes the cheque back from that person. Type 2 credits the receiver
                 ' heading and float stored on the detail row.
                 TR_Fix_ChequePayToType_ID_ = Convert.ToInt32(Validating.GetNumericValue(dt_TR_ChequeRecD.Rows(0)("TR_Fix_ChequePayToType_ID"), -1))
                 AC_AccountTree_ID_Receiver = Convert.ToInt64(Validating.GetNumericValue(dt_TR_ChequeRecD.Rows(0)("AC_AccountTree_ID_Receiver"), -1))
@@ -319,7 +320,7 @@ Err_Section:
             End If
 
             Dim AC_AccountTree_ForOtherParts_ID As Long = AC_AccountTree_ForOtherParts_.Get_AC_AccountTree_ID(4, AC_AccountFloat_ID_)
-            ' The payer's heading is only required for pay-to type 1; type 2 uses the receiver
+            ' The person's heading is only required for pay-to type 1; type 2 uses the receiver
             ' heading instead.
             If AC_AccountTree_ForOtherParts_ID = -1 And TR_Fix_ChequePayToType_ID_ = 1 Then
                 PublicVariables.Err_.ErrDesc = "سر فصل مربوط به حسابهای پرداختنی اشخاص یا شرکتها یافت نشد"
@@ -389,7 +390,7 @@ Err_Section:
             ElseIf TR_Fix_ChequePayToType_ID_ = 2 Then
                 AC_AccountTree_ID_for_sarchashm = AC_AccountTree_ID
                 AC_AccountTree_ForOtherParts_ID_for_sarchashm = AC_AccountTree_ID_Receiver
-                ' The receiver's float replaces the payer's, so the credit row is tied to the
+                ' The receiver's float replaces the person's, so the credit row is tied to the
                 ' receiver.
                 GN_Person_ID_ = AC_AccountFloat_ID_Receiver
             End If
