@@ -18,8 +18,8 @@ Imports ERP_DatabaseLayer.General
 ' of a year 140x, a not-found certificate row id, an act's update after its deletion, a certificate printed
 ' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee,
 ' the alarm count with the list's filter, a good's stock changed while another company holds the same ids,
-' the goods in stock of the current company only and the paid cheques, passed on to another person, awaiting
-' a document.
+' the goods in stock of the current company only, the paid cheques, passed on to another person, awaiting
+' a document, and an industry tree node moved under another parent, with its sub-node's ancestor paths.
 Public Class ERPDatabaseLayerTests
 
     Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), "14330")
@@ -58,7 +58,7 @@ Public Class ERPDatabaseLayerTests
         PublicVariables.CurrentFinancialYearInfo_.RowID = -1
         PublicVariables.Err_.ClearErr()
         If Not Ready Then
-            CreateTables("GN_Country", "GN_Language", "SC_UserInfo", "SK_CertificateHReference", "AC_Fix_AutoDocAccountType", "AC_AccountTree", "AC_AccountTree_ForOtherParts")
+            CreateTables("GN_Country", "GN_Language", "SC_UserInfo", "SK_CertificateHReference", "AC_Fix_AutoDocAccountType", "AC_AccountTree", "AC_AccountTree_ForOtherParts", "GN_IndustryTree", "GN_IndustryTreePath")
             Ready = True
         End If
     End Sub
@@ -650,6 +650,32 @@ Public Class ERPDatabaseLayerTests
         Dim Rows_ = New ERP_DatabaseLayer.Warehouse.WH_Reports().CM_Good_IDs_From_WH_Stock("AND (CM_Good_ID = 880004)").Rows
         Assert.Equal(1, Rows_.Count)
         Assert.Equal(11L, CLng(Rows_(0)("WH_Warehouse_ID")))
+    End Sub
+
+    ' A tree node moved under another parent has its and its sub-node's ancestor rows in the path table made anew.
+    <Fact>
+    Public Sub GN_IndustryTree_Update_ToAnotherParentRebuildsThePaths()
+        Dim Id_ = Function(Guid_ As String) CLng(Functions.Get_RowID_By_UniqueIdentifier(GN_IndustryTree.TableName_, Guid_))
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Dim Tree_ As New GN_IndustryTree(Tr_, c)
+            Assert.True(Tree_.Insert_(-1, "1", "A", "", "ta") AndAlso Tree_.Insert_(-1, "2", "B", "", "tb") AndAlso
+                        Tree_.Insert_(Id_("ta"), "1", "C", "", "tc") AndAlso Tree_.Insert_(Id_("tc"), "1", "G", "", "tg"), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+            Tr_ = c.BeginTransaction()
+            Assert.True(New GN_IndustryTree(Tr_, c).Update_(Id_("tc"), Id_("tb"), "1", "C", "", True), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Dim Path_ = Function(Guid_ As String)
+                        Dim t As New DataTable
+                        Using a As New SqlDataAdapter("SELECT GN_IndustryTree_ID_RowLevel FROM GN_IndustryTreePath WHERE GN_IndustryTree_ID = " & Id_(Guid_) & " ORDER BY RowLevel", PublicVariables.CnString)
+                            a.Fill(t)
+                        End Using
+                        Return t.AsEnumerable().Select(Function(r) CLng(r(0))).ToArray()
+                    End Function
+        Assert.Equal({Id_("tb"), Id_("tc")}, Path_("tc"))
+        Assert.Equal({Id_("tb"), Id_("tc"), Id_("tg")}, Path_("tg"))
     End Sub
 
 End Class

@@ -156,6 +156,13 @@ Public Class GN_IndustryTree
             Command_.ExecuteNonQuery()
 
             If Update_FullRowCode(RowID_) = False Then Exit Try
+            For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                Command_ = Build_Delete_Command(GN_IndustryTreePath.TableName_, {GN_IndustryTreePath.GN_IndustryTree_ID}, {Row_(RowID)})
+                Command_.Connection = Connection_
+                Command_.Transaction = Transaction_
+                Command_.ExecuteNonQuery()
+                If Insert_Path(Row_(RowID)) = False Then Exit Try
+            Next
             ReturnValue = True
 
         Catch SqlExc As SqlException
