@@ -167,6 +167,14 @@ Public Class AC_ExpenseCenter
 
             If Cmd.ExecuteNonQuery() Then
                 If Update_FullRowCode(RowID_) = False Then Exit Try
+                For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                    Cmd.Dispose()
+                    Cmd = SQL_Builder.Build_Delete_Command(AC_ExpenseCenterPath.TableName_, {AC_ExpenseCenterPath.AC_ExpenseCenter_ID}, {Row_(RowID)})
+                    Cmd.Connection = Connection_
+                    Cmd.Transaction = Transaction_
+                    Cmd.ExecuteNonQuery()
+                    If Insert_Path(Row_(RowID)) = False Then Exit Try
+                Next
 
                 Result = True
             End If

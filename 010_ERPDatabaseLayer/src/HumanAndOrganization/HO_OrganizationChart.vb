@@ -146,6 +146,13 @@ Namespace HumanAndOrganization
                 Comm_.ExecuteNonQuery()
 
                 If Not Update_FullRowCode(RowID_) Then Exit Try
+                For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                    Comm_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(HO_OrganizationChartPath.TableName_, {HO_OrganizationChartPath.HO_OrganizationChart_ID}, {Row_(RowID)})
+                    Comm_.Connection = Connection_
+                    Comm_.Transaction = Transaction_
+                    Comm_.ExecuteNonQuery()
+                    If Not Insert_Path(Row_(RowID)) Then Exit Try
+                Next
 
                 Res_ = True
             Catch SQLExc As SqlClient.SqlException
