@@ -190,6 +190,14 @@ Public Class AC_Project
             End If
 
             If Not Update_FullRowCode(RowID_) Then Exit Try
+            For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                Command.Dispose()
+                Command = SQL_Builder.Build_Delete_Command(AC_ProjectPath.TableName_, {AC_ProjectPath.AC_Project_ID}, {Row_(RowID)})
+                Command.Connection = Connection_
+                Command.Transaction = Transaction_
+                Command.ExecuteNonQuery()
+                If Not Insert_Path(Row_(RowID)) Then Exit Try
+            Next
 
             _Return = True
         Catch SQLException_ As SqlClient.SqlException

@@ -213,6 +213,18 @@ Public Class AR_PlacesChart
             If Update_FullRowCode(RowID_) = False Then
                 Exit Function
             End If
+            For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                Com_.Dispose()
+                Com_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(AR_PlacesChartPath.TableName_, New Object() {AR_PlacesChartPath.AR_PlacesChart_ID}, New Object() {Row_(RowID)})
+                With Com_
+                    .Connection = Connection_
+                    .Transaction = Transaction_
+                    .ExecuteNonQuery()
+                End With
+                If Insert_Path(Row_(RowID)) = False Then
+                    Exit Function
+                End If
+            Next
 
             Update_ = True
         Catch ex As SqlClient.SqlException

@@ -175,6 +175,16 @@ Public Class CM_GoodCategory
             If Update_FullRowCode(RowID_) = False Then
                 Exit Try
             End If
+            For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                SqlCmd.Dispose()
+                SqlCmd = SQL_Builder.Build_Delete_Command(CM_GoodCategoryPath.TableName_, {CM_GoodCategoryPath.CM_GoodCategory_ID}, {Row_(RowID)})
+                SqlCmd.Connection = Connection_
+                SqlCmd.Transaction = Transaction_
+                SqlCmd.ExecuteNonQuery()
+                If Insert_Path(Row_(RowID)) = False Then
+                    Exit Try
+                End If
+            Next
 
             blnResult = True
         Catch SqlExcep As SqlException

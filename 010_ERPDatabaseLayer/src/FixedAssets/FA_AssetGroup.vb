@@ -162,6 +162,14 @@ Public Class FA_AssetGroup
 
             '------------------------------- FullRowCode
             If Not Update_FullRowCode(RowID_) Then Exit Try
+            For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                Com_UPDATE.Dispose()
+                Com_UPDATE = Build_Delete_Command(FA_AssetGroupPath.TableName_, {FA_AssetGroupPath.FA_AssetGroup_ID}, {Row_(RowID)})
+                Com_UPDATE.Connection = Connection_
+                Com_UPDATE.Transaction = Transaction_
+                Com_UPDATE.ExecuteNonQuery()
+                If Not Insert_Path(Row_(RowID)) Then Exit Try
+            Next
 
             Res_Update = True
 

@@ -183,6 +183,14 @@ Namespace FixedAssets
                 If Not Update_FullRowCode(RowID_) Then
                     Exit Function
                 End If
+                For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                    SqlCmd.Dispose()
+                    SqlCmd = Build_Delete_Command(FA_AssetPlacePath.TableName_, {FA_AssetPlacePath.FA_AssetPlace_ID}, {Row_(RowID)})
+                    SqlCmd.Connection = Connection_
+                    SqlCmd.Transaction = Transaction_
+                    SqlCmd.ExecuteNonQuery()
+                    If Not Insert_Path(Row_(RowID)) Then Exit Function
+                Next
 
                 Update_ = True
 

@@ -184,6 +184,14 @@ Namespace General
                 If Not Update_FullRowCode(RowID_) Then
                     Exit Try
                 End If
+                For Each Row_ As DataRow In Select_AccountAndSubAccountsForUpdateFullRowCode(RowID_).Rows
+                    Command_.Dispose()
+                    Command_ = WelmeviaLibrary.WelmeviaSQL.SQL_Builder.Build_Delete_Command(GN_PersonCategoryPath.TableName_, {GN_PersonCategoryPath.GN_PersonCategory_ID}, {Row_(RowID)})
+                    Command_.Connection = Connection_
+                    Command_.Transaction = Transaction_
+                    Command_.ExecuteNonQuery()
+                    If Not Insert_Path(Row_(RowID)) Then Exit Try
+                Next
 
                 Result_ = True
 
