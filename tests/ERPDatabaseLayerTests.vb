@@ -11,6 +11,7 @@ Imports ERP_DatabaseLayer.General
 ' tree of another part (AC_AccountTree_ForOtherPartsDefaultValues.Select_All). The tables come
 ' from the Updater's structure script, as a new database gets them; the Fix_ and payroll tables, the
 ' coffer balance report, the accounting views of a document's reports, a bank account's default account,
+' a bank account's customer changed by update,
 ' a customer's sponsored loans, active or settled, a loan's totals and due instalments, and the contact search
 ' run on a whole database made by the Updater (with its first rows), as do an asset operation's clerk
 ' and person names, the before-invoice print's sub-row counts, a city name and a sale center's code holding _,
@@ -292,6 +293,24 @@ Public Class ERPDatabaseLayerTests
         Dim Rows_ = New ERP_DatabaseLayer.Accounting.AC_AccountTree_ForOtherPartsDefaultValues().Select_By_RowID(5, Enums.AC_Fix_AutoDocAccountType.موجودی_حساب_بانکی).Rows
         Assert.Equal("", PublicVariables.Err_.ErrDesc)
         Assert.Equal(61L, CLng(Rows_(0)("AC_AccountTree_ID")))
+    End Sub
+
+    ' A bank account moved to another customer by Update_ keeps the new customer.
+    <Fact>
+    Public Sub BN_Account_Update_StoresTheNewCustomer()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim Guid_ As String = Functions.Get_UniqueIdentifier().ToString
+        Dim RowID_ As Long
+        Using c As New SqlConnection(PublicVariables.CnString)
+            c.Open()
+            Dim Tr_ = c.BeginTransaction()
+            Dim Account_ As New ERP_DatabaseLayer.Banking.BN_Account(Tr_, c)
+            Assert.True(Account_.Insert_(1, -1, 1, 1, -1, -1, 880011, "A-880011", "1405/01/10", "", "", "", "", "", "", "", "", -1, Guid_), PublicVariables.Err_.ErrDesc)
+            RowID_ = CLng(Functions.Get_RowID_By_UniqueIdentifier(ERP_DatabaseLayer.Banking.BN_Account.TableName_, Guid_, c, Tr_))
+            Assert.True(Account_.Update_(RowID_, 1, -1, 1, 1, -1, -1, 880012, "A-880011", "1405/01/10", "", "", "", "", "", "", "", ""), PublicVariables.Err_.ErrDesc)
+            Tr_.Commit()
+        End Using
+        Assert.Equal(880012L, CLng(New ERP_DatabaseLayer.Banking.BN_Account().Select_By_RowID(RowID_).Rows(0)("BN_Customer_ID")))
     End Sub
 
     ' A customer's sponsored loans, by the active/inactive filter.

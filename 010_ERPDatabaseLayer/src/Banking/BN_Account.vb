@@ -225,13 +225,13 @@ Public Class BN_Account
             Dim _RowUpdateVersion As String = "<<Sql_Keyword>> (RowUpdateVersion + 1) "
 
             Dim FildsName_ As Object() = {BN_Fix_AccountType1_ID, BN_Fix_AccountType2_ID, BN_Fix_AccountPaymentType_ID, BN_Fix_LegalAccountType_ID _
-                                     , BN_LegalAccountType_ID, AccountNo, FDateOpen, BankMellatID, PaymentTypeInfo, LegalAccCaption, LegalAccActivityPlace _
+                                     , BN_LegalAccountType_ID, BN_Customer_ID, AccountNo, FDateOpen, BankMellatID, PaymentTypeInfo, LegalAccCaption, LegalAccActivityPlace _
                                      , LegalAccActivityType, LegalAccRegisterNo, LegalAccMoreInfo, BN_DepositAccountType_ID _
                                      , RowDesc _
                                      , UpdatedBy, FDateUpdate, FTimeUpdate, UpdateServerDateTime, RowUpdateVersion}
 
             Dim FieldsValue As Object() = {BN_Fix_AccountType1_ID_, BN_Fix_AccountType2_ID_, BN_Fix_AccountPaymentType_ID_, BN_Fix_LegalAccountType_ID_ _
-                                     , BN_LegalAccountType_ID_, AccountNo_, FDateOpen_, BankMellatID_, PaymentTypeInfo_, LegalAccCaption_ _
+                                     , BN_LegalAccountType_ID_, BN_Customer_ID_, AccountNo_, FDateOpen_, BankMellatID_, PaymentTypeInfo_, LegalAccCaption_ _
                                      , LegalAccActivityPlace_, LegalAccActivityType_, LegalAccRegisterNo_, LegalAccMoreInfo_, BN_DepositAccountType_ID_ _
                                      , RowDesc_ _
                                      , _UpdatedBy, _FDateUpdate, _FTimeUpdate, _UpdateServerDateTime, _RowUpdateVersion}
