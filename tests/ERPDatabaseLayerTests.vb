@@ -17,7 +17,8 @@ Imports ERP_DatabaseLayer.General
 ' and person names, the before-invoice print's sub-row counts, a city name and a sale center's code holding _,
 ' a price line's enclosing quantity range, an indicator book's text number part, the next input letter number
 ' of a year 140x, a not-found certificate row id, an act's update after its deletion, a certificate printed
-' without a due date, a receipt's next item number after a deletion, a receipt updated without a transferee,
+' without a due date, a sale invoice line's certificate in its reports, a receipt's next item number
+' after a deletion, a receipt updated without a transferee,
 ' the alarm count with the list's filter, a good's stock changed while another company holds the same ids,
 ' the goods in stock of the current company only, the paid cheques, passed on to another person, awaiting
 ' a document, and an industry tree node moved under another parent, with its sub-node's ancestor paths.
@@ -577,6 +578,25 @@ Public Class ERPDatabaseLayerTests
         Assert.Equal(1, Reports_.SK_ReceiptD_Alarm_1(Where_).Rows.Count)
         Assert.Equal(1, Reports_.SK_ReceiptD_Alarm_1_Count(Where_))
         Assert.Equal(2, Reports_.SK_ReceiptD_Alarm_1_Count(""))
+    End Sub
+
+    ' A sale invoice line's reports show the certificate of its receipt line, found by the certificate's receipt line.
+    <Fact>
+    Public Sub SK_SaleInvoiceD_Select_Report_ShowsTheReceiptLinesCertificate()
+        PublicVariables.CnString = UpdaterDb.Value
+        Dim NewReceiptD_ = Function() CLng(TestDatabase.Scalar(PublicVariables.CnString, "INSERT INTO SK_ReceiptD (GN_Company_ID, ItemNo) VALUES (1, N'8800021-01'); SELECT SCOPE_IDENTITY()"))
+        Dim C_ = CLng(TestDatabase.Scalar(PublicVariables.CnString, "INSERT INTO SK_CertificateH (GN_Company_ID, CertificateNo) VALUES (1, N'C-880021'); SELECT SCOPE_IDENTITY()"))
+        Dim D_ = NewReceiptD_()
+        If D_ = C_ Then D_ = NewReceiptD_()                     ' the certificate's row id is not the receipt line's
+        TestDatabase.Scalar(PublicVariables.CnString,
+            "UPDATE SK_CertificateH SET SK_ReceiptD_ID = " & D_ & " WHERE RowID = " & C_ & ";" &
+            "INSERT INTO SK_SaleInvoiceD (GN_Company_ID, SK_ReceiptD_ID) VALUES (1, " & D_ & ");" &
+            "INSERT INTO SK_SaleInvoiceD_ReceiptD (GN_Company_ID, SK_SaleInvoiceD_ID, SK_ReceiptD_ID) VALUES (1, SCOPE_IDENTITY(), " & D_ & ")")
+        Dim Where_ = "AND (SK_ReceiptD_ID = " & D_ & ")"
+        Dim Certificates_ = Function(t As DataTable) String.Join("|", t.AsEnumerable().Select(Function(r) r("CertificateNo").ToString()))
+        ' 0: no date, number, permit or delivery filter
+        Assert.Equal("C-880021", Certificates_(New ERP_DatabaseLayer.QuameFen.SK_SaleInvoiceD().Select_Report(Enums.IsActive.All, "", "", 0, 0, Enums.SearchDocs.All, 0, 0, 0, 0, -1, -1, Where_)))
+        Assert.Equal("C-880021", Certificates_(New ERP_DatabaseLayer.QuameFen.SK_SaleInvoiceD_ReceiptD().Select_Report(Enums.IsActive.All, "", "", 0, 0, Enums.SearchDocs.All, 0, 0, 0, 0, -1, -1, Where_)))
     End Sub
 
     ' A price line whose quantity range encloses another line's range overlaps it, though neither end lies inside.

@@ -585,7 +585,7 @@ Public Class SK_SaleInvoiceD
       SQL_1 &= "LEFT JOIN SK_Specialist S ON RD.SK_Specialist_ID = S.RowID" & vbCrLf
       SQL_1 &= "LEFT JOIN GN_Person_GN_Fix_PersonType PFPT_Contractor ON RD.GN_Person_GN_Fix_PersonType_ID_Contractor = PFPT_Contractor.RowID" & vbCrLf
       SQL_1 &= "LEFT JOIN GN_Person P_Contractor ON PFPT_Contractor.GN_Person_ID = P_Contractor.RowID" & vbCrLf
-      SQL_1 &= "LEFT JOIN SK_CertificateH CH ON A.SK_ReceiptD_ID = CH.RowID" & vbCrLf
+      SQL_1 &= "LEFT JOIN SK_CertificateH CH ON A.SK_ReceiptD_ID = CH.SK_ReceiptD_ID" & vbCrLf
       SQL_1 &= "LEFT JOIN SC_UserInfo U3 ON CH.AccomplishedBy = U3.RowID" & vbCrLf
       SQL_1 &= "LEFT JOIN SC_UserInfo U4 ON CH.ApprovedBy = U4.RowID" & vbCrLf
       SQL_1 &= "LEFT JOIN CM_MeasureUnit MU ON A.CM_MeasureUnit_ID = MU.RowID" & vbCrLf

@@ -489,7 +489,7 @@ Public Class SK_SaleInvoiceD_ReceiptD
 			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN SK_Specialist S ON RD.SK_Specialist_ID = S.RowID" & Constants.vbNewLine
 			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN GN_Person_GN_Fix_PersonType PFPT_Contractor ON RD.GN_Person_GN_Fix_PersonType_ID_Contractor = PFPT_Contractor.RowID" & Constants.vbNewLine
 			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN GN_Person P_Contractor ON PFPT_Contractor.GN_Person_ID = P_Contractor.RowID" & Constants.vbNewLine
-			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN SK_CertificateH CH ON A.SK_ReceiptD_ID = CH.RowID" & Constants.vbNewLine
+			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN SK_CertificateH CH ON A.SK_ReceiptD_ID = CH.SK_ReceiptD_ID" & Constants.vbNewLine
 			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN SC_UserInfo U3 ON CH.AccomplishedBy = U3.RowID" & Constants.vbNewLine
 			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN SC_UserInfo U4 ON CH.ApprovedBy = U4.RowID" & Constants.vbNewLine
 			SqlStr_Source_ = SqlStr_Source_ & "LEFT JOIN SC_UserInfo U1 ON A.InsertedBy = U1.RowID" & Constants.vbNewLine
